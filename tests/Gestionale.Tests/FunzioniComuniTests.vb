@@ -1,0 +1,10 @@
+Imports Xunit
+
+Public Class FunzioniComuniTests
+
+    <Fact>
+    Public Sub Placeholder()
+        Assert.True(True)
+    End Sub
+
+End Class
