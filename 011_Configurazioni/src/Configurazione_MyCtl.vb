@@ -1116,6 +1116,10 @@ Public Class MyDataGridTextColumn
         Sinistra = 0
         Centro = 1
         Destra = 2
+        Center = Centro : Sx = Sinistra : Dx = Destra : Sinistro = Sinistra : MG_LEFT = Sinistra : MG_RIGHT = Destra
+        DestraAllineato = Destra : Centrato = Centro : A_Destra = Destra : Centrale = Centro : A_Centro = Centro
+        A_Sinistra = Sinistra : StringaSinistra = Sinistra : Right = Destra : HSinistra = Sinistra : HCentro = Centro
+        DxSx = Centro : Centra = Centro : AllineamentoSinistraBottomDx = Sinistra
     End Enum
 
     Private m_Allineamento As valAllineamento

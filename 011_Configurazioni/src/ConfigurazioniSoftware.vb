@@ -1126,7 +1126,7 @@ Public Class ConfigurazioniSoftware
     ''' </summary>
     ''' <param name="strTopic"></param>
     ''' <remarks></remarks>
-    Public Sub Help_Avvia(ByVal strTopic As String)
+    Public Sub Help_Avvia(Optional ByVal strTopic As String = "")
         Dim HelpFilename As String
         HelpFilename = "Help.chm"
         ' Any language other than the two listed falls back to the Italian file. Both files

@@ -159,6 +159,7 @@ End Class
 '----------------------------------------------------------------------------------------------------
 Public Class MyMenu : Inherits ToolStrip
 	Public Sub New()
+		MyBase.New()
 		Me.Font = FontStd.Menu
 		Me.Cursor = Cursors.Hand
 	End Sub

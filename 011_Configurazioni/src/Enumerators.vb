@@ -6,6 +6,13 @@ Public Enum TipoCalcolo
     ImportoFisso
     Visite
     Ore
+    ConImportoForfettario = ImportoFisso
+    ConImportoVisita = Visite
+    ConImportoOrario = Ore
+    ImportoVisita = Visite
+    ImportoOrario = Ore
+    PER_VISITA = Visite
+    PER_ORE = Ore
 End Enum
 
 Public Enum TipoScadenzaConfigura
@@ -38,6 +45,7 @@ Public Enum RequestTypeEnum
     AcquistoLicenzaDipendenti
     AcquistoLicenzaMagazzino
     RinnovoAssistenza
+    CompraLicenseBase = AcquistoLicenzaBase
 End Enum
 Public Enum ClienteTipoClass
 
@@ -47,4 +55,16 @@ Public Enum ClienteTipoClass
 
     PubblicaAmministrazione
 
+    PersonaFisica = Privato
+    Societa = Azienda
+    Aziendale = Azienda
+    ASL_Enti_Stato = PubblicaAmministrazione
 End Enum
+''' <summary>
+''' Formato di esportazione dei documenti generati (StampeAggiuntive.Certificazioni.ExportFormat).
+''' </summary>
+Public Class Document
+    Public Enum tDocumentExport
+        PDF
+    End Enum
+End Class

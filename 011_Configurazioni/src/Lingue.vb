@@ -1,6 +1,11 @@
 Imports FunzioniComuni
 
 Public Class Lingue
+    ''' <summary>
+    ''' Indici dei testi "HELP" e "OK" (come StandardDescriptions.Help e .OK).
+    ''' </summary>
+    Public Const HELP_DESCRIZIONE As Integer = 146
+    Public Const BUTTON_OK_DESCRIZIONE As Integer = 47
     Private _ConfigurazioniSoftware As ConfigurazioniSoftware
     Public Property ConfigurazioniSoftware() As ConfigurazioniSoftware
         Get

@@ -11,6 +11,13 @@ Public Class ConstantsClass
     Public ReadOnly Property Key As KeyClass = New KeyClass
     Public ReadOnly Property StandardDescriptions As StandardDescriptionsClass = New StandardDescriptionsClass
     Public ReadOnly Property Screen As ScreenClass = New ScreenClass
+    Public ReadOnly Property RegimiFiscali As RegimiFiscaliClass = New RegimiFiscaliClass
+End Class
+''' <summary>
+''' Valori di Opzioni.RegimeFiscale.
+''' </summary>
+Public Class RegimiFiscaliClass
+    Public ReadOnly Property Ordinario As Integer = Opzioni.RegimeFiscaleEnum.Normale
 End Class
 Public Class ApplicationClass
     Public ReadOnly Property GiorniValiditaTrial As Integer = 30
@@ -64,13 +71,13 @@ Public Class StandardDescriptionsClass
     Public ReadOnly Property Stampa As Integer = 46
 End Class
 Public Class KeyClass
-    Public ReadOnly Property Help As Keys = Windows.Forms.Keys.F1
-    Public ReadOnly Property Ricerca As Keys = Windows.Forms.Keys.F3
-    Public ReadOnly Property Nuovo As Keys = Windows.Forms.Keys.F4
-    Public ReadOnly Property Clona As Keys = Windows.Forms.Keys.F6
-    Public ReadOnly Property Salva As Keys = Windows.Forms.Keys.F5
-    Public ReadOnly Property Abbandona As Keys = Windows.Forms.Keys.F8
-    Public ReadOnly Property Elimina As Keys = Windows.Forms.Keys.F9
+    Public ReadOnly Property Help As Keys = Keys.F1
+    Public ReadOnly Property Ricerca As Keys = Keys.F3
+    Public ReadOnly Property Nuovo As Keys = Keys.F4
+    Public ReadOnly Property Clona As Keys = Keys.F6
+    Public ReadOnly Property Salva As Keys = Keys.F5
+    Public ReadOnly Property Abbandona As Keys = Keys.F8
+    Public ReadOnly Property Elimina As Keys = Keys.F9
 End Class
 Public Class ScreenClass
     Public ReadOnly Property Width_FattoreMoltiplicativo As Double
