@@ -12,6 +12,46 @@ Public Class ConstantsClass
     Public ReadOnly Property StandardDescriptions As StandardDescriptionsClass = New StandardDescriptionsClass
     Public ReadOnly Property Screen As ScreenClass = New ScreenClass
     Public ReadOnly Property RegimiFiscali As RegimiFiscaliClass = New RegimiFiscaliClass
+    Public ReadOnly Property DescrizioniInLingua As DescrizioniInLinguaClass = New DescrizioniInLinguaClass
+End Class
+''' <summary>
+''' Indici dei testi in Lingue.xml usati per nome (Constants.DescrizioniInLingua.*).
+''' </summary>
+Public Class DescrizioniInLinguaClass
+    Public ReadOnly Property Anno As Integer = 66
+    Public ReadOnly Property Annulla As Integer = 6
+    Public ReadOnly Property Attenzione_a_partire_da_questo_numero_esistono_delle_fatture As Integer = 1486
+    Public ReadOnly Property Attenzione_esistono_fatture_pi_recenti_di_questa_data As Integer = 1487
+    Public ReadOnly Property Campi_Speciali As Integer = 134
+    Public ReadOnly Property Continuare As Integer = 113
+    Public ReadOnly Property Corpo_Fattura As Integer = 89
+    Public ReadOnly Property Data As Integer = 97
+    Public ReadOnly Property Documento_Fattura As Integer = 1488
+    Public ReadOnly Property Documento_PreFattura As Integer = 1489
+    Public ReadOnly Property Documento_generato As Integer = 1490
+    Public ReadOnly Property E_corretto As Integer = 1491
+    Public ReadOnly Property Fattura_Definitiva As Integer = 1492
+    Public ReadOnly Property Fattura_Solo_IVA As Integer = 1493
+    Public ReadOnly Property Fatture_Automatiche As Integer = 136
+    Public ReadOnly Property Fatture_CodiceCliente As Integer = 1494
+    Public ReadOnly Property Fatture_Ordine_CodiceCliente As Integer = 1495
+    Public ReadOnly Property Fatture_Ordine_RagioneSocialeCliente As Integer = 1496
+    Public ReadOnly Property Fatture_RagioneSocialeCliente As Integer = 1497
+    Public ReadOnly Property Generazione_di_file_PDF_completata As Integer = 1498
+    Public ReadOnly Property Impossibile_continuare As Integer = 139
+    Public ReadOnly Property Inserisci As Integer = 135
+    Public ReadOnly Property Legenda As Integer = 1499
+    Public ReadOnly Property Numero_della_prima_fattura_del_mese As Integer = 1500
+    Public ReadOnly Property Opzioni As Integer = 54
+    Public ReadOnly Property Ordine_generazione_fatture_periodiche As Integer = 1501
+    Public ReadOnly Property ProForma_gia_generata As Integer = 1502
+    Public ReadOnly Property Stampa As Integer = 46
+    Public ReadOnly Property Stampa_su_PDF As Integer = 928
+    Public ReadOnly Property Stampa_su_video As Integer = 93
+    Public ReadOnly Property aiuto As Integer = 146
+    Public ReadOnly Property archivio As Integer = 1503
+    Public ReadOnly Property mese As Integer = 67
+    Public ReadOnly Property numero_FATTURA As Integer = 740
 End Class
 ''' <summary>
 ''' Valori di Opzioni.RegimeFiscale.

@@ -1,0 +1,26 @@
+Imports Xunit
+Imports Configurazioni
+
+Public Class AvvioTests
+
+    <Fact>
+    Public Sub PrimoAvvioCaricaTestiListeEProva()
+        Dim cs As ConfigurazioniSoftware = Avvia()
+        Assert.Equal("Lunedì", cs.collGiorni(1))
+        Assert.Equal(12, cs.GlobalMesi.Count)
+        Assert.Equal(ControlloTrialResult.TrialMode, cs.CurrentUser.Trial.Validita)
+        Assert.Equal(30, cs.CurrentUser.Trial.GiorniUtilizzoResiduo)
+        Dim Menu As Avvio.MenuPrincipale = Assert.IsType(Of Avvio.MenuPrincipale)(cs.frmAvvio)
+        Menu.Show()
+        Assert.True(Menu.mnuPrincipale.Items.Count > 0)
+        Assert.Equal("HELP", Menu.mnuPrincipale.Items(Menu.mnuPrincipale.Items.Count - 1).Text)
+        Menu.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MessaggioChiusoDaConRisposta()
+        Dim Testi = ConRisposta(DialogResult.Yes, Sub() Assert.Equal(DialogResult.Yes, MessageBox.Show("Prova?", "T", MessageBoxButtons.YesNo)))
+        Assert.Single(Testi)
+    End Sub
+
+End Class
