@@ -348,7 +348,7 @@ Public Class Scheda
         End With
         PanelRow2.Controls.Add(txtRagioneSociale)
         With PanelRow3
-            .PosizioneRiga = lblRagioneSociale.PosizioneRiga + 1
+            .PosizioneRiga = PanelRow2.PosizioneRiga + 1
             .BorderStyle = Windows.Forms.BorderStyle.None
             .Tag = "NOBORDER-SPACEMIN"
         End With
@@ -725,7 +725,10 @@ Public Class Scheda
             .Columns.Add(gridClienti_colID)
             .Columns.Add(gridClienti_colRagioneSociale)
             .Columns.Add(gridClienti_colElimina)
+            .Columns.Add(gridClienti_colDeleteRow)
             With .Splits(0)
+                .DisplayColumns(gridClienti_colDeleteRow).ButtonAlways = True
+                .DisplayColumns(gridClienti_colDeleteRow).Style.ForegroundImage = ConfigurazioniSoftware.imlStandard.Images("ELIMINA")
                 .DisplayColumns(gridClienti_colID).Locked = True
                 .DisplayColumns(gridClienti_colRagioneSociale).Locked = True
             End With
@@ -939,6 +942,15 @@ Public Class Scheda
                     ' either DBNull or a List(Of AllegatoClass).
                     Row("Allegati") = AllegatiList
                     RowArchivio = Row
+                    ' Customers flagged in the grid are unlinked from this administrator.
+                    Dim Scollegati() As DataRow = dtClienti.Select("Elimina = True")
+                    For Each RigaCliente As DataRow In Scollegati
+                        GestioneClienti.GetClienteRow(RigaCliente("Codice"))("AmministratoreID") = 0
+                    Next
+                    If Scollegati.Length > 0 Then
+                        GestioneClienti.SaveTable()
+                        AggiornaVisualizzazione()
+                    End If
                     bModifica = False
 
                     If cmbMuovi.DataSource Is Nothing Then

@@ -417,7 +417,8 @@ Partial Public Class Gestione
 				Visible = True
 			Else
 				bModifica = False
-				Me.Close()
+				' Posted, because from Form_Load (search from the menu) the form cannot close before it is shown.
+				Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
 			End If
 		End With
 		FormRicerca.Dispose()

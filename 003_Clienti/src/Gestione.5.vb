@@ -4,9 +4,9 @@ Imports FunzioniComuni
 Partial Public Class Gestione
     Inherits MyForm
 
-    Public Property ConfigurazioniSoftware As ConfigurazioniSoftware
+    'Public Property ConfigurazioniSoftware As ConfigurazioniSoftware
 
-    Public Property VisualizzaPagamenti As Boolean
+    'Public Property VisualizzaPagamenti As Boolean
 
 #Region "Controlli"
 
@@ -324,6 +324,10 @@ Partial Public Class Gestione
         GesPagamenti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
         GesPagamenti.GestionePagamentiConfigura = GestionePagamentiConfigura
         GesPagamenti.ShowDialog()
+        ' Rebound so that the templates saved in Configura can be chosen at once.
+        Dim PagamentoScelto As Object = cmbPagamentoConfigura.SelectedValue
+        cmbPagamentoConfigura.DataSource = GestionePagamentiConfigura.Load(True)
+        If PagamentoScelto IsNot Nothing Then cmbPagamentoConfigura.SelectedValue = PagamentoScelto
     End Sub
 
     Private Sub btnPagamentiGestione_Click(sender As Object, e As EventArgs)

@@ -81,6 +81,7 @@ Partial Public Class FattureElettroniche
         GestioneFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
         GestioneAmministratori.ConfigurazioniSoftware = ConfigurazioniSoftware
         GestionePagamenti.ConfigurazioniSoftware = ConfigurazioniSoftware
+        GestionePagamentiConfigura.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         GestioneClienti.Load("", False, False, False, 0, False)
         GestioneAmministratori.Load(False, False)
@@ -795,8 +796,8 @@ Partial Public Class FattureElettroniche
 
             Dim ListaScadenze As List(Of PagamentoClass) = GestionePagamenti.LoadForFattura(cFattura.Data, cFattura.ID, cFattura.PagamentiRiferimenti)
             Dim strFileScadenzeAll As New System.Text.StringBuilder
-            ' The payment section needs both a payment schedule and a payment configuration. In
-            ' that case <<PagamentiDettaglio>> below gets empty text.
+            ' The payment section needs both a payment schedule and a payment configuration.
+            ' Without them, <<FatturaPagamenti>> and <<PagamentiDettaglio>> below get empty text.
             If ListaScadenze.Count = 0 OrElse cFattura.PagamentoConfigurazione = 0 Then
                 strFileScadenzeAll.Append(String.Empty)
             Else
@@ -841,6 +842,7 @@ Partial Public Class FattureElettroniche
             End If
 
             strFile = strFile.Replace("<<PagamentiDettaglio>>", strFileScadenzeAll.ToString)
+            strFile = strFile.Replace("<<FatturaPagamenti>>", String.Empty)
 
             ' False overwrites the file, so FE-Send.xml only ever holds the last document opened
             ' from this list.

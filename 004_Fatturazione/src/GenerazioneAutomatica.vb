@@ -975,7 +975,7 @@ Public Class GenerazioneAutomatica
                 ' so the next click uses the typed number.
                 If Me.txtNumero.Visible = False Then
 
-                    FatturaNumero = GestioneFatture.FattureConDataNumeroSuperiore(DataFattura, 0, "", IsProForma, False, False)
+                    FatturaNumero = GestioneFatture.FattureConDataNumeroSuperiore(DataFattura, 0, "", False, IsProForma, False)
                     ' A result of 1 means the warning about invoices more recent than this date,
                     ' and generation stops.
                     If FatturaNumero = 1 Then

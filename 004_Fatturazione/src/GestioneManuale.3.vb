@@ -30,7 +30,7 @@ Partial Public Class GestioneManuale
             Exit Sub
         End If
 
-        If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo Then
+        If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo AndAlso ShowCompleteToolbar Then
             FunzioniToolbar("NUOVO")
             Exit Sub
         End If
@@ -50,7 +50,7 @@ Partial Public Class GestioneManuale
             Exit Sub
         End If
 
-        If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Ricerca Then
+        If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Ricerca AndAlso ShowCompleteToolbar Then
             FunzioniToolbar("TROVA")
             Exit Sub
         End If

@@ -18,20 +18,20 @@ Partial Public Class GestioneManuale
                 If bModifica Then
                     ' Asks before discarding unsaved edits; No is the default button, so Enter
                     ' keeps them.
-                    If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
 
                 Me.Cursor = Windows.Forms.Cursors.WaitCursor
 
-                AzzeraForm(Me)
+                ConfigurazioniSoftware.AzzeraForm(Me)
                 Me.txtNumero.Text = String.Empty
                 Me.txtCodiceCliente.Text = String.Empty
                 Me.optAnagraficaSoggettoAzienda.Checked = True
                 Me.optIvaStandard.Checked = True
                 Me.txtImponibile.Text = String.Empty
-                Me.txtIvaAliquota.Text = CurrentOptions.AliquotaIVA.ToString
+                Me.txtIvaAliquota.Text = ConfigurazioniSoftware.CurrentOptions.AliquotaIVA.ToString
                 Me.txtImportoIVA.Text = String.Empty
                 Me.txtRitenuta.Text = String.Empty
                 Me.chkRitenuta.Checked = False
@@ -49,17 +49,17 @@ Partial Public Class GestioneManuale
 
                 ' Tax regimes 1 and 2 use the regime text. Otherwise the standard wording is used
                 ' only if configured, and the field is left as it is when it is empty.
-                If CurrentOptions.RegimeFiscale = 1 OrElse CurrentOptions.RegimeFiscale = 2 Then
-                    Me.txtIvaDicitura.Text = CurrentOptions.RegimeFiscaleTesto
-                ElseIf CurrentOptions.DicituraIvaStandard.Length > 0 Then
-                    Me.txtIvaDicitura.Text = CurrentOptions.DicituraIvaStandard
+                If ConfigurazioniSoftware.CurrentOptions.RegimeFiscale = 1 OrElse ConfigurazioniSoftware.CurrentOptions.RegimeFiscale = 2 Then
+                    Me.txtIvaDicitura.Text = ConfigurazioniSoftware.CurrentOptions.RegimeFiscaleTesto
+                ElseIf ConfigurazioniSoftware.CurrentOptions.DicituraIvaStandard.Length > 0 Then
+                    Me.txtIvaDicitura.Text = ConfigurazioniSoftware.CurrentOptions.DicituraIvaStandard
                 End If
                 ' Stamp-duty defaults are filled only when the field is shown.
                 If Me.txtImpostaBollo.Visible Then
-                    Me.txtImpostaBollo.Text = CurrentOptions.ImpostaBollo.ToString(GetFormatoNumeri)
-                    Me.txtImpostaBolloDicitura.Text = CurrentOptions.ImpostaBolloDicitura
+                    Me.txtImpostaBollo.Text = ConfigurazioniSoftware.CurrentOptions.ImpostaBollo.ToString(ConfigurazioniSoftware.GetFormatoNumeri)
+                    Me.txtImpostaBolloDicitura.Text = ConfigurazioniSoftware.CurrentOptions.ImpostaBolloDicitura
                 End If
-                Me.chkHasStampaPagamenti.Checked = CurrentOptions.StampaPagamenti
+                Me.chkHasStampaPagamenti.Checked = ConfigurazioniSoftware.CurrentOptions.StampaPagamenti
 
                 Me.txtRiferimento.Text = String.Empty
                 txtRiferimentoID.Text = String.Empty
@@ -80,7 +80,7 @@ Partial Public Class GestioneManuale
 
             Case "CLONA"
                 If bModifica Then
-                    If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -127,14 +127,14 @@ Partial Public Class GestioneManuale
                     Select Case GestioneFatture.FattureConDataNumeroSuperiore(Me.txtData.Value, Integer.Parse(Me.txtNumero.Text), Me.cmbSigla.Text.TrimEnd, isNotaAccredito, isProForma, Me.IsDdt)
 
                         Case 1 'Fattura con data/numero superiore presente
-                            Select Case MessageBox.Show(DescrizioniInLingua(138) & Environment.NewLine & DescrizioniInLingua(145), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            Select Case MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(138) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(145), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 Case Else
                                     Me.Cursor = Windows.Forms.Cursors.Default
                                     Exit Sub
                             End Select
 
                         Case 2, 3 'Numero Fattura già inserito
-                            MessageBox.Show(DescrizioniInLingua(144) & " " & Me.txtNumero.Text & " !", DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(144) & " " & Me.txtNumero.Text & " !", ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             Me.txtNumero.Focus()
                             Me.Cursor = Windows.Forms.Cursors.Default
                             Exit Sub
@@ -146,13 +146,13 @@ Partial Public Class GestioneManuale
                 Else
                     If Me.txtNumero.Text.Trim.Length = 0 Then
 
-                        If FunzioniFiles.Directory.TestaEsistenza(PercorsoFilesDB & Me.txtData.Value.Year) = False Then
-                            FunzioniFiles.Directory.Create(PercorsoFilesDB & Me.txtData.Value.Year)
+                        If FunzioniFiles.Directory.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesDB & Me.txtData.Value.Year) = False Then
+                            FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB & Me.txtData.Value.Year)
                         Else
                             ' Number 0 makes the check depend on the date only. It is skipped when
                             ' the year folder did not exist, since the folder is created here.
                             If GestioneFatture.FattureConDataNumeroSuperiore(Me.txtData.Value, 0, Me.cmbSigla.Text.TrimEnd, isNotaAccredito, isProForma, Me.IsDdt) = 1 Then
-                                Select Case MessageBox.Show(DescrizioniInLingua(138) & Environment.NewLine & DescrizioniInLingua(139), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                Select Case MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(138) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(139), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Case Else
                                         Me.Cursor = Windows.Forms.Cursors.Default
                                         Exit Sub
@@ -169,7 +169,7 @@ Partial Public Class GestioneManuale
 
                         ' On No, number and sigla are unlocked so the user can type a number; the
                         ' next save then takes the manual-number branch above.
-                        Select Case MessageBox.Show(DescrizioniInLingua(169) & " " & Me.txtNumero.Text & Environment.NewLine & DescrizioniInLingua(143) & Environment.NewLine & Environment.NewLine & DescrizioniInLingua(278), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
+                        Select Case MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(169) & " " & Me.txtNumero.Text & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(143) & Environment.NewLine & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(278), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                             Case DialogResult.No
                                 Me.txtNumero.Enabled = True
                                 Me.cmbSigla.Enabled = True
@@ -226,7 +226,7 @@ Partial Public Class GestioneManuale
                     Materiali.Add(objMateriale)
                 Next
 
-                Me.txtImponibile.Text = TotImponibile.ToString(GetFormatoNumeri)
+                Me.txtImponibile.Text = TotImponibile.ToString(ConfigurazioniSoftware.GetFormatoNumeri)
                 ' Setting Text does not raise LostFocus, so the handler is called directly before
                 ' the totals fields are read below.
                 Me.txtImponibile_LostFocus(False)
@@ -331,7 +331,7 @@ Partial Public Class GestioneManuale
                         .ImpostaBolloDicitura = Me.txtImpostaBolloDicitura.Text.Trim
                     ' The localized placeholder is swapped for the fixed token, so the stored body
                     ' does not depend on the interface language.
-                    .CorpoFattura = Me.txtCorpo.Text.Replace("<<" & DescrizioniInLingua(1285) & ">>", "<<K7>>")
+                    .CorpoFattura = Me.txtCorpo.Text.Replace("<<" & ConfigurazioniSoftware.DescrizioniInLingua(1285) & ">>", "<<K7>>")
                     If Me.cmbPagamentoConfigura.Visible AndAlso Me.cmbPagamentoConfigura.SelectedValue IsNot Nothing Then
                         .PagamentoConfigurazione = DirectCast(Me.cmbPagamentoConfigura.SelectedValue, Integer)
                     End If
@@ -379,7 +379,7 @@ Partial Public Class GestioneManuale
                 ' The same visibility condition as the payment block above. When payments are
                 ' hidden, TotImportoFattura stays 0 and no comparison is made.
                 If VisualizzaPagamenti AndAlso Me.gridPagamenti.Visible AndAlso TotImportoFattura <> dtDocumento.TotaleFattura Then
-                    Select Case MessageBox.Show(DescrizioniInLingua(281) & Environment.NewLine & DescrizioniInLingua(188), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
+                    Select Case MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(281) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(188), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                         Case DialogResult.No
                             Me.Cursor = Windows.Forms.Cursors.Default
                             Exit Sub
@@ -429,6 +429,9 @@ Partial Public Class GestioneManuale
                     .EndUpdate()
                 End With
 
+                ' The month as saved, so that the saved row is found below (a month's first
+                ' document was added to a table of its own).
+                Me.dtFatture = GestioneFatture.LoadTable(Me.txtData.Value.Month, Me.txtData.Value.Year)
                 UpdateForm_FromRigaFattura()
 
                 bModifica = False
@@ -440,14 +443,14 @@ Partial Public Class GestioneManuale
                 ' A number means a saved document is shown, so the form is refilled from its row;
                 ' otherwise it returns to a blank form.
                 If Me.txtNumero.Text.Length > 0 Then
-                    AzzeraForm(Me)
-                    RiempiForm(Me, rigaFattura)
+                    ConfigurazioniSoftware.AzzeraForm(Me)
+                    ConfigurazioniSoftware.RiempiForm(Me, rigaFattura)
                 Else
-                    AzzeraForm(Me)
+                    ConfigurazioniSoftware.AzzeraForm(Me)
                     Me.txtNumero.Text = String.Empty
                     Me.txtCodiceCliente.Text = String.Empty
                     Me.txtImponibile.Text = String.Empty
-                    Me.txtIvaAliquota.Text = CurrentOptions.AliquotaIVA.ToString
+                    Me.txtIvaAliquota.Text = ConfigurazioniSoftware.CurrentOptions.AliquotaIVA.ToString
                 End If
 
                 Me.txtData.Enabled = False
@@ -473,12 +476,12 @@ Partial Public Class GestioneManuale
                 If Me.txtNumero.Text.Trim.Length = 0 OrElse Me.txtData.Enabled Then Exit Sub
 
                 If Me.chkIsProForma.Checked Then
-                    If MessageBox.Show(DescrizioniInLingua(265) & " '" & Me.txtNumero.Text & " " & DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(265) & " '" & Me.txtNumero.Text & " " & ConfigurazioniSoftware.DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
 
                 ElseIf Me.IsDdt Then
-                    If MessageBox.Show(DescrizioniInLingua(277) & " '" & Me.txtNumero.Text & " " & DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(277) & " '" & Me.txtNumero.Text & " " & ConfigurazioniSoftware.DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
 
@@ -488,9 +491,9 @@ Partial Public Class GestioneManuale
                     ' ask for confirmation.
                     Select Case GestioneFatture.FattureConDataNumeroSuperiore(Me.txtData.Value, Integer.Parse(Me.txtNumero.Text), Me.cmbSigla.Text, Me.chkNotaAccredito.Checked, Me.chkIsProForma.Checked, Me.IsDdt)
                         Case 3 'Fattura errata
-                            If MessageBox.Show(DescrizioniInLingua(140) & " '" & Me.txtNumero.Text & " " & DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
+                            If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(140) & " '" & Me.txtNumero.Text & " " & ConfigurazioniSoftware.DescrizioniInLingua(141) & " " & Me.txtData.Value.ToShortDateString & "'?", ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
                         Case Else
-                            MessageBox.Show(DescrizioniInLingua(148) & Environment.NewLine & DescrizioniInLingua(149), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(148) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(149), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             Exit Sub
                     End Select
                 End If
@@ -519,8 +522,8 @@ Partial Public Class GestioneManuale
                     dtFatture.Rows.Remove(rigaFattura)
                     GestioneFatture.SaveTable(dtFatture, Me.txtData.Value.Month, Me.txtData.Value.Year)
                 Else
-                    XMLFatt = PercorsoFilesDB & Me.txtData.Value.Year & "\GestioneFatture " & Me.txtData.Value.Month.ToString.PadLeft(2, "0"c) & ".xml"
-                    XMLMate = PercorsoFilesDB & Me.txtData.Value.Year & "\GestioneMateriali " & Me.txtData.Value.Month.ToString.PadLeft(2, "0"c) & ".xml"
+                    XMLFatt = ConfigurazioniSoftware.PercorsoFilesDB & Me.txtData.Value.Year & "\GestioneFatture " & Me.txtData.Value.Month.ToString.PadLeft(2, "0"c) & ".xml"
+                    XMLMate = ConfigurazioniSoftware.PercorsoFilesDB & Me.txtData.Value.Year & "\GestioneMateriali " & Me.txtData.Value.Month.ToString.PadLeft(2, "0"c) & ".xml"
                     FunzioniFiles.File.Delete(XMLFatt)
                     FunzioniFiles.File.Delete(XMLMate)
                 End If
@@ -560,11 +563,11 @@ Partial Public Class GestioneManuale
             Case "PRIMO"
                 ' Browsing needs at least one document loaded for the month.
                 If dtFatture.Rows.Count = 0 Then
-                    MessageBox.Show(DescrizioniInLingua(243), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(243), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 If bModifica Then
-                    If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -581,13 +584,13 @@ Partial Public Class GestioneManuale
 
             Case "PRECEDENTE"
                 If dtFatture.Rows.Count = 0 Then
-                    MessageBox.Show(DescrizioniInLingua(243), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(243), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
 
                 ' Does nothing on the first item or when the list shows no document.
                 If Me.cmbFattureMuovi.SelectedIndex <> 0 AndAlso Me.cmbFattureMuovi.Text.Trim.Length > 0 Then
-                    If bModifica Then If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
+                    If bModifica Then If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
                 Else
                     Exit Sub
                 End If
@@ -606,13 +609,13 @@ Partial Public Class GestioneManuale
 
             Case "SUCCESSIVO"
                 If dtFatture.Rows.Count = 0 Then
-                    MessageBox.Show(DescrizioniInLingua(243), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(243), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
 
                 ' Does nothing on the last item or when the list shows no document.
                 If Me.cmbFattureMuovi.SelectedIndex <> Me.cmbFattureMuovi.Items.Count - 1 AndAlso Me.cmbFattureMuovi.Text.Trim.Length > 0 Then
-                    If bModifica Then If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
+                    If bModifica Then If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
                 Else
                     Exit Sub
                 End If
@@ -630,11 +633,11 @@ Partial Public Class GestioneManuale
 
             Case "ULTIMO"
                 If dtFatture.Rows.Count = 0 Then
-                    MessageBox.Show(DescrizioniInLingua(243), DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(243), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 If bModifica Then
-                    If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -651,7 +654,7 @@ Partial Public Class GestioneManuale
 
             Case "TROVA"
                 If bModifica Then
-                    If MessageBox.Show(DescrizioniInLingua(112) & Environment.NewLine & DescrizioniInLingua(113), DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If

@@ -5,35 +5,35 @@ Partial Public Class GestioneManuale
 
 #Region " Windows Form Designer generated code "
 
-	Friend WithEvents txtCodiceCliente As Configurazioni.MyNumericBox
-	Friend WithEvents txtCorpo As Configurazioni.MyTextBox
-	Friend WithEvents txtInterventiOrdinari As Configurazioni.MyNumericBox
-	Friend WithEvents txtImponibile As Configurazioni.MyLabel
-	Friend WithEvents lblImpostaBolloDicitura As Configurazioni.MyLabel
-	Friend WithEvents txtImpostaBolloDicitura As Configurazioni.MyTextBox
-	Friend WithEvents txtTotaleFattura As Configurazioni.MyLabel
-	Friend WithEvents txtTotaleFattura_App As Configurazioni.MyTextBox
-	Friend WithEvents chkRitenuta As Configurazioni.MyCheckBox
-	Friend WithEvents txtIvaAliquota As Configurazioni.MyNumericBox
-	Friend WithEvents txtImpostaBollo As Configurazioni.MyNumericBox
-	Friend WithEvents optIvaPersonalizzata As Configurazioni.MyRadioButton
-	Friend WithEvents optIvaEsente As Configurazioni.MyRadioButton
-	Friend WithEvents gridMateriali As Configurazioni.MyDataGrid
-	Friend WithEvents gridMateriali_colCodice As Configurazioni.MyDataGridTextColumn
-	Friend WithEvents gridMateriali_colDescrizione As Configurazioni.MyDataGridTextColumn
-	Friend WithEvents gridMateriali_colDeleteRow As Configurazioni.MyDataGridDeleteRowColumn
-	Friend WithEvents gridMateriali_colImportoUnitario As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridMateriali_colQuantita As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridMateriali_colImportoTotale As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridMateriali_colSconto As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridMateriali_colImportoNetto As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridMateriali_colCodiceIva As Configurazioni.MyDataGridTextColumn
-	Friend WithEvents dtImportiGrid As System.Data.DataTable
-	Friend WithEvents gridImporti_colIvaAliquota As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridImporti_colRitenutaAliquota As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridImporti_colImponibile As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridImporti_colIva As Configurazioni.MyDataGridNumericColumn
-	Friend WithEvents gridImporti_colRitenuta As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents txtCodiceCliente As Configurazioni.MyNumericBox
+	'Friend WithEvents txtCorpo As Configurazioni.MyTextBox
+	'Friend WithEvents txtInterventiOrdinari As Configurazioni.MyNumericBox
+	'Friend WithEvents txtImponibile As Configurazioni.MyLabel
+	'Friend WithEvents lblImpostaBolloDicitura As Configurazioni.MyLabel
+	'Friend WithEvents txtImpostaBolloDicitura As Configurazioni.MyTextBox
+	'Friend WithEvents txtTotaleFattura As Configurazioni.MyLabel
+	'Friend WithEvents txtTotaleFattura_App As Configurazioni.MyTextBox
+	'Friend WithEvents chkRitenuta As Configurazioni.MyCheckBox
+	'Friend WithEvents txtIvaAliquota As Configurazioni.MyNumericBox
+	'Friend WithEvents txtImpostaBollo As Configurazioni.MyNumericBox
+	'Friend WithEvents optIvaPersonalizzata As Configurazioni.MyRadioButton
+	'Friend WithEvents optIvaEsente As Configurazioni.MyRadioButton
+	'Friend WithEvents gridMateriali As Configurazioni.MyDataGrid
+	'Friend WithEvents gridMateriali_colCodice As Configurazioni.MyDataGridTextColumn
+	'Friend WithEvents gridMateriali_colDescrizione As Configurazioni.MyDataGridTextColumn
+	'Friend WithEvents gridMateriali_colDeleteRow As Configurazioni.MyDataGridDeleteRowColumn
+	'Friend WithEvents gridMateriali_colImportoUnitario As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridMateriali_colQuantita As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridMateriali_colImportoTotale As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridMateriali_colSconto As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridMateriali_colImportoNetto As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridMateriali_colCodiceIva As Configurazioni.MyDataGridTextColumn
+	'Friend WithEvents dtImportiGrid As System.Data.DataTable
+	'Friend WithEvents gridImporti_colIvaAliquota As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridImporti_colRitenutaAliquota As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridImporti_colImponibile As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridImporti_colIva As Configurazioni.MyDataGridNumericColumn
+	'Friend WithEvents gridImporti_colRitenuta As Configurazioni.MyDataGridNumericColumn
 #End Region
 
     Private Sub gridMateriali_BeforeColUpdate(ByVal sender As Object, ByVal e As BeforeColUpdateEventArgs)

@@ -22,76 +22,76 @@ Public Class InviaEmail
    Private ReadOnly FunzioniMail As New GestioneMail
 
    'Oggetti
-   Private ReadOnly panelSelezione As MyPanel
-   Private ReadOnly panelSelezione_Row1 As MyPanel
-   Private ReadOnly panelSelezione_Row2 As MyPanel
-   Private ReadOnly panelSelezione_lblAnno As MyLabel
-   Private ReadOnly panelSelezione_lblMese As MyLabel
-   Private ReadOnly panelSelezione_cmbMese As MyComboBox
-   Private ReadOnly panelSelezione_cmbAnno As MyComboBox
-   Private ReadOnly lblTipoDocumento As MyLabel
-   Private ReadOnly cmbTipoDocumento As MyComboBox
-   Private ReadOnly panelSelezione_lblRaggruppameto As MyLabel
-   Private ReadOnly panelSelezione_cmbRaggruppamento As MyComboBox
-   Private ReadOnly lblSelezioneInviate As MyLabel
-   Private ReadOnly lblVisualizzateMax As MyLabel
-   Private ReadOnly cmbSelezioneInviate As MyComboBox
-   Private ReadOnly cmbVisualizzateMax As MyComboBox
-   Private ReadOnly cmbEmailPresente As MyComboBox
-   Private ReadOnly panelSelezione_btnVisualizza As MyButton
+   Private ReadOnly panelSelezione As New MyPanel
+   Private ReadOnly panelSelezione_Row1 As New MyPanel
+   Private ReadOnly panelSelezione_Row2 As New MyPanel
+   Private ReadOnly panelSelezione_lblAnno As New MyLabel
+   Private ReadOnly panelSelezione_lblMese As New MyLabel
+   Private ReadOnly panelSelezione_cmbMese As New MyComboBox
+   Private ReadOnly panelSelezione_cmbAnno As New MyComboBox
+   Private ReadOnly lblTipoDocumento As New MyLabel
+   Private ReadOnly cmbTipoDocumento As New MyComboBox
+   Private ReadOnly panelSelezione_lblRaggruppameto As New MyLabel
+   Private ReadOnly panelSelezione_cmbRaggruppamento As New MyComboBox
+   Private ReadOnly lblSelezioneInviate As New MyLabel
+   Private ReadOnly lblVisualizzateMax As New MyLabel
+   Private ReadOnly cmbSelezioneInviate As New MyComboBox
+   Private ReadOnly cmbVisualizzateMax As New MyComboBox
+   Private ReadOnly cmbEmailPresente As New MyComboBox
+   Private ReadOnly panelSelezione_btnVisualizza As New MyButton
 
    Private ReadOnly dtFatture As New DataTable
    Private dvFatture As DataView
-   Private ReadOnly gridFatture As MyDataGrid
-   Private ReadOnly gridFatture_colCodiceAnagrafica As MyDataGridNumericColumn
-   Private ReadOnly gridFatture_colIntestazione As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colFatture As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colFattureComplete As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colFattureImporto As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colFileName As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colEmail As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colAllegati As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colAllegatiBtn As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colAllegatiToSend As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colAllegatiDelete As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colSend As MyDataGridTextColumn
-   Private ReadOnly gridFatture_colInviata As MyDataGridCheckBoxColumn
-   Private ReadOnly gridFatture_colIsSending As MyDataGridCheckBoxColumn
-   Private ReadOnly gridFatture_colHasRicevuta As MyDataGridCheckBoxColumn
-   Private ReadOnly btnSelectAll As MyButton
+   Private ReadOnly gridFatture As New MyDataGrid
+   Private ReadOnly gridFatture_colCodiceAnagrafica As New MyDataGridNumericColumn
+   Private ReadOnly gridFatture_colIntestazione As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colFatture As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colFattureComplete As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colFattureImporto As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colFileName As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colEmail As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colAllegati As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colAllegatiBtn As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colAllegatiToSend As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colAllegatiDelete As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colSend As New MyDataGridTextColumn
+   Private ReadOnly gridFatture_colInviata As New MyDataGridCheckBoxColumn
+   Private ReadOnly gridFatture_colIsSending As New MyDataGridCheckBoxColumn
+   Private ReadOnly gridFatture_colHasRicevuta As New MyDataGridCheckBoxColumn
+   Private ReadOnly btnSelectAll As New MyButton
 
-   Private ReadOnly btnSendToAll As MyButton
-   Private ReadOnly lblSendToAll_Waiting As MyLabel
-   Private ReadOnly txtSendToAll_Waiting As MyNumericBox
-   Private ReadOnly btnAllegatiMultipli As MyButton
+   Private ReadOnly btnSendToAll As New MyButton
+   Private ReadOnly lblSendToAll_Waiting As New MyLabel
+   Private ReadOnly txtSendToAll_Waiting As New MyNumericBox
+   Private ReadOnly btnAllegatiMultipli As New MyButton
 
-   Private ReadOnly panelSmtp As MyPanel
-   Private ReadOnly panelSmtp_lblDominio As MyLabel
-   Private ReadOnly panelSmtp_lblUserName As MyLabel
-   Private ReadOnly panelSmtp_lblPassword As MyLabel
-   Private ReadOnly panelSmtp_txtDominio As MyTextBox
-   Private ReadOnly panelSmtp_txtUserName As MyTextBox
-   Private ReadOnly panelSmtp_txtPassword As MyTextBox
-   Private ReadOnly panelSmtp_lblPorta As MyLabel
-   Private ReadOnly panelSmtp_txtPorta As MyNumericBox
-   Private ReadOnly panelSmtp_lblSender As MyLabel
-   Private ReadOnly panelSmtp_txtSender As MyTextBox
-   Private ReadOnly panelSmtp_lblIsPostaCertificata As MyLabel
-   Private ReadOnly panelSmtp_chkIsPostaCertificata As MyCheckBox
+   Private ReadOnly panelSmtp As New MyPanel
+   Private ReadOnly panelSmtp_lblDominio As New MyLabel
+   Private ReadOnly panelSmtp_lblUserName As New MyLabel
+   Private ReadOnly panelSmtp_lblPassword As New MyLabel
+   Private ReadOnly panelSmtp_txtDominio As New MyTextBox
+   Private ReadOnly panelSmtp_txtUserName As New MyTextBox
+   Private ReadOnly panelSmtp_txtPassword As New MyTextBox
+   Private ReadOnly panelSmtp_lblPorta As New MyLabel
+   Private ReadOnly panelSmtp_txtPorta As New MyNumericBox
+   Private ReadOnly panelSmtp_lblSender As New MyLabel
+   Private ReadOnly panelSmtp_txtSender As New MyTextBox
+   Private ReadOnly panelSmtp_lblIsPostaCertificata As New MyLabel
+   Private ReadOnly panelSmtp_chkIsPostaCertificata As New MyCheckBox
 
-   Private ReadOnly panelMessage As MyPanel
-   Private ReadOnly panelMessage_lblSubject As MyLabel
-   Private ReadOnly panelMessage_lblBody As MyLabel
-   Private ReadOnly panelMessage_txtSubject As MyTextBox
-   Private ReadOnly panelMessage_txtBody As MyTextBox
-   Private ReadOnly panelMessage_lblConfermaLettura As MyLabel
-   Private ReadOnly panelMessage_chkConfermaLettura As MyCheckBox
+   Private ReadOnly panelMessage As New MyPanel
+   Private ReadOnly panelMessage_lblSubject As New MyLabel
+   Private ReadOnly panelMessage_lblBody As New MyLabel
+   Private ReadOnly panelMessage_txtSubject As New MyTextBox
+   Private ReadOnly panelMessage_txtBody As New MyTextBox
+   Private ReadOnly panelMessage_lblConfermaLettura As New MyLabel
+   Private ReadOnly panelMessage_chkConfermaLettura As New MyCheckBox
 
-   Private ReadOnly tlbStandard As MyToolBar
-   Private ReadOnly tlbBtnHelp As MyToolBarButton
-   Private ReadOnly tlbBtnExcel As MyToolBarButton
+   Private ReadOnly tlbStandard As New MyToolBar
+   Private ReadOnly tlbBtnHelp As New MyToolBarButton
+   Private ReadOnly tlbBtnExcel As New MyToolBarButton
 
-   Private ReadOnly btnAnnulla As MyButton
+   Private ReadOnly btnAnnulla As New MyButton
 
    Private _VisualizzaPagamenti As Boolean = False
    '--------------------------
@@ -1186,8 +1186,8 @@ Public Class InviaEmail
             ' reads.
             Select Case DirectCast(Me.panelSelezione_cmbRaggruppamento.SelectedValue, FattureRaggruppamentoSelezione)
                Case FattureRaggruppamentoSelezione.Numero
-                  If MyInvii_BD_Dictionary_Numero.ContainsKey(MyRow("Intestazione").ToString.TrimEnd) Then
-                     MyInvio = MyInvii_BD_Dictionary_Numero(MyRow("Intestazione").ToString.TrimEnd)
+                  If MyInvii_BD_Dictionary_Numero.ContainsKey(MyRow("Fatture").ToString.TrimEnd) Then
+                     MyInvio = MyInvii_BD_Dictionary_Numero(MyRow("Fatture").ToString.TrimEnd)
                      MyRow("IsSended") = MyInvio.IsSended
                      MyRow("HasReceived") = MyInvio.HasReceived
                   End If
@@ -1586,7 +1586,7 @@ Public Class InviaEmail
                      ' The record key follows the grouping: the number in Numero, the trimmed
                      ' e-mail address in the others.
                      Case FattureRaggruppamentoSelezione.Numero
-                        MyInvioEmail.FatturaNumero = CInt(myRow("Intestazione"))
+                        MyInvioEmail.FatturaNumero = CInt(Val(myRow("Fatture")))
                      Case Else
                         MyInvioEmail.Email = myRow("Email").ToString.TrimEnd
                   End Select

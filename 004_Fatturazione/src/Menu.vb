@@ -227,8 +227,8 @@ Public Class Menu
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The menu is hidden while the chosen window is open. ShowDialog blocks until that window
-        ' closes, so the menu only reappears afterwards. The e-invoicing page and the missing-user
-        ' warning do not open a window here, so the menu comes back at once.
+        ' closes, so the menu only reappears afterwards. The missing-user warning does not open a
+        ' window here, so the menu comes back at once.
         Me.Visible = False
 
         If optFattureAutomatiche.Checked Then
@@ -265,9 +265,10 @@ Public Class Menu
                 form.ShowDialog()
             End If
         ElseIf optFattureElettroniche.Checked Then
-            ' The page opens in the default browser through the shell, and Process.Start returns
-            ' without waiting for it.
-            System.Diagnostics.Process.Start("http://" & ConfigurazioniSoftware.Constants.Site.WebUrl & "/it/" & ConfigurazioniSoftware.Constants.Application.NomeSoftware & "-aggiornamenti.htm")
+            Dim form As New FattureElettroniche
+            form.ConfigurazioniSoftware = ConfigurazioniSoftware
+            form.VisualizzaPagamenti = VisualizzaPagamenti
+            form.ShowDialog()
         ElseIf optDdtGestioneManuale.Checked Then
             Dim form As New GestioneManuale
             form.ConfigurazioniSoftware = ConfigurazioniSoftware

@@ -2407,8 +2407,8 @@ Partial Public Class Opzioni
     ''' One entry of cmbRegimeFiscale. Chiave is the value read back into
     ''' CurrentOptions.RegimeFiscale, and Descrizione is the translated text shown.
     ''' </summary>
-    Private Class RegimeFiscaleClass
-        Public Property Chiave As RegimeFiscaleEnum
-        Public Property Descrizione As String
-    End Class
+    'Private Class RegimeFiscaleClass
+    '    Public Property Chiave As RegimeFiscaleEnum
+    '    Public Property Descrizione As String
+    'End Class
 End Class

@@ -59,7 +59,7 @@ Partial Public Class ParametriStampaPdf
     Private _RaggruppamentoSelezionato As FattureRaggruppamentoSelezione = CType(4, FattureRaggruppamentoSelezione)
 
     ''' <summary>
-    ''' Empty until OK copies the folder text into it.
+    ''' The folder shown at load, replaced by the folder text on OK.
     ''' </summary>
     Public Property PercorsoSalvataggio() As String
         Get
@@ -253,6 +253,7 @@ Partial Public Class ParametriStampaPdf
             If FunzioniFiles.Directory.TestaEsistenza(ConfigurazioniSoftware.CurrentOptions.PathFatture) Then
                 .Text = ConfigurazioniSoftware.CurrentOptions.PathFatture
             End If
+            PercorsoSalvataggio = .Text
             ' Disabled, so the path changes only through the browse button.
             .Enabled = False
         End With
@@ -352,8 +353,8 @@ Partial Public Class ParametriStampaPdf
     End Sub
 
     ''' <summary>
-    ''' This is the only place the results are written. Closing the form any other way leaves
-    ''' the property defaults.
+    ''' The results chosen here are written only on OK. Closing the form any other way leaves
+    ''' the defaults (grouping 4 and the folder shown at load).
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 

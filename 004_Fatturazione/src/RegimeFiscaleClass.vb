@@ -27,4 +27,14 @@ Friend Class RegimeFiscaleClass
         End Set
     End Property
     Private _Descrizione As String
+
+    ''' <summary>
+    ''' I nomi con cui GestioneManuale legge CurrentOptions.RegimeFiscale, sui valori salvati di
+    ''' Opzioni.RegimeFiscaleEnum (come i numeri 1 e 2 letti altrove).
+    ''' </summary>
+    Public Enum RegimeFiscaleEnumerator
+        Standard = Configurazioni.Opzioni.RegimeFiscaleEnum.Normale
+        Agricolo = Configurazioni.Opzioni.RegimeFiscaleEnum.Minimi
+        Forfettario = Configurazioni.Opzioni.RegimeFiscaleEnum.Forfettario
+    End Enum
 End Class

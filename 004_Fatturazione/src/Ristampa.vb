@@ -18,10 +18,10 @@ Public Class Ristampa
     Private ReadOnly PagamentiSituazioneList As Dictionary(Of Integer, Integer) = New Dictionary(Of Integer, Integer)
 
     ' Gestione dei dati
-    Private ReadOnly GestioneClienti As Clienti = New Clienti
+    Private ReadOnly GestioneClienti As Configurazioni.Clienti = New Configurazioni.Clienti
     Private ReadOnly GestioneFatture As Fatture = New Fatture
-    Private ReadOnly GestionePagamenti As Pagamenti = New Pagamenti
-    Private ReadOnly GestioneAmministratori As Amministratori = New Amministratori
+    Private ReadOnly GestionePagamenti As Configurazioni.Pagamenti = New Configurazioni.Pagamenti
+    Private ReadOnly GestioneAmministratori As Configurazioni.Amministratori = New Configurazioni.Amministratori
 
     ' Pannelli per la formattazione della form
     Private ReadOnly panelLimiti1 As MyPanel = New MyPanel

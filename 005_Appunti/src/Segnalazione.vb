@@ -267,8 +267,8 @@ Public Class Segnalazione
 
     ''' <summary>
     ''' Runs on every close, including the window's close box. Index 0 marks the note as no longer
-    ''' due. A visible date box means the current note is closed and a copy is added that is due on
-    ''' the chosen date.
+    ''' due. Index 1 or 2 closes the current note and adds a copy that is due tomorrow or on the
+    ''' chosen date.
     ''' </summary>
     Private Sub SalvaAppunto()
 
@@ -288,7 +288,7 @@ Public Class Segnalazione
 
         Else
 
-            If txtRiproponiData.Visible Then
+            If cmbRiproponi.SelectedIndex > 0 Then
 
                 'Configuro l'appunto così come è e lo confermo dicendo che è stato segnalato
                 AppuntoVisualizzato.DaSegnalare = False
@@ -302,7 +302,7 @@ Public Class Segnalazione
                 objAppuntoNuovo.ID = 0 'così lo crea nuoovo
 
                 objAppuntoNuovo.DaSegnalare = True
-                objAppuntoNuovo.DataSegnalazione = txtRiproponiData.Value
+                objAppuntoNuovo.DataSegnalazione = If(cmbRiproponi.SelectedIndex = 1, Now.Date.AddDays(1), txtRiproponiData.Value)
                 objAppuntoNuovo.Nota = AppuntoVisualizzato.Nota
 
                 ' Both notes go to a single Save call, with the closed original first.

@@ -226,7 +226,7 @@ Public Class Amministratori
         If VisualizzaToolBar Then
             tlbBtnNuovo.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Nuovo) & " (" & ConfigurazioniSoftware.Constants.Key.Nuovo.ToString & ")"
             tlbBtnNuovo.Image = ConfigurazioniSoftware.ToolbarImageList.Item("NUOVO")
-            tlbStandard.MenuBarTab.Buttons.Add(tlbBtnNuovo)
+            If ShowNewButton Then tlbStandard.MenuBarTab.Buttons.Add(tlbBtnNuovo)
             AddHandler tlbBtnNuovo.Click, AddressOf Me.tlbBtnNuovo_Click
             tlbBtnExcel.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Excel)
             tlbBtnExcel.Image = ConfigurazioniSoftware.ToolbarImageList.Item("EXCEL")
@@ -435,7 +435,7 @@ Public Class Amministratori
     Private Sub Form_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Help Then
             Call FunzioniToolbar("HELP")
-        ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo Then
+        ElseIf ShowNewButton AndAlso e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo Then
             Call FunzioniToolbar("NUOVO")
         End If
     End Sub

@@ -137,7 +137,7 @@ Public Class Clienti
 			With tlbBtnNuovo
 				.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Nuovo) & " (" & ConfigurazioniSoftware.Constants.Key.Nuovo.ToString & ")"
 				.Image = ConfigurazioniSoftware.ToolbarImageList.Item("NUOVO")
-				tlbStandard.MenuBarTab.Buttons.Add(tlbBtnNuovo)
+				If ShowNewButton Then tlbStandard.MenuBarTab.Buttons.Add(tlbBtnNuovo)
 				AddHandler tlbBtnNuovo.Click, AddressOf tlbBtnNuovo_Click
 			End With
 			With tlbBtnVideo
@@ -480,7 +480,7 @@ Public Class Clienti
 	Private Sub Clienti_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Help Then
 			FunzioniToolbar("HELP")
-		ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo Then
+		ElseIf ShowNewButton AndAlso e.KeyCode = ConfigurazioniSoftware.Constants.Key.Nuovo Then
 			FunzioniToolbar("NUOVO")
 		End If
 	End Sub

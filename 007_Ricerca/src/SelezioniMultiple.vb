@@ -9,8 +9,8 @@ Public Class SelezioniMultiple
     Inherits Configurazioni.MyForm
 
     Private _ConfigurazioniSoftware As ConfigurazioniSoftware
-    Private ReadOnly GestioneClienti As New Clienti
-    Private ReadOnly GestioneAmministratori As New Amministratori
+    Private ReadOnly GestioneClienti As New Configurazioni.Clienti
+    Private ReadOnly GestioneAmministratori As New Configurazioni.Amministratori
 
     Private ReadOnly optAll As New MyRadioButton
     Private ReadOnly optSeleziona As New MyRadioButton
@@ -93,6 +93,11 @@ Public Class SelezioniMultiple
     Enum tTipoSelezione
         Cliente = 0
         Amministratore = 1
+        SoloClienti = Cliente
+        SoloAmministratori = Amministratore
+        InitialsSelection = Amministratore
+        SelezionatoRagioneSociale = Cliente
+        SelezionatoAmministratore = Amministratore
     End Enum
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles Me.Load

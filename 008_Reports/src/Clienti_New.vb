@@ -162,7 +162,7 @@ Public Class Clienti_New
         Me.txtNote.DataField = "Note"
         Me.txtPagamento.DataField = "PagamentoDescrizione"
 
-        chkHasImportoCalcolato.DataField = "HasImportoCalcolato"
+        chkHasImportoCalcolato.DataField = "TipoCalcolo"
         chkHasImportoCalcolato.Visible = False
         ' The checkbox must sit in Detail1 so that it is bound again for every record;
         ' Detail1_Format reads its state for the current row.

@@ -3,8 +3,8 @@ Partial Public Class Fatture_New
 
 #Region "Proprietà"
     ''' <summary>
-    ''' These auto-properties are Nothing until the caller assigns them, and the Booleans start as
-    ''' False.
+    ''' The lists start empty and RemoveMultiPages True; the rest are Nothing or False until the
+    ''' caller assigns them.
     ''' </summary>
     Public Property ConfigurazioniSoftware As Configurazioni.ConfigurazioniSoftware
     Public Property VisualizzaPagamenti As Boolean
@@ -13,17 +13,17 @@ Partial Public Class Fatture_New
     ''' Dictionary keys are unique, so each key holds one Integer; calling Add with an existing key
     ''' throws ArgumentException.
     ''' </summary>
-    Public Property PagamentiSituazioneList As System.Collections.Generic.Dictionary(Of Integer, Integer)
+    Public Property PagamentiSituazioneList As New System.Collections.Generic.Dictionary(Of Integer, Integer)
     ''' <summary>
     ''' Each key maps to a whole list, so several overdue payments can share one key; an empty list
     ''' and an absent key are different states.
     ''' </summary>
-    Public Property PagamentiScadutiList As System.Collections.Generic.Dictionary(Of Integer, System.Collections.Generic.List(Of Configurazioni.PagamentoClass))
+    Public Property PagamentiScadutiList As New System.Collections.Generic.Dictionary(Of Integer, System.Collections.Generic.List(Of Configurazioni.PagamentoClass))
     ''' <summary>
     ''' A List keeps insertion order, so documents come out in the order they were added.
     ''' </summary>
-    Public Property DocumentiToPrint As System.Collections.Generic.List(Of Configurazioni.DocumentoClass)
-    Public Property RemoveMultiPages As Boolean
+    Public Property DocumentiToPrint As New System.Collections.Generic.List(Of Configurazioni.DocumentoClass)
+    Public Property RemoveMultiPages As Boolean = True
 #End Region
 
 End Class

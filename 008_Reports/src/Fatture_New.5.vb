@@ -80,6 +80,7 @@ Partial Public Class Fatture_New
 
         '##### SUBREPORT - TOTALI - INIZIO
         With TotaliSubReport
+            .IsPreventivo = Documento.IsPreventivo : .IsNotaCredito = Documento.IsNotaAccredito
 
             ' A single rate uses 8 cm, any withholding 12 cm, and otherwise 8.5 cm.
             If Documento.Importi.Count = 1 Then

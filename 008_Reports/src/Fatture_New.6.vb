@@ -3,8 +3,8 @@ Imports DataDynamics.ActiveReports
 Partial Public Class Fatture_New
     Inherits DataDynamics.ActiveReports.ActiveReport3
 
-    Public Property ConfigurazioniSoftware As Configurazioni.ConfigurazioniSoftware
-    Public Property RemoveMultiPages As Boolean
+    'Public Property ConfigurazioniSoftware As Configurazioni.ConfigurazioniSoftware
+    'Public Property RemoveMultiPages As Boolean
 
 #Region "Vuoto Sx"
 #End Region

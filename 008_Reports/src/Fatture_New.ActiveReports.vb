@@ -22,14 +22,12 @@ Partial Public Class Fatture_New
     Sub Fatture_New_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ReportStart
 
         'imposto alcune variabili globali via via con quanto richiesto dal report (che sono quelle impostate sulle configurazioni generali dal chiamante)
-        FunzioniComuni.GestioneClienti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
-        ' These are assigned through the type name, so each holds a single configuration shared by
-        ' every report, not one per report. Another report started later replaces the value for
-        ' all of them.
-        FunzioniComuni.GestioneAmministratori.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
-        FunzioniComuni.GestionePagamentiConfigura.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
-        FunzioniComuni.GestioneCodiciIva.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
-        FunzioniComuni.GestioneAntenneImpianti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+        Me.GestioneClienti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+        ' The report's own lookup objects (Fatture_New.vb) read the archives of this configuration.
+        Me.GestioneAmministratori.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+        Me.GestionePagamentiConfigura.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+        Me.GestioneCodiciIva.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+        Me.GestioneAntenneImpianti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
 
 
         '------------------------------------------------
@@ -580,7 +578,7 @@ Partial Public Class Fatture_New
         End With
         Me.Detail1.Controls.Add(txtRitenuta)
         With Me.txtAliquotaIva
-            .DataField = "AliquotaIVA"
+            .DataField = "ClienteIvaAliquota"
             .Visible = False
         End With
         Me.Detail1.Controls.Add(txtAliquotaIva)

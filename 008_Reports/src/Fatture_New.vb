@@ -55,12 +55,12 @@ Partial Public Class Fatture_New
 
   Private ReadOnly FunzioniStringhe As FunzioniComuni.FormattaStringhe = New FunzioniComuni.FormattaStringhe
 
-  Private _VisualizzaPagamenti As Boolean = False
-  Private _PagamentiSituazioneList As New Generic.Dictionary(Of Integer, Integer)
+  'Private _VisualizzaPagamenti As Boolean = False
+  'Private _PagamentiSituazioneList As New Generic.Dictionary(Of Integer, Integer)
   ''' <summary>
   ''' Each integer key maps to its own list of PagamentoClass entries, not to a single payment.
   ''' </summary>
-  Private _PagamentiScadutiList As New Generic.Dictionary(Of Integer, Generic.List(Of Configurazioni.PagamentoClass))
+  'Private _PagamentiScadutiList As New Generic.Dictionary(Of Integer, Generic.List(Of Configurazioni.PagamentoClass))
 
   Private ReadOnly GestioneClienti As New Configurazioni.Clienti
   Private ReadOnly GestioneAmministratori As New Configurazioni.Amministratori
@@ -68,11 +68,11 @@ Partial Public Class Fatture_New
   Private ReadOnly GestioneCodiciIva As New Configurazioni.CodiciIva
   Private ReadOnly GestioneAntenneImpianti As New Configurazioni.AntenneImpianti
 
-  Private _DocumentiToPrint As New Generic.List(Of Configurazioni.DocumentoClass)
+  'Private _DocumentiToPrint As New Generic.List(Of Configurazioni.DocumentoClass)
   ''' <summary>
   ''' This defaults to True, so extra pages are removed unless it is switched off.
   ''' </summary>
-  Private _RemoveMultiPages As Boolean = True
+  'Private _RemoveMultiPages As Boolean = True
 
   ''' <summary>
   ''' This field is public, so the caller selects the print type directly on the instance before the

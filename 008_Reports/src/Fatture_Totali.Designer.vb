@@ -122,7 +122,7 @@ Partial Public Class Fatture_Totali
         Me.txtAliquota.Border.RightStyle = DataDynamics.ActiveReports.BorderLineStyle.None
         Me.txtAliquota.Border.TopColor = System.Drawing.Color.Black
         Me.txtAliquota.Border.TopStyle = DataDynamics.ActiveReports.BorderLineStyle.None
-        Me.txtAliquota.DataField = "IvaAliquota"
+        Me.txtAliquota.DataField = "AliquotaIVA"
         Me.txtAliquota.Height = 0.125!
         Me.txtAliquota.Left = 0.0!
         Me.txtAliquota.Name = "txtAliquota"

@@ -17,6 +17,17 @@ Public Class ReportConfig_New
         Video
         Stampante
         Pdf
+        STAMPA_VIDEO = Video
+        STAMPA_PDF = Pdf
+        STAMPA_VERA = Stampante
+        Preview = Video
+        PrintToPdf = Pdf
+        PrintToPrinter = Stampante
+        SoloPDF = Pdf
+        Stampa_da_Foglio_Bianco = Pdf
+        VISUALIZZA = Video
+        STAMPA = Stampante
+        APERTURA = Video
     End Enum
     Private _ConfigurazioniSoftware As ConfigurazioniSoftware
 
@@ -426,12 +437,14 @@ Public Class ReportConfig_New
     End Sub
 
     ''' <summary>
-    ''' Printer and PDF output is finished inside Load, so in those modes the form disposes itself
-    ''' on its first activation. Video forms stay open until closed.
+    ''' Printer and PDF output is finished inside Load, so in those modes the dialog ends itself
+    ''' once shown (under Mono, Activated needs a window manager and a Dispose or Close inside a
+    ''' nested ShowDialog is lost or fails; the callers dispose it). Video forms stay open until
+    ''' closed.
     ''' </summary>
-    Private Sub ReportConfig_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub ReportConfig_Activated(sender As Object, e As EventArgs) Handles Me.Shown
         If TipoDiStampa = valTipoDiStampa.Stampante OrElse TipoDiStampa = valTipoDiStampa.Pdf Then
-            Me.Dispose()
+            Me.DialogResult = DialogResult.Cancel
         End If
     End Sub
 

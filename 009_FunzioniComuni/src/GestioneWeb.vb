@@ -3,8 +3,8 @@
 ''' </summary>
 Public Class GestioneWeb
 
-    ''' <summary>Host whose port 80 is tried by WebSiteIsAvailable (environment variable GESTIONALE_WEB_HOST).</summary>
-    Public Shared WebHost As String = If(Environment.GetEnvironmentVariable("GESTIONALE_WEB_HOST"), "www.msftconnecttest.com")
+    ''' <summary>Host whose port 80 is tried by WebSiteIsAvailable: the program's site (Constants.Site.WebUrl), or the environment variable GESTIONALE_WEB_HOST.</summary>
+    Public Shared WebHost As String = If(Environment.GetEnvironmentVariable("GESTIONALE_WEB_HOST"), "www.softwarehouse.example")
 
     Public Sito As String = String.Empty
     Public Login As String = String.Empty

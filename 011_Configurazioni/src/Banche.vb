@@ -85,6 +85,12 @@ Public Class Banche
         SaveTable()
     End Sub
 
+    Public Sub Delete(ByVal Codice As Integer)
+        Dim BancaRow As DataRow = GetBancaRow(Codice)
+        If BancaRow IsNot Nothing Then dtArchivio.Rows.Remove(BancaRow)
+        SaveTable()
+    End Sub
+
     Public Function GetFreeNumber() As Integer
         If dtArchivio.Rows.Count > 0 Then
             Dim ArchivioDaview As New DataView(dtArchivio, String.Empty, "Codice DESC", DataViewRowState.CurrentRows)

@@ -28,8 +28,7 @@ Public Class Clienti
     ''' </summary>
     Private _dtArchivio As New DataTable
     ''' <summary>
-    ''' Built only when the file exists. Lookups replace its RowFilter, so it keeps the filter of
-    ''' the last lookup.
+    ''' Lookups replace its RowFilter, so it keeps the filter of the last lookup.
     ''' </summary>
     Private dvArchivio As DataView
 
@@ -205,10 +204,10 @@ Public Class Clienti
                     MyRow("FatturaElettronicaIvaCodice") = "N6"
                 End If
             Next
-
-            ' The view starts with an empty filter and sort. The lookups below set its RowFilter.
-            dvArchivio = New DataView(dtArchivio, String.Empty, String.Empty, DataViewRowState.CurrentRows)
         End If
+
+        ' The view starts with an empty filter and sort. The lookups below set its RowFilter.
+        dvArchivio = New DataView(dtArchivio, String.Empty, String.Empty, DataViewRowState.CurrentRows)
 
         _HasLoaded = True
     End Sub
@@ -438,6 +437,7 @@ Public Class Clienti
         ClienteRow("HasStampaPagamenti") = Cliente.HasStampaPagamenti
         ClienteRow("HasProforma") = Cliente.HasProforma
         ClienteRow("GiornoFatturazione") = Cliente.GiornoFatturazione
+        ClienteRow("ArchivioRiferimento") = Cliente.ArchivioRiferimento
 
         ClienteRow("Acconti") = Cliente.Acconti
 
@@ -527,6 +527,7 @@ Public Class Clienti
                 If dvArchivio(0).Item("HasStampaPagamenti") IsNot DBNull.Value Then .HasStampaPagamenti = dvArchivio(0).Item("HasStampaPagamenti")
                 If dvArchivio(0).Item("HasProforma") IsNot DBNull.Value Then .HasProforma = dvArchivio(0).Item("HasProforma")
                 If dvArchivio(0).Item("GiornoFatturazione") IsNot DBNull.Value Then .GiornoFatturazione = dvArchivio(0).Item("GiornoFatturazione").ToString
+                If dvArchivio(0).Item("ArchivioRiferimento") IsNot DBNull.Value Then .ArchivioRiferimento = dvArchivio(0).Item("ArchivioRiferimento").ToString.TrimEnd
 
                 If dvArchivio(0).Item("Acconti") IsNot DBNull.Value Then .Acconti = dvArchivio(0).Item("Acconti")
 

@@ -126,15 +126,15 @@ Public Class CodiciIva
                                       "Codice = " & CodiceIva.Codice.ToString, _
                                       String.Empty, _
                                       System.Data.DataViewRowState.CurrentRows)
-                CodiceIva.Codice = 0
-                newRow = .Item(0).Row
+                If .Count = 0 Then CodiceIva.Codice = 0 Else newRow = .Item(0).Row
             End With
         End If
 
         If CodiceIva.Codice = 0 Then
+            ' Numbering comes from the rows currently in memory, taken before the new row is added.
+            Dim Numero As Integer = GetFreeNumber()
             newRow = dtArchivio.Rows.Add()
-            ' Numbering comes from the rows currently in memory.
-            newRow.Item("Codice") = GetFreeNumber()
+            newRow.Item("Codice") = Numero
         End If
 
         With CodiceIva

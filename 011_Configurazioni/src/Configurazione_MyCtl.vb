@@ -314,6 +314,13 @@ Public Class MyDateBox
     End Sub
 #End Region
 
+    ' Come il DateTimePicker di .NET Framework, un cambio di Value fa anche TextChanged (quello di
+    ' Mono no): GenerazioneDaDdt ricostruisce l'elenco su TextChanged.
+    Protected Overrides Sub OnValueChanged(ByVal eventargs As EventArgs)
+        MyBase.OnValueChanged(eventargs)
+        OnTextChanged(eventargs)
+    End Sub
+
 #Region "Procedure"
     Property DataField() As String
         Get
@@ -1068,6 +1075,9 @@ Public Class MyDataGrid
                     ' program associated with its extension. WorkingDirectory lets the bare name
                     ' resolve inside FilesPath.
                     p.StartInfo.FileName = Dc.MyColFile.Text
+                    ' Mono's shell execute does not pass documents to the desktop's opener: xdg-open does
+                    ' (started in the folder with "/", which MONO_IOMAP does not map for it).
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then p.StartInfo.WorkingDirectory = Dc.FilesPath.Replace("\", "/") : p.StartInfo.FileName = "xdg-open" : p.StartInfo.Arguments = """" & Dc.MyColFile.Text & """"
                     p.Start()
                 Else
                     ' guardo allora se il file è sul web..

@@ -25,10 +25,42 @@ Public Enum FattureRaggruppamentoSelezione
     ClienteCodice
     NumeroFattura
     SingoloFile
+    ' Ristampa
+    NomeFile = SingoloFile
+    CodiceCliente = ClienteCodice
+    RagioneSocialeCliente = ClienteRagioneSociale
+    AmministratoreCliente = NumeroFattura
+    Singola = Amministratore
+    ' GenerazioneAutomatica
+    MESE = SingoloFile
+    CODICE_CLIENTE = ClienteCodice
+    CLIENTE = ClienteRagioneSociale
+    NUMERO_FATTURA = NumeroFattura
+    ' GenerazioneDaDdt
+    TuttiInsieme = SingoloFile
+    PerCliente = ClienteCodice
+    PerDittaIntestata = ClienteRagioneSociale
+    PerTipoENumero = NumeroFattura
+    PerAmministratore = Amministratore
+    ' InviaEmail
+    Famiglia = Amministratore
+    DaClientiNonCodificati = ClienteRagioneSociale
+    RagioneSociale = ClienteCodice
+    Numero = NumeroFattura
 End Enum
 Public Enum RicercaTipoEnum
     Inizio
     Contiene
+    PerDescrizione = Inizio
+    Flitro = Contiene
+    RT_INIZIO = Inizio
+    RT_TUTTO = Contiene
+    Codice = Inizio
+    Descrizione = Contiene
+    PerCodice = Inizio
+    Immediata = Contiene
+    VoceContenuta = Contiene
+    ContieneVocePiuSimile = Inizio
 End Enum
 ''' <summary>
 ''' Disabled is 0, so an unassigned ControlloTrialResult reads as Disabled.

@@ -996,7 +996,7 @@ Public Class Fatture
                     ' The new ID is the highest ID in the month plus one: IDs 1, 2 and 5 give 6.
                     If SingoloMovimento.ID = 0 Then
                         Dim dvAppoggio As New DataView(dtAppoggio, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                        drAppoggio.Item("ID") = CType(dvAppoggio.Item(0).Item("ID"), Integer) + 1
+                        drAppoggio.Item("ID") = Val(dvAppoggio.Item(0).Item("ID").ToString) + 1
                     Else
                         drAppoggio.Item("ID") = SingoloMovimento.ID
                     End If
@@ -1588,9 +1588,9 @@ Public Class Fatture
                             .Item("Importi") = ImportiLista
 
                             If Me.ConfigurazioniSoftware.CurrentOptions.RitenutaFunzione = "-" Then
-                                .Item("Totale") = Importo.Imponibile + Importo.ImportoIVA - Importo.ImportoRitenuta
+                                .Item("Totale") = NewImporto.Imponibile + NewImporto.ImportoIVA - NewImporto.ImportoRitenuta
                             Else
-                                .Item("Totale") = Importo.Imponibile + Importo.ImportoIVA + Importo.ImportoRitenuta
+                                .Item("Totale") = NewImporto.Imponibile + NewImporto.ImportoIVA + NewImporto.ImportoRitenuta
                             End If
                             If .Item("ImpostaBollo") Is DBNull.Value = False Then
                                 .Item("Totale") += .Item("ImpostaBollo")

@@ -59,7 +59,7 @@ Public Class MaterialiMovimenti
         Dim Quantita As Double = 0
         OpenDataBase(MaterialeID)
         If dtMaterialiMovimenti.ContainsKey(MaterialeID) Then
-            Dim DV As New DataView(dtMaterialiMovimenti(MaterialeID), String.Empty, "MovimentoData DESC", DataViewRowState.CurrentRows)
+            Dim DV As New DataView(dtMaterialiMovimenti(MaterialeID), String.Empty, "MovimentoData DESC, ID DESC", DataViewRowState.CurrentRows)
             For Each DW As DataRowView In DV
                 With DW
                     Select Case CInt(.Item("MovimentoTipo"))

@@ -22,6 +22,7 @@ Public Class Opzioni
         Normale = 0
         Minimi = 1
         Forfettario = 2
+        Occasionali = 3
     End Enum
 
     ''' <summary>
@@ -35,6 +36,9 @@ Public Class Opzioni
         Amministratore_RagioneSocialeCliente = 1
         CodiceCliente = 2
         RagioneSocialeCliente = 3
+        ' GenerazioneDaDdt
+        NomeAmministratore_NomeCliente = Amministratore_CodiceCliente
+        NomeAmministratore_RagioneSociale = Amministratore_RagioneSocialeCliente
     End Enum
 
 #End Region
@@ -261,10 +265,6 @@ Public Class Opzioni
     Private _HasDoneAggiornamentoArchivioAmministratoriToRel_9_7 As Boolean = False
     Private _HasDoneAggiornamentoArchivioPreventiviToRel_9_7 As Boolean = False
 
-    ''' <summary>
-    ''' Not written by Save nor read by Load, so this is always 20 at the start of each
-    ''' instance.
-    ''' </summary>
     Private _ClientiPagamentiOrange As Integer = 20
 
     Private _Fattura_Pagamenti_StampaSituazione As Boolean = False
@@ -314,6 +314,8 @@ Public Class Opzioni
                         PathFatture = RWParam.Item("Valore").ToString
                     Case "PERCORSO BACKUP"
                         PercorsoBackup = RWParam.Item("Valore").ToString
+                    Case "FTP ARCHIVI"
+                        FtpArchivi = RWParam.Item("Valore").ToString
                     Case "SCREEN SIZE"
                         ScreenSize = RWParam.Item("Valore").ToString
                     Case "DATA TEST AGGIORNAMENTI"
@@ -727,6 +729,8 @@ Public Class Opzioni
                         ClientiVisualizzaSituazionePagamenti = Boolean.Parse(RWParam.Item("Valore"))
                     Case "CLIENTI VISUALIZZA SITUAZIONE PAGAMENTI PER MESI"
                         ClientiVisualizzaSituazionePagamentiPerMesi = Integer.Parse(RWParam.Item("Valore"))
+                    Case "CLIENTI PAGAMENTI ORANGE"
+                        ClientiPagamentiOrange = Integer.Parse(RWParam.Item("Valore"))
 
                     Case "FATTURE NUMERAZIONE SEPARATA"
                         FattureNumerazioneSeparata = Boolean.Parse(RWParam.Item("Valore"))
@@ -854,6 +858,7 @@ Public Class Opzioni
         ' would then silently keep the old date. The year is written in full without padding.
         dtParametri.Rows.Add(New Object() {"DATA TEST AGGIORNAMENTI", FunzioniStringhe.Stringa_Destra("0" & DataTestAggiornamenti.Day, 2) & "-" & FunzioniStringhe.Stringa_Destra("0" & DataTestAggiornamenti.Month, 2) & "-" & DataTestAggiornamenti.Year})
         dtParametri.Rows.Add(New Object() {"PERCORSO BACKUP", PercorsoBackup})
+        dtParametri.Rows.Add(New Object() {"FTP ARCHIVI", FtpArchivi})
         dtParametri.Rows.Add(New Object() {"SCREEN SIZE", ScreenSize})
 
         dsParams.Tables.Add(dtParametri)
@@ -1037,6 +1042,7 @@ Public Class Opzioni
 
         dtParametri.Rows.Add(New Object() {"CLIENTI VISUALIZZA SITUAZIONE PAGAMENTI", ClientiVisualizzaSituazionePagamenti})
         dtParametri.Rows.Add(New Object() {"CLIENTI VISUALIZZA SITUAZIONE PAGAMENTI PER MESI", ClientiVisualizzaSituazionePagamentiPerMesi})
+        dtParametri.Rows.Add(New Object() {"CLIENTI PAGAMENTI ORANGE", ClientiPagamentiOrange})
 
         dtParametri.Rows.Add(New Object() {"FATTURE NUMERAZIONE SEPARATA", FattureNumerazioneSeparata})
 
@@ -1781,6 +1787,11 @@ Public Class Opzioni
             If value <> _PercorsoBackup Then _PercorsoBackup = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Server FTP dell'assistenza a cui l'invio archivi spedisce Dati\ (ftp://utente:password@host:porta).
+    ''' </summary>
+    Property FtpArchivi As String = "ftp://ftp-user:YOUR_FTP_PASSWORD@" & Constants.Site.WebUrl & ":21217"
 
     Property DataUltimoBackup As Date
         Get

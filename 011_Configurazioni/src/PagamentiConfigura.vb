@@ -146,6 +146,7 @@ Public Class PagamentiConfigura
                     If Not .Item("Descrizione") Is DBNull.Value Then
                         PagamentoConfigura.Descrizione = .Item("Descrizione").ToString
                     End If
+                    PagamentoConfigura.PagamentoTipo = .Item("PagamentoTipo").ToString
                 End With
             End If
             dtView.Dispose()

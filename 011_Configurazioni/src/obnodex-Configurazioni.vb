@@ -205,8 +205,7 @@ Public Class AntenneImpianti
             End If
         End With
 
-        ' dvArchivio is created only here, after the file is found; with no file the table keeps
-        ' its columns and no rows.
+        ' With no file the table keeps its columns and no rows.
         If FunzioniFiles.File.TestaEsistenza(FileArchivio) = True Then
             'Vuoto il DataTable
             dtArchivio.Rows.Clear()
@@ -214,11 +213,11 @@ Public Class AntenneImpianti
             Dim ResultTables As New List(Of DataTable)
             ResultTables.Add(dtArchivio)
             ConfigurazioniSoftware.FastOpenXml(ResultTables, FileArchivio)
-
-            ' CurrentRows leaves deleted rows out; the empty filter and sort are replaced by each
-            ' caller that sets RowFilter.
-            dvArchivio = New DataView(dtArchivio, String.Empty, String.Empty, DataViewRowState.CurrentRows)
         End If
+
+        ' CurrentRows leaves deleted rows out; the empty filter and sort are replaced by each
+        ' caller that sets RowFilter.
+        dvArchivio = New DataView(dtArchivio, String.Empty, String.Empty, DataViewRowState.CurrentRows)
     End Sub
     Private Function GetAntennaImpiantoRow(ID As Integer) As DataRow
         ' An empty table is taken as not loaded, so with an empty archive every lookup rereads the

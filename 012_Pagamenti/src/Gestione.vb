@@ -579,8 +579,8 @@ Public Class Gestione : Inherits MyForm
 #Region " Oggetti del Form "
     Private dtPagamentiGrid As New DataTable
 
-    Private ReadOnly GestioneClienti As New Clienti
-    Private ReadOnly GestioneAmministratori As New Amministratori
+    Private ReadOnly GestioneClienti As New Configurazioni.Clienti
+    Private ReadOnly GestioneAmministratori As New Configurazioni.Amministratori
     Private ReadOnly GestioneFatture As New Fatture
     Private ReadOnly GestionePagamenti As New Configurazioni.Pagamenti
 #End Region
@@ -1013,6 +1013,7 @@ Public Class Gestione : Inherits MyForm
                 .GestionePagamentiClienti_TipoDocumento = panelLimiti_cmbTipoDocumento.SelectedValue.ToString
                 .GestionePagamentiClienti_Sort = panelLimiti_cmbOrdinamento.SelectedValue.ToString
                 .GestionePagamentiClienti_ShowPagati = panelLimiti_chkPagati.Checked
+                .Save()
             End With
 
             AggiornaGrid()
@@ -1276,7 +1277,7 @@ Public Class Gestione : Inherits MyForm
 
 #Region " Definizione dell'oggetto Cliente e dell'Amministratore "
     Private Sub panelLimiti_cmbClienteSeleziona_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Select Case DirectCast(panelLimiti_cmbClienteSeleziona.SelectedValue, Integer)
+        Select Case CInt(panelLimiti_cmbClienteSeleziona.SelectedValue)
             Case -2
                 panelLimiti_txtClienteSelezionatoID.Text = String.Empty
                 panelLimiti_txtClienteSelezionato.Visible = True : panelLimiti_btnClienteSeleziona.Visible = True
@@ -1305,7 +1306,7 @@ Public Class Gestione : Inherits MyForm
         End With
     End Sub
     Private Sub panelLimiti_cmbAmministratoreSeleziona_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Select Case DirectCast(panelLimiti_cmbAmministratoreSeleziona.SelectedValue, Integer)
+        Select Case CInt(panelLimiti_cmbAmministratoreSeleziona.SelectedValue)
             Case -2
                 panelLimiti_txtAmministratoreSelezionatoID.Text = String.Empty
                 panelLimiti_txtAmministratoreSelezionato.Visible = True : panelLimiti_btnAmministratoreSeleziona.Visible = True
@@ -1426,6 +1427,7 @@ Public Class Gestione : Inherits MyForm
                 Next
 
                 GestionePagamenti.Save(PagamentiList)
+                If ClientiAcconti.Count > 0 Then GestioneClienti.SaveTable()
 
                 ' Runs after Save. For every row with a due date, records that due date's
                 ' "year-month" in the invoice's PagamentiRiferimenti list. The invoice table is

@@ -30,7 +30,7 @@ Public Class GestioneFornitori
     'Dichiarazioni ESTERNE 
     Private ReadOnly GestionePagamenti As PagamentiFornitori
     Private ReadOnly GestioneFatture As FattureFornitori
-    Private ReadOnly GestioneFornitori As Fornitori
+    Private ReadOnly GestioneFornitori As Configurazioni.Fornitori
 
     Private dtPagamentiGrid As New DataTable
     Private WithEvents gridPagamenti As MyDataGrid
@@ -90,7 +90,7 @@ Public Class GestioneFornitori
 
         GestionePagamenti = New PagamentiFornitori
         GestioneFatture = New FattureFornitori
-        GestioneFornitori = New Fornitori
+        GestioneFornitori = New Configurazioni.Fornitori
 
         gridPagamenti = New MyDataGrid
         gridPagamenti_colData = New MyDataGridTextColumn

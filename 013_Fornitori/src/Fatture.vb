@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports Excel = Microsoft.Office.Interop.Excel
+'Imports Excel = Microsoft.Office.Interop.Excel
 Imports c1.win.c1truedbgrid
 Imports Configurazioni
 Imports Materiali
@@ -1085,6 +1085,10 @@ Public Class Fatture
         x.ConfigurazioniSoftware = ConfigurazioniSoftware
         x.GestionePagamentiConfigura = GestionePagamentiConfigura
         x.ShowDialog()
+        ' Templates added or changed there are offered at once, keeping the one chosen.
+        Dim Scelta As Object = cmbPagamentoConfigura.SelectedValue
+        cmbPagamentoConfigura.DataSource = GestionePagamentiConfigura.Load(True)
+        If Scelta IsNot Nothing Then cmbPagamentoConfigura.SelectedValue = Scelta
 
     End Sub
 
@@ -1527,6 +1531,9 @@ Public Class Fatture
                 End With
 
                 PagamentiFattura.Add(MyPagamento)
+                ' The invoice keeps the "year-month" of each instalment, so LoadForFattura finds them again.
+                Dim Riferimento As String = MyPagamento.DataScadenza.Year & "-" & MyPagamento.DataScadenza.Month
+                If Not MyPagamento.Elimina AndAlso Not Fattura.PagamentiRiferimenti.Contains(Riferimento) Then Fattura.PagamentiRiferimenti.Add(Riferimento)
 
             End If
 

@@ -555,6 +555,15 @@ Public Class FattureRicercaAvanzata
                 End With
                 .Text = "FORM ACTIVATE!"
                 .ShowDialog()
+                ' OK saves the edits as the supplier card does: the invoice, then its instalments.
+                If .bSeleziona Then
+                    GestioneFatture.Save(New List(Of Configurazioni.FatturaFornitoreClass) From { .Fattura})
+                    For Each Pagamento As Configurazioni.PagamentoFornitoreClass In .PagamentiFattura
+                        Pagamento.FatturaID = .Fattura.ID
+                        Pagamento.FornitoreID = .Fattura.IDFornitore
+                    Next
+                    GestionePagamenti.Save(.PagamentiFattura)
+                End If
             End With
             MyFornitura.Dispose()
             ' The refresh rereads the filter panel as it is now, so filter edits made since the

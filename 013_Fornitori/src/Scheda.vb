@@ -1336,6 +1336,10 @@ Public Class Scheda
             {.ConfigurazioniSoftware = ConfigurazioniSoftware,
             .GestionePagamentiConfigura = GestionePagamentiConfigura}
         PagamentiConfigura.ShowDialog()
+        ' Templates added or changed there are offered at once, keeping the one chosen.
+        Dim Scelta As Object = cmbPagamentoConfigura.SelectedValue
+        cmbPagamentoConfigura.DataSource = GestionePagamentiConfigura.Load(True)
+        If Scelta IsNot Nothing Then cmbPagamentoConfigura.SelectedValue = Scelta
     End Sub
     Private Sub btnFatturaNew_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim Fattura As New Configurazioni.FatturaFornitoreClass

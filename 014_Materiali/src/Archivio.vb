@@ -453,6 +453,7 @@ Public Class Archivio
                 If txtCodice.Text.Trim.Length = 0 OrElse MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(191) & " '" & txtDescrizione.Text.Trim & "'?", ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then Exit Sub
                 Me.Cursor = Cursors.WaitCursor
 
+                Call New Configurazioni.MaterialiMovimenti With {.ConfigurazioniSoftware = ConfigurazioniSoftware}.DeleteForMateriale(CInt(RowMateriali.Item("Codice")))
                 GestioneMateriali.dtArchivio.Rows.Remove(RowMateriali)
                 GestioneMateriali.SaveTable()
 

@@ -141,7 +141,7 @@ Public Class MovimentiVisualizza
         'Pulsante Excel
         With tlbBtnExcel
             .ImageKey = "EXCEL"
-            .IndiceDescrizione = Messaggi.StandardMessaggi.Comune_ImportaDatiAvanzato
+            .IndiceDescrizione = 847
             .Tag = "EXCEL"
         End With
 
@@ -232,7 +232,7 @@ Public Class MovimentiVisualizza
         With panelLimiti_lblAnnoAl
             .PosizioneRiga = panelLimiti_lblMeseAl.PosizioneRiga
             .PosizioneColonna = 7
-            .IndiceDescrizione = MessaggiProgramma.GestioneMovimenti.AnnoDal
+            .IndiceDescrizione = MessaggiProgramma.GestioneMovimenti.AnnoAl
             panelLimiti.Controls.Add(panelLimiti_lblAnnoAl)
         End With
 

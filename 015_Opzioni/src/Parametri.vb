@@ -582,9 +582,12 @@ Public Class Parametri
 
 		' UpdateData commits a cell that is still being edited. AcceptChanges then marks every row
 		' Unchanged and removes rows deleted in the grid, so those rows are not passed to
-		' GestioneBanche.Save below.
+		' GestioneBanche.Save below; banks no longer in the grid are deleted from Banche.xml.
 		gridBanche.UpdateData()
 		dtBanche.AcceptChanges()
+		For Each objBanca As BancaClass In GestioneBanche.Load
+			If dtBanche.Select("Codice = " & objBanca.Codice).Length = 0 Then GestioneBanche.Delete(objBanca.Codice)
+		Next
 
 
         For Each objRow As DataRow In dtBanche.Rows

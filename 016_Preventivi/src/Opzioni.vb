@@ -281,12 +281,10 @@ Public Class Opzioni
                     Dim Files() As String = IO.Directory.GetFiles(ConfigurazioniSoftware.PercorsoFilesLoghi)
                     For Each strItem As String In Files
                         .Items.Add(IO.Path.GetFileName(strItem))
-                        ' The background is matched as the logos folder followed by the file name,
-                        ' while the signature logo and template above match the bare file name.
-                        ' Substring cuts the folder prefix off: with folder ...\Loghi\ and value
-                        ' ...\Loghi\a.png the combo shows a.png.
-                        If ConfigurazioniSoftware.CurrentOptions.Preventivo_Sfondo = ConfigurazioniSoftware.PercorsoFilesLoghi & IO.Path.GetFileName(strItem) Then
-                            .Text = ConfigurazioniSoftware.CurrentOptions.Preventivo_Sfondo.Substring(ConfigurazioniSoftware.PercorsoFilesLoghi.Length)
+                        ' The background is saved and matched as the bare file name, like the
+                        ' signature logo and template above.
+                        If ConfigurazioniSoftware.CurrentOptions.Preventivo_Sfondo = IO.Path.GetFileName(strItem) Then
+                            .Text = ConfigurazioniSoftware.CurrentOptions.Preventivo_Sfondo
                         End If
                     Next
                     ' Set after the items are added, to the logo combo width, so both rows line

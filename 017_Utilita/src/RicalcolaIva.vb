@@ -329,6 +329,8 @@ Public Class RicalcolaIva
                                                             0, 0,
                                                             Nothing, DirectCast(drvRicalcolo("Aliquota"), Double), 0)
                             End If
+                            ' The recalculated month is written back to its file.
+                            BaseFatture.SaveTable(dtTemp, datDataFattura.Month, datDataFattura.Year)
                             ' Only the first matching rate is applied to each invoice.
                             Exit For
                         End If

@@ -295,11 +295,13 @@ Public Class RicalcolaRitenuta
                                     dataDaCorrente = ordinati.Item(Counter + 1).Item("DataDa")
                                     'ricalcola
                                     GestioneFatture.AllineamentoImporti(dtFattura, 0, aliquotaCorrente, DataDa, 0, dv.Item("Aliquota"))
+                                    GestioneFatture.SaveTable(dtFattura, dataFattura.Month, dataFattura.Year)
                                     Exit For
                                 End If
                             End If
                             'ricalcola
                             GestioneFatture.AllineamentoImporti(dtFattura, 0, 0, DateTime.MinValue, 0, dv.Item("Aliquota"))
+                            GestioneFatture.SaveTable(dtFattura, dataFattura.Month, dataFattura.Year)
                             Exit For
                         End If
                     Next

@@ -993,7 +993,7 @@ Partial Public Class Utilita
                                     NomeFile = Path.GetFileName(File_i)
                                     ' The name is compared in upper case, so the prefix matches
                                     ' however the stored file name is cased.
-                                    If NomeFile.Substring(0, 14).ToUpper = "GESTIONEVISITE" Then FunzioniFiles.File.Delete(File_i)
+                                    If NomeFile.ToUpper.StartsWith("GESTIONEVISITE ") Then FunzioniFiles.File.Delete(File_i)
                                 Next
                                 ' The year folder is removed only when no files are left directly
                                 ' in it. The count covers files in that folder alone, not in its
@@ -1036,7 +1036,7 @@ Partial Public Class Utilita
                         For Each Directory_i In System.IO.Directory.GetDirectories(ConfigurazioniSoftware.PercorsoFilesDB)
                             For Each File_i In System.IO.Directory.GetFiles(Directory_i)
                                 NomeFile = Path.GetFileName(File_i)
-                                If NomeFile.Substring(0, 15).ToUpper = "GESTIONEFATTURE" OrElse NomeFile.Substring(0, 17).ToUpper = "DOCUMENTIGENERATI" Then FunzioniFiles.File.Delete(File_i)
+                                If NomeFile.ToUpper.StartsWith("GESTIONEFATTURE") OrElse NomeFile.ToUpper.StartsWith("DOCUMENTIGENERATI") Then FunzioniFiles.File.Delete(File_i)
                             Next
                             If My.Computer.FileSystem.GetFiles(Directory_i).Count = 0 Then FunzioniFiles.Directory.Delete(Directory_i)
                         Next
@@ -1049,7 +1049,7 @@ Partial Public Class Utilita
                             For Each Directory_i In System.IO.Directory.GetDirectories(ConfigurazioniSoftware.PercorsoFilesDB)
                                 For Each File_i In System.IO.Directory.GetFiles(Directory_i)
                                     NomeFile = Path.GetFileName(File_i)
-                                    If NomeFile.Substring(0, 17).ToUpper = "GESTIONEPAGAMENTI" Then FunzioniFiles.File.Delete(File_i)
+                                    If NomeFile.ToUpper.StartsWith("GESTIONEPAGAMENTI ") Then FunzioniFiles.File.Delete(File_i)
                                 Next
                                 If My.Computer.FileSystem.GetFiles(Directory_i).Count = 0 Then FunzioniFiles.Directory.Delete(Directory_i)
                             Next
@@ -1193,7 +1193,10 @@ Partial Public Class Utilita
                 End If
                 ' If the connection cannot be opened, nothing is uploaded, no message is shown,
                 ' and the form still closes.
-                If FunzioniWeb.ApriFtp("ftp.example", "ftp-user", "YOUR_FTP_PASSWORD", 21217) Then
+                ' Server and credentials come from the option FTP ARCHIVI (ftp://user:password@host:port).
+                Dim Ftp As New Uri(ConfigurazioniSoftware.CurrentOptions.FtpArchivi)
+                Dim Accesso() As String = (Ftp.UserInfo & ":").Split(":"c)
+                If FunzioniWeb.ApriFtp(Ftp.Host, Uri.UnescapeDataString(Accesso(0)), Uri.UnescapeDataString(Accesso(1)), Ftp.Port) Then
 
                     Dim fWaiting As New Configurazioni.Waiting
                     With fWaiting

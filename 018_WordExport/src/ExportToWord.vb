@@ -69,7 +69,7 @@ Public Class ExportToWord
     Sub PreventivoRun(IDs As List(Of GenericListClass), SavingPath As String)
 
 
-        Dim ObjPreventivi As New Preventivi
+        Dim ObjPreventivi As New Configurazioni.Preventivi
         ObjPreventivi.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         ' The maximum is the number of quote IDs passed in, which matches one ContinuaElaborazione
@@ -88,7 +88,7 @@ Public Class ExportToWord
 
                 RaiseEvent ContinuaElaborazione(PreventivoItem.ClienteRagioneSociale)
 
-                Dim ObjDoc As Document = New Document
+                Dim ObjDoc As Spire.Doc.Document = New Spire.Doc.Document
                 ' The template is loaded again for every quote because Replace consumes the
                 ' placeholders of the document it works on.
                 ObjDoc.InsertTextFromFile(TemplatePath, FileFormat.Auto)
@@ -163,11 +163,11 @@ Public Class ExportToWord
 
         Dim ObjPagamenti As New Pagamenti
         ObjPagamenti.ConfigurazioniSoftware = ConfigurazioniSoftware
-        Dim ObjClienti As New Clienti
+        Dim ObjClienti As New Configurazioni.Clienti
         ObjClienti.ConfigurazioniSoftware = ConfigurazioniSoftware
-        Dim ObjFatture As New Fatture
+        Dim ObjFatture As New Configurazioni.Fatture
         ObjFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
-        Dim ObjAmministratori As New Amministratori
+        Dim ObjAmministratori As New Configurazioni.Amministratori
         ObjAmministratori.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         Dim InizioMese As Integer = FromDate.Month
@@ -258,8 +258,8 @@ Public Class ExportToWord
 
             ' This copy of the template is never filled. It stays the source of clean row clones
             ' for every output document.
-            Dim DocumentoBase As New Document(TemplatePath)
-            Dim ObjdocNew As Document
+            Dim DocumentoBase As New Spire.Doc.Document(TemplatePath)
+            Dim ObjdocNew As Spire.Doc.Document
 
             ' Starts as a value no reference is expected to equal, so the first row opens a new
             ' document.
@@ -277,7 +277,7 @@ Public Class ExportToWord
 
                     ' Each new reference gets a fresh copy of the template with all placeholders
                     ' intact.
-                    ObjdocNew = New Document
+                    ObjdocNew = New Spire.Doc.Document
                     ObjdocNew.InsertTextFromFile(TemplatePath, FileFormat.Auto)
 
                     StampaIntestazioneAzienda_Complete(ObjdocNew)
@@ -358,7 +358,7 @@ Public Class ExportToWord
     ''' </summary>
     Sub RegistroFattureRun(ByVal FromDate As Date, ByVal ToDate As Date, ByVal SavingPath As String, ByVal ExportFormat As constExportFormat)
 
-        Dim ObjFatture As New Fatture
+        Dim ObjFatture As New Configurazioni.Fatture
         ObjFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         ' Widens the range to full months. For example, 15 March to 10 May loads invoices from 1
@@ -425,16 +425,14 @@ Public Class ExportToWord
         Try
             ConfigurazioniSoftware.GestioneLog.Add("RegistroFattureRun Start")
 
-            ' This template option is used as a full path, without the PercorsoFilesDoc prefix the
-            ' other templates get.
-            Dim TemplatePath As String = ConfigurazioniSoftware.CurrentOptions.RegistroFatture_Template
+            Dim TemplatePath As String = ConfigurazioniSoftware.PercorsoFilesDoc & ConfigurazioniSoftware.CurrentOptions.RegistroFatture_Template
             ConfigurazioniSoftware.GestioneLog.Add("OpenFile " & TemplatePath)
 
             ' The template's tables play fixed roles: 0 is the header with the dates, 1 is the
             ' detail table with its first row, 2 holds the row copied for further details, 3 holds
             ' the totals, and 4 holds one VAT summary block. They are added in output order.
-            Dim DocumentoBase As New Document(TemplatePath)
-            Dim DocumentoTarget As New Document
+            Dim DocumentoBase As New Spire.Doc.Document(TemplatePath)
+            Dim DocumentoTarget As New Spire.Doc.Document
             DocumentoTarget.AddSection()
             DocumentoTarget.Sections(0).PageSetup.Orientation = PageOrientation.Landscape
 
@@ -603,11 +601,11 @@ Public Class ExportToWord
     ''' template, because both are located and cleared before the code knows which one will receive
     ''' the picture.
     ''' </summary>
-    Private Sub StampaIntestazioneAzienda_Complete(ByVal objDoc As Document)
+    Private Sub StampaIntestazioneAzienda_Complete(ByVal objDoc As Spire.Doc.Document)
 
         ConfigurazioniSoftware.GestioneLog.Add("StampaIntestazioneAzienda_Complete")
 
-        Dim ObjLogo As New ImageClass(ConfigurazioniSoftware.CurrentOptions.LogoFattura)
+        Dim ObjLogo As New Reports.ImageClass(ConfigurazioniSoftware.CurrentOptions.LogoFattura)
 
         Dim TestoFindBig As TextRange = objDoc.FindString("<<Societa_LogoBig>>", False, True).GetAsOneRange
         TestoFindBig.OwnerParagraph.Replace("<<Societa_LogoBig>>", String.Empty, False, True)
@@ -645,7 +643,7 @@ Public Class ExportToWord
 
             ' The decision below uses the resized file's width. Since that is either 280 or 700,
             ' the placement follows the original logo's width relative to 520.
-            ObjLogo = New ImageClass(pathLogo)
+            ObjLogo = New Reports.ImageClass(pathLogo)
 
             ' Narrow logos go to the small placeholder and wide logos to the big one. The other
             ' placeholder stays empty.
@@ -696,7 +694,7 @@ Public Class ExportToWord
     ''' Header text without logo, mail or web site. The replacement is limited to the paragraph of
     ''' the first occurrence of the placeholder, so the template must contain it.
     ''' </summary>
-    Private Sub StampaIntestazioneAzienda_Simple(ByVal objDoc As Document)
+    Private Sub StampaIntestazioneAzienda_Simple(ByVal objDoc As Spire.Doc.Document)
 
         ConfigurazioniSoftware.GestioneLog.Add("StampaIntestazioneAzienda_Simple")
 
@@ -728,11 +726,11 @@ Public Class ExportToWord
     ''' Places the stamp-and-signature image where the placeholder was. The template must contain
     ''' the placeholder, because its paragraph is located before it is cleared.
     ''' </summary>
-    Private Sub StampaTimbroFirma(ByVal objDoc As Document)
+    Private Sub StampaTimbroFirma(ByVal objDoc As Spire.Doc.Document)
 
         ConfigurazioniSoftware.GestioneLog.Add("StampaTimbroFirma")
 
-        Dim ObjLogo As New ImageClass(ConfigurazioniSoftware.PercorsoFilesLoghi & ConfigurazioniSoftware.CurrentOptions.TimbroFirmaLogo)
+        Dim ObjLogo As New Reports.ImageClass(ConfigurazioniSoftware.PercorsoFilesLoghi & ConfigurazioniSoftware.CurrentOptions.TimbroFirmaLogo)
 
         Dim TestoFind As TextRange = objDoc.FindString("<<Societa_TimbroFirma>>", False, True).GetAsOneRange
         ' Every occurrence is cleared, but the picture goes only into the paragraph of the first
@@ -749,10 +747,10 @@ Public Class ExportToWord
     ''' </summary>
     Sub CertificazioniRun(ByVal FromDate As Date, ByVal TipoArchivio As Integer, ByVal SavingPath As String, ByVal ExportFormat As constExportFormat)
 
-        Dim ObjClienti As New Clienti
+        Dim ObjClienti As New Configurazioni.Clienti
         ObjClienti.ConfigurazioniSoftware = ConfigurazioniSoftware
         Dim dati As Object = New Object
-        Dim ObjFatture As New Fatture
+        Dim ObjFatture As New Configurazioni.Fatture
         ObjFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         ' 1 reads invoices dated 1 January to 31 December of FromDate's year. 0 reads payments for
@@ -891,8 +889,8 @@ Public Class ExportToWord
             Dim TemplatePath As String = ConfigurazioniSoftware.PercorsoFilesDoc & ConfigurazioniSoftware.CurrentOptions.Certificazioni_Template
             ConfigurazioniSoftware.GestioneLog.Add("OpenFile " & TemplatePath)
 
-            Dim DocumentoBase As New Document(TemplatePath)
-            Dim ObjdocNew As Document
+            Dim DocumentoBase As New Spire.Doc.Document(TemplatePath)
+            Dim ObjdocNew As Spire.Doc.Document
 
             ' Starts as a value no reference is expected to equal, so the first row opens a new
             ' certificate.
@@ -908,7 +906,7 @@ Public Class ExportToWord
                     If .Item("Riferimento").ToString.Trim.ToLower <> LastRif Then
                         LastRif = .Item("Riferimento").ToString.Trim.ToLower
                         ConfigurazioniSoftware.GestioneLog.Add("Elaborazione per: " & LastRif)
-                        ObjdocNew = New Document
+                        ObjdocNew = New Spire.Doc.Document
                         ObjdocNew.InsertTextFromFile(TemplatePath, FileFormat.Auto)
 
                         ObjdocNew.Replace("<<Azienda_Nome>>", .Item("Riferimento").ToString, False, True)
@@ -1010,13 +1008,13 @@ Public Class ExportToWord
 
         ' Loaded only to test whether the stamp image can be read. The picture itself is inserted
         ' from the file path.
-        Dim ObjLogo As New ImageClass(ConfigurazioniSoftware.PercorsoFilesLoghi & ConfigurazioniSoftware.CurrentOptions.TimbroFirmaLogo)
+        Dim ObjLogo As New Reports.ImageClass(ConfigurazioniSoftware.PercorsoFilesLoghi & ConfigurazioniSoftware.CurrentOptions.TimbroFirmaLogo)
 
-        Dim ObjFatture As New Fatture
+        Dim ObjFatture As New Configurazioni.Fatture
         ObjFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
-        Dim ObjClienti As New Clienti
+        Dim ObjClienti As New Configurazioni.Clienti
         ObjClienti.ConfigurazioniSoftware = ConfigurazioniSoftware
-        Dim ObjAmministratori As New Amministratori
+        Dim ObjAmministratori As New Configurazioni.Amministratori
         ObjAmministratori.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         Dim Fatture As List(Of DocumentoClass) = ObjFatture.Load(New Date(FromDate.Year, FromDate.Month, 1), New Date(ToDate.Year, ToDate.Month, Date.DaysInMonth(ToDate.Year, ToDate.Month)))
@@ -1442,8 +1440,7 @@ Public Class ExportToWord
                             ClientiAmmKeyValue.Remove(KeyValue)
                         End If
                         If ValoreArchivio.Length > 0 Then ValoreArchivio = ValoreArchivio & ", "
-                        ' The recorded path is built from PercorsoFilesPdf, not from SavingPath.
-                        ValoreArchivio = ValoreArchivio & ConfigurazioniSoftware.PercorsoFilesPdf & NomeFile
+                        ValoreArchivio = ValoreArchivio & SavingPath & NomeFile
                         ClientiAmmKeyValue.Add(KeyValue, ValoreArchivio)
 
                         importoTot = 0
@@ -1495,11 +1492,11 @@ Public Class ExportToWord
     End Sub
 
     ''' <summary>
-    ''' Produces one Word badge per employee, always in .doc format, named after the employee.
+    ''' Produces one Word badge per employee, as .doc or .pdf by ExportFormat, named after the employee.
     ''' </summary>
     Sub DipendentiTesserinoRun(ByVal IDDipendenti As List(Of GenericListClass), SavingPath As String)
 
-        Dim ObjDipendenti As New Dipendenti
+        Dim ObjDipendenti As New Configurazioni.Dipendenti
         ObjDipendenti.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         RaiseEvent IniziaElaborazione(IDDipendenti.Count)
@@ -1628,7 +1625,7 @@ Public Class ExportToWord
                                 If ObjWord.Selection.Bookmarks.Exists("Tes_Foto") Then
                                     Dim bk As New NetOffice.WordApi.Bookmark
                                     ObjWord.Selection.Bookmarks("Tes_Foto").Select()
-                                    Dim Foto As New ImageClass(ConfigurazioniSoftware.PercorsoFilesFoto & DipendenteItem.Foto)
+                                    Dim Foto As New Reports.ImageClass(ConfigurazioniSoftware.PercorsoFilesFoto & DipendenteItem.Foto)
                                     If Foto.Image IsNot Nothing Then ObjWord.Selection.InlineShapes.AddPicture(ConfigurazioniSoftware.PercorsoFilesFoto & DipendenteItem.Foto, False, True) Else ObjWord.Selection.Text = String.Empty
                                 End If
                             End If
@@ -1646,7 +1643,7 @@ Public Class ExportToWord
                         NomeFile = NomeFile & ".doc"
                     End If
 
-                    ObjdocNew.SaveAs(SavingPath & NomeFile)
+                    If ExportFormat = constExportFormat.Pdf Then ObjdocNew.ExportAsFixedFormat(SavingPath & IO.Path.ChangeExtension(NomeFile, ".pdf"), NetOffice.WordApi.Enums.WdExportFormat.wdExportFormatPDF) Else ObjdocNew.SaveAs(SavingPath & NomeFile)
                     ObjdocNew.Close(0)
                     ObjdocNew.Dispose()
                 End If

@@ -9,4 +9,5 @@ Public Enum constExportTemplate
     Certificazioni
     AttoNotorieta
     DipendentiTesserino
+    Nessuno = Preventivo
 End Enum

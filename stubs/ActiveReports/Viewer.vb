@@ -30,7 +30,7 @@ Namespace DataDynamics.ActiveReports.Toolbar
     End Class
 
     Public Class Toolbar
-        Friend ReadOnly Strip As New WinForms.ToolStrip With {.Dock = WinForms.DockStyle.Top}
+        Friend ReadOnly Strip As New WinForms.ToolStrip With {.Dock = WinForms.DockStyle.Top, .CanOverflow = False}
         Public ReadOnly Property Images As New WinForms.ImageList
         Public ReadOnly Property Tools As New ToolsCollection(Me)
         Friend Clicked As Action(Of Object)

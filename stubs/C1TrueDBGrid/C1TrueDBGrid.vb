@@ -290,7 +290,7 @@ Namespace C1.Win.C1TrueDBGrid
             MyBase.OnCellValuePushed(e)
         End Sub
 
-        ' Leaving the add-new row adds its record, after the move has finished.
+        ' Leaving the add-new row adds its record (if not added yet), after the move has finished.
         Protected Overrides Sub OnCurrentCellChanged(e As EventArgs)
             MyBase.OnCurrentCellChanged(e)
             If _pending IsNot Nothing AndAlso Row <> RowCount Then
@@ -348,6 +348,8 @@ Namespace C1.Win.C1TrueDBGrid
             Dim a As New ColEventArgs(Columns(e.ColumnIndex).Display)
             _ending = True
             Try
+                ' A value typed in the add-new row adds its record at once, as the grid does.
+                If _updated Then CommitPending()
                 If _updated Then
                     _updated = False
                     RaiseEvent AfterColUpdate(Me, a)

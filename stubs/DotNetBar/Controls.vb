@@ -5,6 +5,17 @@ Imports System.ComponentModel
 Namespace DevComponents.DotNetBar.Metro
     Public Class MetroForm : Inherits Form
         Public Property CaptionFont As Font
+        Private Chiusura As Boolean
+
+        ' The code disposes modal forms to close them (as on Windows); Mono would leave the owner
+        ' disabled, so a modal form is closed first.
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso Modal AndAlso Not Chiusura Then
+                Chiusura = True
+                Close()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
     End Class
 End Namespace
 
@@ -57,6 +68,12 @@ Namespace DevComponents.DotNetBar.Controls
     Public Class ComboBoxEx : Inherits ComboBox
         Public Property Style As Integer
 
+        ' A list bound before the combo has a parent is connected when it gets one (as on Windows);
+        ' Mono skips this once the form holds another combo.
+        Protected Overrides Sub OnParentChanged(e As EventArgs)
+            MyBase.OnParentChanged(e)
+            If DataSource IsNot Nothing AndAlso Parent IsNot Nothing Then OnBindingContextChanged(EventArgs.Empty)
+        End Sub
         Protected Overrides Sub OnMeasureItem(e As MeasureItemEventArgs)
             e.ItemHeight = Font.Height + 2
             MyBase.OnMeasureItem(e)

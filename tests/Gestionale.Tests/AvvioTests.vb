@@ -20,7 +20,7 @@ Public Class AvvioTests
     <Fact>
     Public Sub MessaggioChiusoDaConRisposta()
         Dim Testi = ConRisposta(DialogResult.Yes, Sub() Assert.Equal(DialogResult.Yes, MessageBox.Show("Prova?", "T", MessageBoxButtons.YesNo)))
-        Assert.Single(Testi)
+        Assert.Equal("T|Prova?", Assert.Single(Testi))
     End Sub
 
 End Class

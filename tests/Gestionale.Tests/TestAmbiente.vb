@@ -9,7 +9,18 @@ Imports Xunit
 ''' </summary>
 Public Module TestAmbiente
 
+    Private MessaggiIgnorati As Boolean
+
+    ''' <summary>
+    ''' Mono può consegnare a un test successivo un messaggio per una finestra di un test precedente
+    ''' già chiusa (ObjectDisposedException): quello si ignora, ogni altra eccezione passa.
+    ''' </summary>
+    Friend Sub EccezioneFinestra(sender As Object, e As Threading.ThreadExceptionEventArgs)
+        If TypeOf e.Exception IsNot ObjectDisposedException Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.Exception).Throw()
+    End Sub
+
     Public Function NuovaCartella() As String
+        If Not MessaggiIgnorati Then AddHandler Application.ThreadException, AddressOf EccezioneFinestra : MessaggiIgnorati = True
         Dim Cartella As String = IO.Path.Combine(IO.Path.GetTempPath(), "gestionale-" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Cartella)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Lingue.xml"), IO.Path.Combine(Cartella, "Lingue.xml"))
@@ -34,7 +45,9 @@ Public Module TestAmbiente
             AddHandler Timer.Tick, Sub()
                                        For Each Finestra As Form In Application.OpenForms.Cast(Of Form).ToList
                                            If Finestra.Modal AndAlso Not Aperte.Contains(Finestra) Then
-                                               Testi.Add(Finestra.Text & "|" & String.Join("|", Finestra.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                               ' Il testo di un MessageBox di Mono sta nel campo msgbox_text.
+                                               Dim Messaggio = Finestra.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                               Testi.Add(Finestra.Text & "|" & If(Messaggio IsNot Nothing, Messaggio.GetValue(Finestra), String.Join("|", Finestra.Controls.Cast(Of Control).Select(Function(c) c.Text))))
                                                Finestra.DialogResult = Risposta
                                            End If
                                        Next
