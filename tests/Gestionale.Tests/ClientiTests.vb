@@ -68,21 +68,7 @@ Public Class ClientiTests
     ''' BeginInvoke, dentro il loro ciclo modale).
     ''' </summary>
     Private Shared Function Guida(ByVal Pilota As Func(Of Form, Boolean), ByVal Azione As Action, Optional ByVal Risposta As DialogResult = DialogResult.Cancel) As List(Of String)
-        Dim Testi As New List(Of String)
-        Dim Viste As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                                       If f.Modal AndAlso f.Visible AndAlso Viste.Add(f) AndAlso Not Pilota(f) Then
-                                           Dim Messaggio = f.GetType.GetField("msgbox_text", Tutti)
-                                           Testi.Add(f.Text & "|" & If(Messaggio IsNot Nothing, Messaggio.GetValue(f), String.Join("|", f.Controls.Cast(Of Control).Select(Function(x) x.Text))))
-                                           f.DialogResult = Risposta
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            Azione()
-        End Using
+        Dim Testi As List(Of String) = ConFinestre(Azione, Pilota, False, Risposta)
         If Errori.Count > 0 Then
             Dim Primo = Errori(0)
             Errori.Clear()

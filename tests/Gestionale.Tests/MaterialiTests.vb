@@ -17,17 +17,11 @@ Public Class MaterialiTests
 
     ''' <summary>Runs Azione; each modal window that opens meanwhile goes once to Agisci.</summary>
     Private Shared Sub ConFinestre(ByVal Agisci As Action(Of Form), ByVal Azione As Action)
-        Dim Viste As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Using Timer As New Timer With {.Interval = 100}
-            AddHandler Timer.Tick, Sub()
-                                       For Each Finestra As Form In Application.OpenForms.Cast(Of Form).ToList
-                                           ' Queued, so that the timer keeps ticking while Agisci waits on a nested window.
-                                           If Finestra.Modal AndAlso Viste.Add(Finestra) Then Finestra.BeginInvoke(Agisci, Finestra)
-                                       Next
-                                   End Sub
-            Timer.Start()
-            Azione()
-        End Using
+        ' Queued, so that the timer keeps ticking while Agisci waits on a nested window.
+        TestAmbiente.ConFinestre(Azione, Function(Finestra)
+                                             Finestra.BeginInvoke(Agisci, Finestra)
+                                             Return True
+                                         End Function, True)
     End Sub
 
     ''' <summary>Clicks an in-cell button of a movements grid.</summary>

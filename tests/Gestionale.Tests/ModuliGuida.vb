@@ -29,26 +29,11 @@ Friend NotInheritable Class ModuliGuida
     ''' modale); alle altre risponde Risposta. Ritorna i testi dei messaggi a cui ha risposto.
     ''' </summary>
     Shared Function ConFinestra(Of T As Form)(ByVal Agisci As Action(Of T), ByVal Azione As Action, Optional ByVal Risposta As DialogResult = DialogResult.Yes) As List(Of String)
-        Dim Testi As New List(Of String)
-        Dim Viste As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Using Timer As New Timer With {.Interval = 100}
-            AddHandler Timer.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                                           If f.Modal AndAlso f.Visible AndAlso Viste.Add(f) Then
-                                               If TypeOf f Is T Then
-                                                   f.BeginInvoke(Sub() Agisci(DirectCast(f, T)))
-                                               Else
-                                                   Dim Messaggio As FieldInfo = f.GetType.GetField("msgbox_text", Tutti)
-                                                   Testi.Add(If(Messaggio IsNot Nothing, CStr(Messaggio.GetValue(f)), f.Text))
-                                                   f.DialogResult = Risposta
-                                               End If
-                                           End If
-                                       Next
-                                   End Sub
-            Timer.Start()
-            Azione()
-        End Using
-        Return Testi
+        Return ConFinestre(Azione, Function(f)
+                                       If Not TypeOf f Is T Then Return False
+                                       f.BeginInvoke(Sub() Agisci(DirectCast(f, T)))
+                                       Return True
+                                   End Function, True, Risposta)
     End Function
 
     Private Class Nessuna : Inherits Form

@@ -39,17 +39,33 @@ Public Module TestAmbiente
     ''' dialoghi); ritorna i testi delle finestre chiuse.
     ''' </summary>
     Public Function ConRisposta(ByVal Risposta As DialogResult, ByVal Azione As Action) As List(Of String)
+        Return ConFinestre(Azione, Nothing, False, Risposta)
+    End Function
+
+    ''' <summary>
+    ''' Esegue Azione; ogni finestra modale che intanto si apre passa, una volta, a Guida (se c'è):
+    ''' se Guida ritorna True la guida il test, altrimenti se ne registra il testo e le si risponde
+    ''' con la risposta successiva di Risposte (l'ultima vale anche per le seguenti). Il testo è
+    ''' "titolo|messaggio" (per un dialogo, i testi dei suoi controlli); con SoloMessaggio il solo
+    ''' messaggio (per un dialogo, il titolo).
+    ''' </summary>
+    Public Function ConFinestre(ByVal Azione As Action, ByVal Guida As Func(Of Form, Boolean), ByVal SoloMessaggio As Boolean, ParamArray Risposte() As DialogResult) As List(Of String)
         Dim Testi As New List(Of String)
-        Dim Aperte As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim Viste As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Using Timer As New Timer With {.Interval = 100}
             AddHandler Timer.Tick, Sub()
                                        For Each Finestra As Form In Application.OpenForms.Cast(Of Form).ToList
-                                           If Finestra.Modal AndAlso Not Aperte.Contains(Finestra) Then
-                                               ' Il testo di un MessageBox di Mono sta nel campo msgbox_text.
-                                               Dim Messaggio = Finestra.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                               Testi.Add(Finestra.Text & "|" & If(Messaggio IsNot Nothing, Messaggio.GetValue(Finestra), String.Join("|", Finestra.Controls.Cast(Of Control).Select(Function(c) c.Text))))
-                                               Finestra.DialogResult = Risposta
+                                           If Not Finestra.Modal OrElse Not Finestra.Visible OrElse Not Viste.Add(Finestra) Then Continue For
+                                           If Guida IsNot Nothing AndAlso Guida(Finestra) Then Continue For
+                                           ' Il testo di un MessageBox di Mono sta nel campo msgbox_text.
+                                           Dim Campo = Finestra.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                           Dim Messaggio As String = If(Campo Is Nothing, Nothing, CStr(Campo.GetValue(Finestra)))
+                                           If SoloMessaggio Then
+                                               Testi.Add(If(Messaggio, Finestra.Text))
+                                           Else
+                                               Testi.Add(Finestra.Text & "|" & If(Messaggio, String.Join("|", Finestra.Controls.Cast(Of Control).Select(Function(c) c.Text))))
                                            End If
+                                           Finestra.DialogResult = Risposte(Math.Min(Testi.Count, Risposte.Length) - 1)
                                        Next
                                    End Sub
             Timer.Start()

@@ -30,21 +30,7 @@ Public Class UtilitaTests
 
     ''' <summary>Come ConRisposta, ma con una risposta per ogni finestra modale, nell'ordine.</summary>
     Private Shared Function ConRisposte(Azione As Action, ParamArray Risposte() As DialogResult) As List(Of String)
-        Dim Testi As New List(Of String)
-        Dim Aperte As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Using Timer As New Timer With {.Interval = 100}
-            AddHandler Timer.Tick, Sub()
-                                       For Each Finestra As Form In Application.OpenForms.Cast(Of Form).ToList
-                                           If Finestra.Modal AndAlso Aperte.Add(Finestra) Then
-                                               Testi.Add(Finestra.Text & "|" & String.Join("|", Finestra.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                               Finestra.DialogResult = Risposte(Math.Min(Testi.Count, Risposte.Length) - 1)
-                                           End If
-                                       Next
-                                   End Sub
-            Timer.Start()
-            Azione()
-        End Using
-        Return Testi
+        Return ConFinestre(Azione, Nothing, False, Risposte)
     End Function
 
     Private Shared Function Documento(Data As Date, Numero As Integer, Optional Ddt As Boolean = False) As DocumentoClass
