@@ -96,17 +96,6 @@ Public Class FornitoriTests
         Return f
     End Function
 
-    ' Modello 30% a 30 gg data fattura, 70% a 60 gg fine mese + 10.
-    Private Shared Function Modello(ByVal cs As ConfigurazioniSoftware) As Integer
-        Dim t As New PagamentoConfiguraClass With {.Descrizione = "30/60", .PagamentoTipo = "MP05"}
-        t.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = 30, .Giorni = 30})
-        t.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = 70, .Giorni = 60, .Tipo = TipoScadenzaConfigura.DataFatturaFineMese, .GiorniAggiuntivi = 10})
-        Dim Archivio As New PagamentiConfigura With {.ConfigurazioniSoftware = cs}
-        Archivio.Load()
-        Archivio.Save(t)
-        Return t.ID
-    End Function
-
     <Fact>
     Public Sub MenuFornitoriDalMenuPrincipale()
         Dim cs = Avvia()
@@ -205,7 +194,7 @@ Public Class FornitoriTests
     <Fact>
     Public Sub RateDaModello()
         Dim cs = Avvia()
-        Dim Id = Modello(cs)
+        Dim Id = ModelloPagamento(cs)
         Dim Rate As New List(Of String)
         For Each NotaCredito In {False, True}
             Dim f = Dialogo(cs, False, Id)

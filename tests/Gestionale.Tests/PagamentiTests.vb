@@ -21,17 +21,6 @@ Public Class PagamentiTests
         Campo(Of MyButton)(f, "btnOK").PerformClick()
     End Sub
 
-    ' Modello 30% a 30 gg data fattura, 70% a 60 gg fine mese + 10.
-    Private Shared Function Modello(ByVal cs As ConfigurazioniSoftware) As Integer
-        Dim t As New PagamentoConfiguraClass With {.Descrizione = "30/60", .PagamentoTipo = "MP05"}
-        t.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = 30, .Giorni = 30})
-        t.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = 70, .Giorni = 60, .Tipo = TipoScadenzaConfigura.DataFatturaFineMese, .GiorniAggiuntivi = 10})
-        Dim Archivio As New PagamentiConfigura With {.ConfigurazioniSoftware = cs}
-        Archivio.Load()
-        Archivio.Save(t)
-        Return t.ID
-    End Function
-
     ' Archivio fornitori vuoto: la tabella la crea l'anagrafica fornitori al primo salvataggio.
     Private Shared Function ArchivioFornitori(ByVal cs As ConfigurazioniSoftware) As Configurazioni.Fornitori
         Dim a As New Configurazioni.Fornitori With {.ConfigurazioniSoftware = cs}
@@ -108,7 +97,7 @@ Public Class PagamentiTests
     <Fact>
     Public Sub RateClientiPagateModificateEliminateSalvateERilette()
         Dim cs = Avvia()
-        Dim d = Fattura(cs, Modello(cs))
+        Dim d = Fattura(cs, ModelloPagamento(cs))
         Dim g = ApriGestione(cs)
         Dim Grid = Campo(Of MyDataGrid)(g, "gridPagamenti")
         ' Rate dal modello: 30% a 30 gg dalla fattura, 70% a fine maggio + 10; residuo = rate non pagate.
@@ -154,7 +143,7 @@ Public Class PagamentiTests
     Public Sub AccontiDellaFatturaSalvatiNelCliente()
         Dim cs = Avvia()
         cs.CurrentOptions.ClientiVisualizzaSituazionePagamenti = True
-        Dim d = Fattura(cs, Modello(cs))
+        Dim d = Fattura(cs, ModelloPagamento(cs))
         Dim g = ApriGestione(cs)
         Dim Grid = Campo(Of MyDataGrid)(g, "gridPagamenti")
         ConFinestra(Of Pagamenti.GestioneSuFattura)(Sub(f)
@@ -172,7 +161,7 @@ Public Class PagamentiTests
     <Fact>
     Public Sub RateDiUnaFatturaTotaleControllatoSuOK()
         Dim cs = Avvia()
-        Dim d = Fattura(cs, Modello(cs))
+        Dim d = Fattura(cs, ModelloPagamento(cs))
         Dim Doc = New Fatture With {.ConfigurazioniSoftware = cs}.GetByID(d.Data, d.ID)
         ' Come la apre Gestione pagamenti (pulsante della riga).
         Dim f As New Pagamenti.GestioneSuFattura With {.ConfigurazioniSoftware = cs, .Documento = Doc,
@@ -271,7 +260,7 @@ Public Class PagamentiTests
     <Fact>
     Public Sub SceltaFatturaCliente()
         Dim cs = Avvia()
-        Dim d = Fattura(cs, Modello(cs))
+        Dim d = Fattura(cs, ModelloPagamento(cs))
         Dim p As New Pagamenti.ParametriRicerca With {.ConfigurazioniSoftware = cs}
         p.Show()
         Campo(Of MyComboBox)(p, "cmbMese").SelectedValue = 2

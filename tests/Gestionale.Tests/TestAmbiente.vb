@@ -74,4 +74,18 @@ Public Module TestAmbiente
         Return Testi
     End Function
 
+    ''' <summary>
+    ''' Un modello di pagamento salvato in archivio: 30% a 30 gg data fattura, 70% a 60 gg fine
+    ''' mese + 10. Ritorna il suo ID.
+    ''' </summary>
+    Public Function ModelloPagamento(ByVal cs As Configurazioni.ConfigurazioniSoftware) As Integer
+        Dim t As New Configurazioni.PagamentoConfiguraClass With {.Descrizione = "30/60", .PagamentoTipo = "MP05"}
+        t.Dettaglio.Add(New Configurazioni.PagamentoConfiguraDettaglioClass With {.Percentuale = 30, .Giorni = 30})
+        t.Dettaglio.Add(New Configurazioni.PagamentoConfiguraDettaglioClass With {.Percentuale = 70, .Giorni = 60, .Tipo = Configurazioni.TipoScadenzaConfigura.DataFatturaFineMese, .GiorniAggiuntivi = 10})
+        Dim Archivio As New Configurazioni.PagamentiConfigura With {.ConfigurazioniSoftware = cs}
+        Archivio.Load()
+        Archivio.Save(t)
+        Return t.ID
+    End Function
+
 End Module
