@@ -1005,8 +1005,10 @@ Public Class Scheda
 
                 Me.Cursor = Windows.Forms.Cursors.WaitCursor
                 ' The row leaves dtArchivio in memory only. In this form, SaveTable is called only
-                ' from Form_Disposed, and only when bSalvataggioArchivio is set.
+                ' from Form_Disposed, and only when bSalvataggioArchivio is set. The navigation
+                ' list is reloaded without it.
                 GestioneAmministratori.dtArchivio.Rows.Remove(RowArchivio)
+                cmbMuovi.DataSource = GestioneAmministratori.Load(False, False)
                 Call ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
                 bModifica = False

@@ -138,9 +138,9 @@ Partial Public Class GestioneManuale
             .IsDdt = IsDdt
             .ShowDialog()
             If .bSeleziona Then
-                ' The current table is emptied and disposed, then replaced by the one chosen in
-                ' the search dialog. rigaFattura must come from that same table.
-                dtFatture.Columns.Clear()
+                ' The current table is disposed, not emptied (after a save it is the month table
+                ' that GestioneFatture keeps in its cache), then replaced by the one chosen in the
+                ' search dialog. rigaFattura must come from that same table.
                 dtFatture.Dispose()
                 dtFatture = .dtFatture
                 rigaFattura = .rigaFattura

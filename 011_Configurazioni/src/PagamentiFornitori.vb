@@ -259,8 +259,9 @@ Public Class PagamentiFornitori
                 End If
             Else
                 Dim dtRow As DataRow
-                ' In the same month, ID 0 means a new row. A non-zero ID updates the matching row,
-                ' or adds a row with that ID if none matches.
+                ' In the same month, ID 0 means a new row, and the instalment takes its new ID so
+                ' that a later save updates that row. A non-zero ID updates the matching row, or
+                ' adds a row with that ID if none matches.
                 If Pagamento.ID = 0 Then
                     dtRow = dtPagamentiNuovo.Rows.Add
                 Else
@@ -278,6 +279,7 @@ Public Class PagamentiFornitori
 
                 With dtRow
                     If Pagamento.ID = 0 Then
+                        Pagamento.ID = ID
                         .Item("ID") = ID
                         ID += 1
                     Else

@@ -39,6 +39,20 @@ Public Class AmministratoriTests
     End Sub
 
     <Fact>
+    Public Sub UltimoDopoElimina()
+        Dim f As Amministratori.Scheda = Apri(Avvia())
+        For Each Nome As String In {"Studio Verdi", "Studio Neri"}
+            Toolbar(f, "NUOVO")
+            Campo(Of Control)(f, "txtRagioneSociale").Text = Nome
+            Toolbar(f, "SALVA")
+        Next
+        Messaggi(DialogResult.Yes, Sub() Toolbar(f, "ELIMINA"))
+        Toolbar(f, "ULTIMO")
+        Assert.Equal("Studio Verdi", Campo(Of Control)(f, "txtRagioneSociale").Text)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub ClienteScollegatoAlSalvataggio()
         Dim cs As ConfigurazioniSoftware = Avvia()
         Dim Archivio As New Configurazioni.Amministratori With {.ConfigurazioniSoftware = cs}

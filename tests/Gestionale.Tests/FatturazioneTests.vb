@@ -251,6 +251,23 @@ Public Class FatturazioneTests
     End Sub
 
     <Fact>
+    Public Sub TrovaDopoIlSalvataggio()
+        Dim g = Apri(Prepara())
+        Compila(g, Marzo, "1", "Manutenzione|1|100|1")
+        Salva(g)
+        Toolbar(g, "NUOVO")
+        Compila(g, Marzo, "1", "Verifica|1|200|1")
+        Salva(g)
+        ' FAT-11 dalla stessa scheda: il mese proposto, poi la prima fattura (RIC-5).
+        ConFinestra(Of Form)(Sub(f)
+                                 If TypeOf f Is Ricerca.Fatture Then C(Of MyDataGrid)(f, "gridRicerca").Row = 0 : Clic(f, "gridRicerca")
+                                 Pulsante(f, "OK")
+                             End Sub, Sub() Toolbar(g, "TROVA"))
+        Assert.Equal("1 122.00", Testo(g, "txtNumero") & " " & Testo(g, "txtTotaleFattura"))
+        Chiudi(g)
+    End Sub
+
+    <Fact>
     Public Sub RegoleNumerazioneBolloProFormaNotaDiCredito()
         Dim cs = Prepara()
         cs.CurrentOptions.ImpostaBollo = 2 : cs.CurrentOptions.ImpostaBolloOltre = 77.47 : cs.CurrentOptions.ImpostaBolloDicitura = "Bollo assolto"

@@ -268,6 +268,24 @@ Public Class FornitoriTests
     End Sub
 
     <Fact>
+    Public Sub RateNonRipetuteAlSecondoSalva()
+        Dim cs = Avvia()
+        Dim Id = ModelloPagamento(cs)
+        Dim s = NuovoFornitore(cs, "txtRagioneSociale", "Idraulica Bianchi")
+        C(Of ComboBox)(s, "cmbPagamentoConfigura").SelectedValue = Id
+        ConFinestra(Of Fornitori.Fatture)(Sub(f)
+                                              Compila(f, "txtNumero", "A-17", "txtImportoFattura", "1000")
+                                              C(Of Button)(f, "btnPagamentiGenera").PerformClick()
+                                              C(Of Button)(f, "btnOK").PerformClick()
+                                          End Sub, Sub() C(Of Button)(s, "btnFatturaNew").PerformClick())
+        Premi(s, "SALVA")
+        Premi(s, "SALVA")
+        s.Close()
+        Dim Rate = Directory.GetFiles(Path.Combine(cs.MainDirectory, "Dati"), "GestionePagamenti_Fornitori *.xml", SearchOption.AllDirectories)
+        Assert.Equal(2, Rate.Sum(Function(x) XElement.Load(x).Elements("Table1").Count))
+    End Sub
+
+    <Fact>
     Public Sub AllegatiSfogliatiApertiScansionatiEliminati()
         Dim cs = Avvia()
         Dim s = NuovoFornitore(cs, "txtRagioneSociale", "Idraulica Bianchi")
