@@ -505,7 +505,9 @@ Public Class ExportToWord
                 End If
 
                 DocumentoTarget.Replace("<<Ft_totale>>", CDbl(objRow("TotaleFattura")).ToString(ConfigurazioniSoftware.GetFormatoNumeri), False, True)
-                FattureTotale += CDbl(objRow("TotaleFattura"))
+                ' An invoice's total is shown on each of its breakdown rows but added to the grand
+                ' total once, on its first row.
+                If Index = 0 OrElse CDate(FatturedV(Index - 1)("DataFattura")) <> CDate(objRow("DataFattura")) OrElse CLng(FatturedV(Index - 1)("NumeroFattura")) <> CLng(objRow("NumeroFattura")) Then FattureTotale += CDbl(objRow("TotaleFattura"))
 
                 DocumentoTarget.Replace("<<Ft_ivadescr>>", objRow("DicituraIva").ToString, False, True)
                 ' Single quotes are doubled so a description containing an apostrophe stays a
@@ -530,7 +532,8 @@ Public Class ExportToWord
                 TotIvaRow("Imponibile") = CDbl(TotIvaRow("Imponibile")) + CDbl(objRow("Imponibile"))
                 TotIvaRow("Iva") = CDbl(TotIvaRow("Iva")) + CDbl(objRow("Iva"))
                 TotIvaRow("Ritenuta") = CDbl(TotIvaRow("Ritenuta")) + CDbl(objRow("Ritenuta"))
-                TotIvaRow("TotaleFattura") = CDbl(TotIvaRow("TotaleFattura")) + CDbl(objRow("TotaleFattura"))
+                ' A rate's total is its own taxable plus its own VAT.
+                TotIvaRow("TotaleFattura") = CDbl(TotIvaRow("TotaleFattura")) + CDbl(objRow("Imponibile")) + CDbl(objRow("Iva"))
 
             Next
 
@@ -788,6 +791,7 @@ Public Class ExportToWord
         Dim ClientiKeyValue As New Dictionary(Of Integer, ClienteClass)
 
         Dim SelezionatoCheck As Boolean = False
+        Dim FattureElencate As New HashSet(Of String)
 
         For Each riga As Object In dati
 
@@ -798,10 +802,10 @@ Public Class ExportToWord
             If TypeOf riga Is PagamentoClass Then ClienteID = DirectCast(riga, PagamentoClass).ClienteID
             If TypeOf riga Is DocumentoClass Then ClienteID = DirectCast(riga, DocumentoClass).ClienteCodice
 
-            ' For a payment, the invoice is read to test whether it is pro forma.
-            If TypeOf riga Is PagamentoClass Then
-                Dim Fattura As DocumentoClass = ObjFatture.GetByID(DirectCast(riga, PagamentoClass).DataFattura, DirectCast(riga, PagamentoClass).DocumentoID)
-                If Fattura.IsProForma = True Then SelezionatoCheck = False
+            ' For a payment, the invoice is read to test whether it is pro forma. An invoice paid
+            ' in several instalments is listed once, on its first payment.
+            If TypeOf riga Is PagamentoClass AndAlso (ObjFatture.GetByID(DirectCast(riga, PagamentoClass).DataFattura, DirectCast(riga, PagamentoClass).DocumentoID).IsProForma = True OrElse FattureElencate.Add(DirectCast(riga, PagamentoClass).DataFattura & "_" & DirectCast(riga, PagamentoClass).DocumentoID) = False) Then
+                SelezionatoCheck = False
             ElseIf TypeOf riga Is DocumentoClass AndAlso DirectCast(riga, DocumentoClass).IsProForma = True Then
                 SelezionatoCheck = False
             ElseIf SelezionatoCheck = False Then

@@ -233,6 +233,34 @@ Public Class PreventiviTests
     End Sub
 
     <Fact>
+    Public Sub RegistroFattureConUnaFatturaADueAliquote()
+        Dim cs = AvviaConModelli()
+        Call New Configurazioni.Fatture With {.ConfigurazioniSoftware = cs}.Save(New List(Of DocumentoClass) From {New DocumentoClass With {.Data = New Date(2024, 3, 5), .Numero = 1, .ID = 1, .ClienteRagioneSociale = "Studio Verdi", .TotaleFattura = 1770,
+            .Importi = New List(Of DocumentoImportoClass) From {New DocumentoImportoClass With {.IvaDicitura = "IVA 22%", .Imponibile = 1000, .ImportoIVA = 220}, New DocumentoImportoClass With {.IvaDicitura = "IVA 10%", .Imponibile = 500, .ImportoIVA = 50}}}})
+        Esporta(cs, constExportTemplate.RegistroFatture, Sub(e)
+                                                             e.FromDate = New Date(2024, 3, 1)
+                                                             e.ToDate = New Date(2024, 3, 31)
+                                                         End Sub)
+        Dim Testo = TestoWord(cs.PercorsoFilesPdf & "RegistroFatture.doc")
+        ' La fattura una volta nel totale generale; in ogni aliquota il suo imponibile più la sua IVA.
+        For Each Riga In {({"Totali", 1500, 270, 0, 0, 1770}), ({"IVA 22%", 1000, 220, 0, 1220}), ({"IVA 10%", 500, 50, 0, 550})}
+            Assert.Contains(Riga(0) & vbLf & String.Join(vbLf, Riga.Skip(1).Select(Function(v) Importo(cs, CDbl(v)))), Testo)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CertificazioneSuiPagamentiDelClienteScelto()
+        Dim cs = AvviaConModelli()
+        Fatture(cs)
+        ' La fattura con la ritenuta (1.020,00) pagata in due rate: una riga sola; il filtro sceglie il suo cliente.
+        Call New Configurazioni.Pagamenti With {.ConfigurazioniSoftware = cs}.Save((From Mese In {5, 6} Select New PagamentoClass With {.DataFattura = New Date(2024, 3, 11), .DocumentoID = 1,
+            .DataScadenza = New Date(2024, Mese, 30), .DataPagamento = New Date(2024, Mese, 30), .Importo = 510, .Pagato = True}).ToList)
+        cs.CurrentOptions.Certificazioni_ClientiID = "1"
+        Esporta(cs, constExportTemplate.Certificazioni, Sub(e) e.FromDate = New Date(2024, 1, 1))
+        Assert.Contains("Totali " & Importo(cs, 1000) & " " & Importo(cs, 220) & " " & Importo(cs, 200), TestoWord(cs.PercorsoFilesPdf & "condominio aurora.doc"))
+    End Sub
+
+    <Fact>
     Public Sub CertificazioneDelleRitenute()
         Dim cs = AvviaConModelli()
         cs.CurrentUser.RagioneSociale = "Rossi Impianti"
