@@ -1150,8 +1150,9 @@ Public Class Scheda
                 Me.Visible = True
             Else
                 ' Cancelling the search closes this form. FormClosing then disposes it, asking
-                ' first only if bModifica is still set.
-                Me.Close()
+                ' first only if bModifica is still set. Posted, because from Form_Load (search
+                ' from the menu) the form cannot close before it is shown.
+                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             End If
             .Dispose()
         End With

@@ -107,10 +107,10 @@ Public Class Fatture
         ' only invoices, depending on IsDdt.
         dvRicerca = New DataView(Me.dtFatture, strFilter, String.Empty, DataViewRowState.CurrentRows)
 
-        ' With nothing to list, the form closes before any layout is built, and bSeleziona
-        ' stays False.
+        ' With nothing to list, the form closes before any layout is built (posted: from
+        ' Form_Load it cannot close before it is shown), and bSeleziona stays False.
         If dvRicerca.Count = 0 Then
-            Me.Close()
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Exit Sub
         End If
 

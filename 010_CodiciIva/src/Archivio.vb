@@ -608,7 +608,8 @@ Public Class Archivio
                 End If
                 Me.Visible = True
             Else
-                Me.Close()
+                ' Posted, because from Archivio_Load the form cannot close before it is shown.
+                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             End If
             .Dispose()
         End With

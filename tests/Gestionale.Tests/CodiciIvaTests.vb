@@ -57,9 +57,9 @@ Public Class CodiciIvaTests
         Messaggi(DialogResult.Yes, Sub() f.Close())
         Assert.Equal({"Ordinaria"}, Riletti(cs).Select(Function(c) c.Descrizione))
 
-        ' Chiusa la ricerca senza scelta, l'archivio si chiude.
+        ' Aperto come dal menu e annullata la ricerca, l'archivio si chiude da solo e ShowDialog ritorna.
         Dim g As New CodiciIva.Archivio With {.ConfigurazioniSoftware = cs}
-        Messaggi(DialogResult.Cancel, Sub() g.Show())
+        Assert.Empty(ConFinestra(Of Ricerca.CodiciIva)(Sub(r) Campo(Of Button)(r, "btnAnnulla").PerformClick(), Sub() g.ShowDialog()))
         Assert.True(g.IsDisposed)
     End Sub
 
