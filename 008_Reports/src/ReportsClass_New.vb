@@ -72,7 +72,7 @@ Public Class ImageClass
 
     Public Sub New(ByVal FileName As String)
         If New FunzioniComuni.GestioneFiles().File.TestaEsistenza(FileName) = True Then
-            _Image = System.Drawing.Image.FromFile(FileName)
+            _Image = System.Drawing.Image.FromFile(FileName.Replace("\"c, IO.Path.DirectorySeparatorChar))
             dimWidth = _Image.Width
             dimHeight = _Image.Height
         End If

@@ -268,7 +268,7 @@ Public Class rptStandard
     If HasImage Then
       ' PathImages is joined to the file name as is, so it must end with a path separator.
       If txtImage.Text.Length > 0 AndAlso FunzioniFiles.File.TestaEsistenza(Me.PathImages & txtImage.Text) Then
-        picImage.Image = Drawing.Image.FromFile(Me.PathImages & txtImage.Text)
+        picImage.Image = Drawing.Image.FromFile((Me.PathImages & txtImage.Text).Replace("\"c, IO.Path.DirectorySeparatorChar))
         picImage.Visible = True
       Else
         picImage.Image = Nothing

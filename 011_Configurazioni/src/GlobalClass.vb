@@ -612,7 +612,7 @@ Public Class ImageClass
 
         ' Image.FromFile keeps the file locked until the image is disposed. Both dimensions
         ' are therefore copied out before the Finally block disposes it.
-        _Image = System.Drawing.Image.FromFile(FileName)
+        _Image = System.Drawing.Image.FromFile(FileName.Replace("\"c, IO.Path.DirectorySeparatorChar))
         Try
             dimWidth = _Image.Width
             dimHeight = _Image.Height

@@ -75,7 +75,7 @@ Public Module MyObjDefinition
         Dim BackImage As Image = Nothing
         Dim NomeSfondo As String = My.Computer.FileSystem.CurrentDirectory & "\Sfondo.jpg"
         If IO.File.Exists(NomeSfondo) Then
-            BackImage = System.Drawing.Image.FromFile(NomeSfondo)
+            BackImage = System.Drawing.Image.FromFile(NomeSfondo.Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
         With objControl
             ' Text boxes get this border whether or not an image exists.

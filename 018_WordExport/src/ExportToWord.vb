@@ -636,7 +636,7 @@ Public Class ExportToWord
                 canvas.PixelOffsetMode = PixelOffsetMode.HighQuality
                 canvas.DrawImage(ObjLogo.Image, 0, 0, newImage.Width, newImage.Height)
 
-                newImage.Save(pathLogo)
+                newImage.Save(pathLogo.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
             End If
 

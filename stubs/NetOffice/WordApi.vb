@@ -245,7 +245,7 @@ Namespace NetOffice.WordApi
 
         ' Replaces the selection with the picture.
         Friend Sub AddPicture(fileName As String)
-            Using img = System.Drawing.Image.FromFile(fileName)
+            Using img = System.Drawing.Image.FromFile(fileName.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 Dim v = View(), p = v.Paras(v.ParaAt(Start))
                 Dim run = WordFile.PictureRun(WordFile.PartOf(Doc.Pkg, p), img)
                 v.Replace(Start, [End], "")

@@ -334,7 +334,7 @@ Public Class FatturazioneTests
     End Sub
 
     <Fact>
-    Public Sub OpzioniRegimeBolloLogoPoiScheda()
+    Public Sub OpzioniRegimeBolloLogoPoiSchedaEPdf()
         Dim cs = Prepara()
         Dim Logo = Path.Combine(Path.GetTempPath(), "logo-" & Guid.NewGuid.ToString("N") & ".png")
         Using b As New Bitmap(20, 10)
@@ -366,6 +366,11 @@ Public Class FatturazioneTests
         Dim Altro = C(Of TabPage)(g, "TabItemAltro")
         DirectCast(Altro.Parent, TabControl).SelectedTab = Altro
         Assert.True(C(Of Control)(g, "txtImpostaBollo").Visible, "bollo")
+        ' Il logo scelto entra nel PDF della fattura.
+        Compila(g, Marzo, "1", "Manutenzione|1|100|1")
+        Salva(g)
+        Messaggi(DialogResult.OK, Sub() Premi(g, "PDF"))
+        Assert.Contains("/Subtype/Image", File.ReadAllText(cs.PercorsoFilesPdf & "2024-1.pdf"))
         Chiudi(g)
     End Sub
 
