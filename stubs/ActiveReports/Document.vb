@@ -38,9 +38,13 @@ Namespace DataDynamics.ActiveReports.Document
         Protected Overrides Sub OnPrintPage(e As PrintPageEventArgs)
             MyBase.OnPrintPage(e)
             If Pages Is Nothing OrElse Pages.Count = 0 Then Return
-            e.Graphics.PageUnit = GraphicsUnit.Display
-            e.Graphics.TranslateTransform(-e.PageSettings.HardMarginX, -e.PageSettings.HardMarginY)
-            Pages(_next).Draw(e.Graphics, 100)
+            ' Mono's printer Graphics places text in points and takes a font's size in 1/96 inch
+            ' (20 pt as 26.67) whatever the page unit: drawn in 1/96 inch (points scaled by 0.75),
+            ' text, fonts and lines sit where the exported PDF has them.
+            e.Graphics.PageUnit = GraphicsUnit.Point
+            e.Graphics.ScaleTransform(0.75F, 0.75F)
+            e.Graphics.TranslateTransform(-e.PageSettings.HardMarginX * 0.96F, -e.PageSettings.HardMarginY * 0.96F)
+            Pages(_next).Draw(e.Graphics, 96)
             _next += 1
             e.HasMorePages = _next < Pages.Count
         End Sub
@@ -87,7 +91,7 @@ Namespace DataDynamics.ActiveReports.Document
             End SyncLock
         End Function
 
-        ''' <summary>Draws the page; k is the graphics' units per inch (its DPI in pixels, 100 for Display).</summary>
+        ''' <summary>Draws the page; k is the graphics' units per inch (its DPI in pixels, 96 for the printer).</summary>
         Friend Sub Draw(g As Graphics, k As Single)
             g.SmoothingMode = SmoothingMode.AntiAlias
             For Each it In Items

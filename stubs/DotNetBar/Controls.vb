@@ -153,6 +153,17 @@ Namespace DevComponents.DotNetBar
 
     Public Class SuperTabControlPanel : Inherits TabPage
         Public Property ColorSchemeStyle As eDotNetBarStyle
+
+        ' A page takes the size the layout gives it: its tab control grows to show it whole.
+        Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
+            Dim Owner = TryCast(Parent, TabControl)
+            If Owner IsNot Nothing Then
+                Dim r = Owner.DisplayRectangle
+                If (specified And BoundsSpecified.Width) <> 0 AndAlso width > r.Width Then Owner.Width += width - r.Width
+                If (specified And BoundsSpecified.Height) <> 0 AndAlso height > r.Height Then Owner.Height += height - r.Height
+            End If
+            MyBase.SetBoundsCore(x, y, width, height, specified)
+        End Sub
     End Class
 
     Public Class SuperTabItem

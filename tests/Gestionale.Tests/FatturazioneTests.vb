@@ -369,4 +369,24 @@ Public Class FatturazioneTests
         Chiudi(g)
     End Sub
 
+    ' FAT-13 dalla scheda: il piede fattura si vede tutto nella sua scheda e va nel PDF.
+    <Fact>
+    Public Sub OpzioniDallaSchedaPiedeFatturaNelPdf()
+        Dim cs = Prepara()
+        Dim g = Apri(cs)
+        Dim Visto As Rectangle, Campo As Rectangle
+        ConFinestra(Of Fatturazione.Opzioni)(Sub(o)
+                                                 Dim Schede = C(Of TabControl)(o, "tabDocumenti"), Piede = C(Of Control)(o, "txtPiedeFattura")
+                                                 Visto = Schede.RectangleToScreen(Schede.DisplayRectangle) : Campo = Piede.RectangleToScreen(Piede.ClientRectangle)
+                                                 Piede.Text = "Bonifico su IBAN IT60X0542811101000000123456"
+                                                 Pulsante(o, "OK")
+                                             End Sub, Sub() Premi(g, "OPZIONI"))
+        Assert.True(Visto.Contains(Campo) AndAlso Campo.Height > 20, Visto.ToString & Campo.ToString)
+        Compila(g, Marzo, "1", "Manutenzione|1|100|1")
+        Salva(g)
+        Messaggi(DialogResult.OK, Sub() Premi(g, "PDF"))
+        Assert.Contains("IT60X0542811101000000123456", TestoPdf(cs.PercorsoFilesPdf & "2024-1.pdf"))
+        Chiudi(g)
+    End Sub
+
 End Class
