@@ -1,4 +1,4 @@
-' Stand-in for ComponentOne True DBGrid (C1.Win.C1TrueDBGrid): the grid, a DataGridView in virtual mode over the bound list, columns bound by DataField, with C1's current-row Value/Text, add-new row, in-cell buttons, value translation (text or images), combo lists and C1's edit events.
+' Stand-in for ComponentOne True DBGrid (C1.Win.C1TrueDBGrid): the grid, a DataGridView in virtual mode over the bound list, columns bound by DataField, with C1's current-row Value/Text, add-new row, group footers, in-cell buttons, value translation (text or images), combo lists and C1's edit events.
 Imports System.ComponentModel
 
 Namespace C1.Win.C1TrueDBGrid
@@ -16,18 +16,22 @@ Namespace C1.Win.C1TrueDBGrid
         Public Shadows Event KeyPress As KeyPressEventHandler
 
         Private _row As Integer, _old As Object = DBNull.Value, _updated, _ending, _allowSort, _allowAddNew As Boolean
-        Private _marquee As MarqueeEnum
+        Private _marquee As MarqueeEnum, _dataView As DataViewEnum
         Private _source As Object, _list As IList, _props As PropertyDescriptorCollection
         ''' <summary>Values typed in the add-new row; the record is added to the list when the row is left or UpdateData runs.</summary>
         Private _pending As Dictionary(Of String, Object)
+        ''' <summary>GroupBy view: grid row -> list row (the add-new row is _list.Count), or -(n+1) for the footer of _footers(n); Nothing when rows are the list's.</summary>
+        Private _map As List(Of Integer), _footers As New List(Of KeyValuePair(Of C1DataColumn, List(Of Integer))), _bold As Font
 
         Public Sub New()
             VirtualMode = True ' cells read and write the bound list through CellValueNeeded/CellValuePushed
             AllowUserToAddRows = False
             AllowUserToDeleteRows = False
             AllowUserToResizeRows = False
+            RowTemplate.Height = Font.Height + 2 ' the default row height follows the grid's font
             MultiSelect = False
             Columns = New C1DataColumnCollection(Me)
+            GroupedColumns = New C1DataColumnCollection(Me, True)
             Splits = New SplitCollection(New Split(Me))
             Styles = New GridStyleCollection(Me)
             VScrollBar = New GridScrollBar(Me)
@@ -35,7 +39,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Public Shadows ReadOnly Property Columns As C1DataColumnCollection
-        Public ReadOnly Property GroupedColumns As New C1DataColumnCollection(Nothing)
+        Public ReadOnly Property GroupedColumns As C1DataColumnCollection
         Public ReadOnly Property Splits As SplitCollection
         Public ReadOnly Property Styles As GridStyleCollection
         Public ReadOnly Property VScrollBar As GridScrollBar
@@ -43,8 +47,15 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property Caption As String = ""
         Public Property AllowColSelect As Boolean
         Public Property FlatStyle As FlatModeEnum
-        ''' <summary>GroupBy is accepted; rows are shown flat.</summary>
+        ''' <summary>GroupBy: rows grouped by GroupedColumns, each group followed by a footer row with the grouped column's FooterText and the Sum aggregates; groups are always expanded.</summary>
         Public Property DataView As DataViewEnum
+            Get
+                Return _dataView
+            End Get
+            Set(value As DataViewEnum)
+                _dataView = value : Sync()
+            End Set
+        End Property
         Public Property GroupByAreaVisible As Boolean
         Public Property CellTips As CellTipEnum
         Public Property TabAction As TabActionEnum
@@ -123,7 +134,7 @@ Namespace C1.Win.C1TrueDBGrid
         ''' <summary>Current row: the position in the bound view.</summary>
         Public Property Row As Integer
             Get
-                Return If(CurrentCell IsNot Nothing, CurrentCell.RowIndex, _row)
+                Return If(CurrentCell IsNot Nothing, ListRow(CurrentCell.RowIndex), _row)
             End Get
             Set(value As Integer)
                 _row = value
@@ -131,6 +142,7 @@ Namespace C1.Win.C1TrueDBGrid
                     BeginInvoke(New Action(Sub() Row = value)) ' not while an edit is ending
                     Return
                 End If
+                value = If(_map Is Nothing, value, _map.IndexOf(value))
                 If value < 0 OrElse value >= Rows.Count Then Return
                 Dim c As Integer = If(CurrentCell IsNot Nothing, CurrentCell.ColumnIndex, -1)
                 If c < 0 OrElse Not GridColumns(c).Visible Then
@@ -199,12 +211,42 @@ Namespace C1.Win.C1TrueDBGrid
             Sync()
         End Sub
 
-        ''' <summary>Rows of the grid = records of the list (+ the add-new row).</summary>
+        ''' <summary>Rows of the grid = records of the list (+ the add-new row); in GroupBy view grouped, with the group footers.</summary>
         Friend Sub Sync()
-            Dim n As Integer = RowCount + If(AddRowShown, 1, 0)
+            _map = Nothing : _footers.Clear()
+            If _dataView = DataViewEnum.GroupBy AndAlso GroupedColumns.Count > 0 AndAlso _list IsNot Nothing Then
+                _map = New List(Of Integer)
+                Group(Enumerable.Range(0, _list.Count), 0)
+                If AddRowShown Then _map.Add(_list.Count)
+            End If
+            Dim n As Integer = If(_map Is Nothing, RowCount + If(AddRowShown, 1, 0), _map.Count)
             If GridColumns.Count > 0 AndAlso MyBase.RowCount <> n Then MyBase.RowCount = n
             Invalidate()
         End Sub
+
+        ''' <summary>Groups by GroupedColumns(level), in ascending order of its values, each group followed by its footer.</summary>
+        Private Sub Group(rows As IEnumerable(Of Integer), level As Integer)
+            If level = GroupedColumns.Count Then _map.AddRange(rows) : Return
+            Dim c As C1DataColumn = GroupedColumns(level)
+            For Each g As IGrouping(Of Object, Integer) In rows.GroupBy(Function(r) GetCell(r, c)).OrderBy(Function(x) If(IsDBNull(x.Key), Nothing, x.Key))
+                Group(g, level + 1)
+                _footers.Add(New KeyValuePair(Of C1DataColumn, List(Of Integer))(c, g.ToList))
+                _map.Add(-_footers.Count)
+            Next
+        End Sub
+
+        ''' <summary>List row shown in grid row r; negative for a group footer.</summary>
+        Private Function ListRow(r As Integer) As Integer
+            Return If(_map Is Nothing OrElse r < 0 OrElse r >= _map.Count, r, _map(r))
+        End Function
+
+        ''' <summary>Cell of a footer row: FooterText under its grouped column, the group's sum under a Sum column.</summary>
+        Private Function FooterCell(f As Integer, d As C1DataColumn) As Object
+            Dim g As KeyValuePair(Of C1DataColumn, List(Of Integer)) = _footers(-f - 1)
+            If d Is g.Key Then Return d.GroupInfo.FooterText
+            If d.Aggregate <> AggregateEnum.Sum Then Return DBNull.Value
+            Return g.Value.Select(Function(r) GetCell(r, d)).Where(Function(v) Not IsDBNull(v)).Sum(Function(v) Convert.ToDecimal(v))
+        End Function
 
         Private Function Prop(field As String) As PropertyDescriptor
             Return If(_props Is Nothing OrElse String.IsNullOrEmpty(field), Nothing, _props.Find(field, True))
@@ -236,7 +278,8 @@ Namespace C1.Win.C1TrueDBGrid
                 If _pending Is Nothing Then _pending = New Dictionary(Of String, Object)
                 _pending(d.DataField) = v
             End If
-            If row < Rows.Count Then InvalidateRow(row)
+            If _map IsNot Nothing Then row = _map.IndexOf(row)
+            If row >= 0 AndAlso row < Rows.Count Then InvalidateRow(row)
         End Sub
 
         ''' <summary>Adds the record typed in the add-new row to the list.</summary>
@@ -281,12 +324,13 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Protected Overrides Sub OnCellValueNeeded(e As DataGridViewCellValueEventArgs)
-            If e.ColumnIndex < Columns.Count Then e.Value = GetCell(e.RowIndex, Columns(e.ColumnIndex))
+            Dim r As Integer = ListRow(e.RowIndex)
+            If e.ColumnIndex < Columns.Count Then e.Value = If(r < 0, FooterCell(r, Columns(e.ColumnIndex)), GetCell(r, Columns(e.ColumnIndex)))
             MyBase.OnCellValueNeeded(e)
         End Sub
 
         Protected Overrides Sub OnCellValuePushed(e As DataGridViewCellValueEventArgs)
-            If e.ColumnIndex < Columns.Count Then SetCell(e.RowIndex, Columns(e.ColumnIndex), If(e.Value, DBNull.Value))
+            If e.ColumnIndex < Columns.Count Then SetCell(ListRow(e.RowIndex), Columns(e.ColumnIndex), If(e.Value, DBNull.Value))
             MyBase.OnCellValuePushed(e)
         End Sub
 
@@ -337,8 +381,9 @@ Namespace C1.Win.C1TrueDBGrid
         End Function
 
         Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+            If ListRow(e.RowIndex) < 0 Then e.Cancel = True ' footers are not edited
             MyBase.OnCellBeginEdit(e)
-            _old = GetCell(e.RowIndex, Columns(e.ColumnIndex))
+            _old = GetCell(ListRow(e.RowIndex), Columns(e.ColumnIndex))
             _updated = False
         End Sub
 
@@ -390,14 +435,14 @@ Namespace C1.Win.C1TrueDBGrid
 
         Protected Overrides Sub OnCellClick(e As DataGridViewCellEventArgs)
             MyBase.OnCellClick(e)
-            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.ColumnIndex >= Columns.Count Then Return
+            If ListRow(e.RowIndex) < 0 OrElse e.ColumnIndex < 0 OrElse e.ColumnIndex >= Columns.Count Then Return
             Dim d As C1DisplayColumn = Columns(e.ColumnIndex).Display
             If d.ButtonAlways OrElse d.ButtonText Then RaiseEvent ButtonClick(Me, New ColEventArgs(d))
         End Sub
 
         Protected Overrides Sub OnCellMouseEnter(e As DataGridViewCellEventArgs)
-            If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso e.ColumnIndex < Columns.Count Then
-                Dim a As New FetchCellTipsEventArgs(Columns(e.ColumnIndex).Display, e.RowIndex)
+            If ListRow(e.RowIndex) >= 0 AndAlso e.ColumnIndex >= 0 AndAlso e.ColumnIndex < Columns.Count Then
+                Dim a As New FetchCellTipsEventArgs(Columns(e.ColumnIndex).Display, ListRow(e.RowIndex))
                 RaiseEvent FetchCellTips(Me, a)
                 If a.CellTip IsNot Nothing Then Rows(e.RowIndex).Cells(e.ColumnIndex).ToolTipText = a.CellTip
             End If
@@ -411,6 +456,10 @@ Namespace C1.Win.C1TrueDBGrid
                 e.FormattingApplied = True
                 ' A column colour wins over the even/odd row colours.
                 If Not d.Inner.DefaultCellStyle.BackColor.IsEmpty Then e.CellStyle.BackColor = d.Inner.DefaultCellStyle.BackColor
+                If ListRow(e.RowIndex) < 0 Then
+                    If _bold Is Nothing Then _bold = New Font(e.CellStyle.Font, FontStyle.Bold)
+                    e.CellStyle.Font = _bold
+                End If
             End If
             MyBase.OnCellFormatting(e)
         End Sub
@@ -418,9 +467,9 @@ Namespace C1.Win.C1TrueDBGrid
         ' Translated images and button images are drawn in place of the text.
         Protected Overrides Sub OnCellPainting(e As DataGridViewCellPaintingEventArgs)
             MyBase.OnCellPainting(e)
-            If e.Handled OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.ColumnIndex >= Columns.Count Then Return
+            If e.Handled OrElse ListRow(e.RowIndex) < 0 OrElse e.ColumnIndex < 0 OrElse e.ColumnIndex >= Columns.Count Then Return
             Dim d As C1DataColumn = Columns(e.ColumnIndex)
-            Dim img As Image = d.ImageAt(e.RowIndex)
+            Dim img As Image = d.ImageAt(ListRow(e.RowIndex))
             If img Is Nothing Then Return
             e.Paint(e.CellBounds, DataGridViewPaintParts.All And Not DataGridViewPaintParts.ContentForeground)
             Dim r As Rectangle = Rectangle.Inflate(e.CellBounds, -2, -2)

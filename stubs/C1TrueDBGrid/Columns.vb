@@ -366,25 +366,26 @@ Namespace C1.Win.C1TrueDBGrid
 
     Public Class C1DataColumnCollection
         Inherits Collection(Of C1DataColumn)
-        Private ReadOnly _g As C1TrueDBGrid
-        ''' <summary>g = Nothing for a plain list (GroupedColumns).</summary>
-        Friend Sub New(g As C1TrueDBGrid)
-            _g = g
+        Private ReadOnly _g As C1TrueDBGrid, _grouped As Boolean
+        ''' <summary>grouped: the grid's GroupedColumns, a list whose changes regroup the grid's rows.</summary>
+        Friend Sub New(g As C1TrueDBGrid, Optional grouped As Boolean = False)
+            _g = g : _grouped = grouped
         End Sub
         Protected Overrides Sub InsertItem(index As Integer, item As C1DataColumn)
             MyBase.InsertItem(index, item)
-            If _g Is Nothing Then Return
+            If _grouped Then _g.Sync() : Return
             item.Grid = _g
             item.Inner.SortMode = If(_g.AllowSort, DataGridViewColumnSortMode.Programmatic, DataGridViewColumnSortMode.NotSortable)
             _g.GridColumns.Insert(index, item.Inner)
             _g.Sync()
         End Sub
         Protected Overrides Sub RemoveItem(index As Integer)
-            If _g IsNot Nothing Then _g.GridColumns.Remove(Me(index).Inner) : Me(index).Grid = Nothing
+            If Not _grouped Then _g.GridColumns.Remove(Me(index).Inner) : Me(index).Grid = Nothing
             MyBase.RemoveItem(index)
+            If _grouped Then _g.Sync()
         End Sub
         Protected Overrides Sub ClearItems()
-            While _g IsNot Nothing AndAlso Count > 0
+            While Count > 0
                 RemoveItem(Count - 1)
             End While
             MyBase.ClearItems()

@@ -195,6 +195,8 @@ Public Class FatturazioneTests
         Dim Griglia = C(Of MyDataGrid)(r, "gridFatture")
         Assert.Equal(2, Griglia.RowCount)
         Assert.Equal({1290.0, 1290}, Enumerable.Range(0, 2).Select(Function(i) CDbl(C(Of C1DataColumn)(r, "gridFatture_colTotale").CellValue(i))))
+        ' Sotto le righe, il piede del gruppo con la somma (Aggregate Sum).
+        Assert.Equal("2,580.00", Griglia.Rows(2).Cells(Griglia.Columns.IndexOf(C(Of C1DataColumn)(r, "gridFatture_colTotale"))).FormattedValue)
         Dim Numero As String = Nothing
         ConFinestra(Of Fatturazione.GestioneManuale)(Sub(s)
                                                          Numero = Testo(s, "txtNumero")
