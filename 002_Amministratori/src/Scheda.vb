@@ -540,7 +540,8 @@ Public Class Scheda
         ' The search opens on start only if the archive has rows. With an empty archive, the form
         ' falls back to the steps below.
         If RicercaDaMenu AndAlso GestioneAmministratori.dtArchivio.Rows.Count > 0 Then
-            Call RicercaAmministratore()
+            ' Posted: the search runs once the form is shown, so that cancelling it can close the form.
+            BeginInvoke(New MethodInvoker(AddressOf RicercaAmministratore))
             ' RicercaAmministratore takes over visibility: it shows the form again after a
             ' selection or closes it. Me.Visible = True below must therefore be skipped.
             Exit Sub
@@ -1152,9 +1153,8 @@ Public Class Scheda
                 Me.Visible = True
             Else
                 ' Cancelling the search closes this form. FormClosing then disposes it, asking
-                ' first only if bModifica is still set. Posted, because from Form_Load (search
-                ' from the menu) the form cannot close before it is shown.
-                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
+                ' first only if bModifica is still set.
+                Me.Close()
             End If
             .Dispose()
         End With

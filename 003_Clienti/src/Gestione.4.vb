@@ -417,8 +417,7 @@ Partial Public Class Gestione
 				Visible = True
 			Else
 				bModifica = False
-				' Posted, because from Form_Load (search from the menu) the form cannot close before it is shown.
-				Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
+				Me.Close()
 			End If
 		End With
 		FormRicerca.Dispose()

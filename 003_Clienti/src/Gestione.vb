@@ -1244,7 +1244,8 @@ Partial Public Class Gestione
         ' AndAlso means the row count is read only for a menu search. A menu search against an
         ' archive with no rows falls through to opening the given client or a new record.
         If RicercaDaMenu AndAlso GestioneClienti.dtArchivio.Rows.Count > 0 Then 'Ricerca il cliente selezionato
-            RicercaCliente()
+            ' Posted: the search runs once the form is shown, so that cancelling it can close the form.
+            BeginInvoke(New MethodInvoker(AddressOf RicercaCliente))
         Else
             If CodiceClienteSelezionato > 0 Then 'Gestione cliente immediata
                 ' SelectedIndex = 0 needs at least one item in the list. Items exist only when the

@@ -274,7 +274,8 @@ Public Class Archivio
         ' keeps a freshly opened form from counting as modified.
         bModifica = False
         ' The form opens on the search. If the search is left without a choice, the form closes.
-        FunzioniToolbar("TROVA")
+        ' Posted: the search runs once the form is shown, so that cancelling it can close the form.
+        BeginInvoke(New Action(Sub() FunzioniToolbar("TROVA")))
 
         Me.Visible = True
     End Sub
@@ -608,8 +609,7 @@ Public Class Archivio
                 End If
                 Me.Visible = True
             Else
-                ' Posted, because from Archivio_Load the form cannot close before it is shown.
-                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
+                Me.Close()
             End If
             .Dispose()
         End With

@@ -8,6 +8,7 @@ Public Class AmministratoriTests
     Private Shared Function Apri(ByVal cs As ConfigurazioniSoftware) As Amministratori.Scheda
         Apri = New Amministratori.Scheda With {.ConfigurazioniSoftware = cs, .ShowCompleteTaskbar = True, .RicercaDaMenu = True}
         Apri.Show()
+        Application.DoEvents() ' la ricerca d'apertura parte a form mostrata
     End Function
 
     <Fact>

@@ -46,7 +46,10 @@ Public Class CodiciIvaTests
         Archivio.Save(New CodiceIvaClass With {.Descrizione = "Super ridotta", .HasAliquotaStandard = True})
         ' Si apre sulla ricerca: scelto il codice 1 lo mostra, il codice 1 non si elimina.
         Dim f As New CodiciIva.Archivio With {.ConfigurazioniSoftware = cs}
-        ConFinestra(Of Ricerca.CodiciIva)(Sub(r) Campo(Of Button)(r, "btnOK").PerformClick(), Sub() f.Show())
+        ConFinestra(Of Ricerca.CodiciIva)(Sub(r) Campo(Of Button)(r, "btnOK").PerformClick(), Sub()
+                                                                                          f.Show()
+                                                                                          Application.DoEvents() ' la ricerca parte a form mostrata
+                                                                                      End Sub)
         Assert.Equal("1", Campo(Of Control)(f, "txtCodice").Text)
         Assert.Contains(cs.DescrizioniInLingua(263), Messaggi(DialogResult.OK, Sub() Toolbar(f, "ELIMINA")).Single)
         Toolbar(f, "ULTIMO")
