@@ -20,6 +20,7 @@ Public Class CodiciIvaTests
         Dim cs As ConfigurazioniSoftware = Avvia()
         Dim f As New CodiciIva.Archivio With {.ConfigurazioniSoftware = cs}
         f.Show()
+        Application.DoEvents() ' la ricerca d'apertura, con l'archivio vuoto, non si apre
         Scrivi(f, "Ordinaria", "22")
         Toolbar(f, "SALVA")
         Toolbar(f, "NUOVO")
