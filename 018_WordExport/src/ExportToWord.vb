@@ -391,11 +391,14 @@ Public Class ExportToWord
         ' its running-total row. Afterwards it is unfiltered to list descriptions by descending
         ' taxable amount.
         Dim IvaDv As DataView = New DataView(IvaTb0l, String.Empty, "Imponibile DESC", DataViewRowState.CurrentRows)
+        Dim FattureTotale As Double
 
         For Each riga As DocumentoClass In Fatture
 
             ' Pro forma invoices are left out of the register.
             If riga.IsProForma = False Then
+                ' Each invoice's total enters the grand total once.
+                FattureTotale += riga.TotaleFattura
 
                 ' One register row per VAT breakdown. Bollo and TotaleFattura belong to the
                 ' invoice and are copied onto every one of its breakdown rows.
@@ -445,7 +448,7 @@ Public Class ExportToWord
             DocumentoTarget.Sections(0).Tables.Add(DocumentoBase.Sections(0).Tables(1).Clone())
 
             Dim TotIvaRow As DataRow
-            Dim IvaTotale, RitenutaTotale, BolloTotale, ImportoTotale, FattureTotale As Double
+            Dim IvaTotale, RitenutaTotale, BolloTotale, ImportoTotale As Double
             Dim FtLastCliente As String
 
 
@@ -505,9 +508,6 @@ Public Class ExportToWord
                 End If
 
                 DocumentoTarget.Replace("<<Ft_totale>>", CDbl(objRow("TotaleFattura")).ToString(ConfigurazioniSoftware.GetFormatoNumeri), False, True)
-                ' An invoice's total is shown on each of its breakdown rows but added to the grand
-                ' total once, on its first row.
-                If Index = 0 OrElse CDate(FatturedV(Index - 1)("DataFattura")) <> CDate(objRow("DataFattura")) OrElse CLng(FatturedV(Index - 1)("NumeroFattura")) <> CLng(objRow("NumeroFattura")) Then FattureTotale += CDbl(objRow("TotaleFattura"))
 
                 DocumentoTarget.Replace("<<Ft_ivadescr>>", objRow("DicituraIva").ToString, False, True)
                 ' Single quotes are doubled so a description containing an apostrophe stays a
@@ -804,7 +804,8 @@ Public Class ExportToWord
 
             ' For a payment, the invoice is read to test whether it is pro forma. An invoice paid
             ' in several instalments is listed once, on its first payment.
-            If TypeOf riga Is PagamentoClass AndAlso (ObjFatture.GetByID(DirectCast(riga, PagamentoClass).DataFattura, DirectCast(riga, PagamentoClass).DocumentoID).IsProForma = True OrElse FattureElencate.Add(DirectCast(riga, PagamentoClass).DataFattura & "_" & DirectCast(riga, PagamentoClass).DocumentoID) = False) Then
+            Dim Pagamento As PagamentoClass = TryCast(riga, PagamentoClass)
+            If Pagamento IsNot Nothing AndAlso (ObjFatture.GetByID(Pagamento.DataFattura, Pagamento.DocumentoID).IsProForma = True OrElse FattureElencate.Add(Pagamento.DataFattura & "_" & Pagamento.DocumentoID) = False) Then
                 SelezionatoCheck = False
             ElseIf TypeOf riga Is DocumentoClass AndAlso DirectCast(riga, DocumentoClass).IsProForma = True Then
                 SelezionatoCheck = False
