@@ -17,7 +17,8 @@ Public Class GestioneMail
 
     Private Function Invia(ByVal smtp As SmtpClientClass, ByVal mail As MailObjectClass, ByVal confermaLettura As Boolean, ByVal ssl As Boolean) As String
         Try
-            Using msg As New MailMessage, client As New SmtpClient(smtp.Dominio)
+            ' The attachments are disposed by themselves too: Mono's MailMessage leaves their files open.
+            Using msg As New MailMessage, client As New SmtpClient(smtp.Dominio), allegati As AttachmentCollection = msg.Attachments
                 msg.From = New MailAddress(mail.FromAddress, mail.FromName)
                 For Each a As String In mail.ToAddress.Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                     msg.To.Add(a.Trim)
@@ -26,7 +27,7 @@ Public Class GestioneMail
                 msg.Body = mail.Body
                 msg.IsBodyHtml = mail.BodyIsHtml
                 For Each p As String In mail.Attachments
-                    If p.Length > 0 Then msg.Attachments.Add(New Attachment(p))
+                    If p.Length > 0 Then allegati.Add(New Attachment(p))
                 Next
                 If confermaLettura Then msg.Headers.Add("Disposition-Notification-To", mail.FromAddress)
                 If smtp.Port > 0 Then client.Port = smtp.Port
