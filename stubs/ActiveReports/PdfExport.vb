@@ -33,7 +33,9 @@ Namespace DataDynamics.ActiveReports.Export.Pdf
         End Sub
 
         Private Shared Sub DrawItem(g As XGraphics, it As PageItem, images As Dictionary(Of Image, XImage))
-            Dim r As New XRect(it.X * 72, it.Y * 72, it.W * 72, it.H * 72)
+            ' A line runs from (X, Y) by (W, H), either way; a box may be given a negative size too, and a text starts at (X, Y) whatever the size the report's code gives it.
+            Dim x = it.X * 72, y = it.Y * 72, w = it.W * 72, h = it.H * 72
+            Dim r As New XRect(Math.Min(x, x + w), Math.Min(y, y + h), Math.Abs(w), Math.Abs(h))
             Dim pen As New XPen(XColor.FromArgb(it.Fore.ToArgb()), If(it.Kind = ItemKind.Line, it.Weight, 1)) With {.DashStyle = If(it.Dash, XDashStyle.Dash, XDashStyle.Solid)}
             Select Case it.Kind
                 Case ItemKind.Text
@@ -41,24 +43,23 @@ Namespace DataDynamics.ActiveReports.Export.Pdf
                     If String.IsNullOrEmpty(it.Text) Then Return
                     Dim font As New XFont(it.Font.Name, it.Font.SizeInPoints, CType(it.Font.Style And (FontStyle.Bold Or FontStyle.Italic), XFontStyleEx))
                     Dim brush As New XSolidBrush(XColor.FromArgb(it.Fore.ToArgb()))
-                    If it.W <= 0 Then g.DrawString(it.Text, font, brush, r.X, r.Y, XStringFormats.TopLeft) : Return
+                    If it.W <= 0 Then g.DrawString(it.Text, font, brush, x, y, XStringFormats.TopLeft) : Return
                     ' One-line text keeps the width it was laid out with: squeezed a little if the PDF font runs wider.
                     Dim tw = g.MeasureString(it.Text, font).Width
                     If Not it.Text.Contains(vbLf) AndAlso tw <= r.Width * 1.3 Then
                         Dim sx = If(tw > r.Width, r.Width / tw, 1.0), free = r.Width - tw * sx
                         Dim st = g.Save()
-                        g.TranslateTransform(r.X + If(it.Align = TextAlignment.Right, free, If(it.Align = TextAlignment.Center, free / 2, 0)), r.Y)
+                        g.TranslateTransform(r.X + If(it.Align = TextAlignment.Right, free, If(it.Align = TextAlignment.Center, free / 2, 0)), y)
                         g.ScaleTransform(sx, 1)
                         g.DrawString(it.Text, font, brush, 0, 0, XStringFormats.TopLeft)
                         g.Restore(st)
                         Return
                     End If
                     Dim tf As New XTextFormatter(g) With {.Alignment = {XParagraphAlignment.Left, XParagraphAlignment.Right, XParagraphAlignment.Center, XParagraphAlignment.Justify}(it.Align)}
-                    tf.DrawString(it.Text.Replace(vbCrLf, vbLf), font, brush, New XRect(r.X, r.Y, r.Width, 72000), XStringFormats.TopLeft)
+                    tf.DrawString(it.Text.Replace(vbCrLf, vbLf), font, brush, New XRect(r.X, y, r.Width, 72000), XStringFormats.TopLeft)
                 Case ItemKind.Line
-                    g.DrawLine(pen, r.X, r.Y, r.X + r.Width, r.Y + r.Height)
+                    g.DrawLine(pen, x, y, x + w, y + h)
                 Case ItemKind.Box, ItemKind.Check
-                    r = New XRect(Math.Min(r.X, r.X + r.Width), Math.Min(r.Y, r.Y + r.Height), Math.Abs(r.Width), Math.Abs(r.Height))
                     If it.Ellipse Then
                         g.DrawEllipse(pen, r)
                     ElseIf it.Radius > 0 Then
