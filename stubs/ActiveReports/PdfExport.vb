@@ -33,7 +33,8 @@ Namespace DataDynamics.ActiveReports.Export.Pdf
         End Sub
 
         Private Shared Sub DrawItem(g As XGraphics, it As PageItem, images As Dictionary(Of Image, XImage))
-            ' A line runs from (X, Y) by (W, H), either way; a box may be given a negative size too, and a text starts at (X, Y) whatever the size the report's code gives it.
+            ' A line runs from (X, Y) by (W, H), either way; a box may be given a negative size too (r is normalised),
+            ' and a text starts at (x, y) whatever the size the report's code gives it.
             Dim x = it.X * 72, y = it.Y * 72, w = it.W * 72, h = it.H * 72
             Dim r As New XRect(Math.Min(x, x + w), Math.Min(y, y + h), Math.Abs(w), Math.Abs(h))
             Dim pen As New XPen(XColor.FromArgb(it.Fore.ToArgb()), If(it.Kind = ItemKind.Line, it.Weight, 1)) With {.DashStyle = If(it.Dash, XDashStyle.Dash, XDashStyle.Solid)}
@@ -49,14 +50,14 @@ Namespace DataDynamics.ActiveReports.Export.Pdf
                     If Not it.Text.Contains(vbLf) AndAlso tw <= r.Width * 1.3 Then
                         Dim sx = If(tw > r.Width, r.Width / tw, 1.0), free = r.Width - tw * sx
                         Dim st = g.Save()
-                        g.TranslateTransform(r.X + If(it.Align = TextAlignment.Right, free, If(it.Align = TextAlignment.Center, free / 2, 0)), y)
+                        g.TranslateTransform(x + If(it.Align = TextAlignment.Right, free, If(it.Align = TextAlignment.Center, free / 2, 0)), y)
                         g.ScaleTransform(sx, 1)
                         g.DrawString(it.Text, font, brush, 0, 0, XStringFormats.TopLeft)
                         g.Restore(st)
                         Return
                     End If
                     Dim tf As New XTextFormatter(g) With {.Alignment = {XParagraphAlignment.Left, XParagraphAlignment.Right, XParagraphAlignment.Center, XParagraphAlignment.Justify}(it.Align)}
-                    tf.DrawString(it.Text.Replace(vbCrLf, vbLf), font, brush, New XRect(r.X, y, r.Width, 72000), XStringFormats.TopLeft)
+                    tf.DrawString(it.Text.Replace(vbCrLf, vbLf), font, brush, New XRect(x, y, r.Width, 72000), XStringFormats.TopLeft)
                 Case ItemKind.Line
                     g.DrawLine(pen, x, y, x + w, y + h)
                 Case ItemKind.Box, ItemKind.Check
