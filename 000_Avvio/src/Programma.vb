@@ -51,6 +51,8 @@ Public Module Programma
         Next
 
         cs.frmAvvio = New MenuPrincipale With {.ConfigurazioniSoftware = cs}
+        ' Controllo automatico degli aggiornamenti (prima del menu, con la licenza valida).
+        If cs.CurrentUser.Trial.Validita <> ControlloTrialResult.Disabled Then Call New SoftwareUpdate With {.ConfigurazioniSoftware = cs}.CheckForNewUpdates()
         Return cs
     End Function
 

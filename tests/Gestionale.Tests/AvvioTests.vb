@@ -18,6 +18,20 @@ Public Class AvvioTests
     End Sub
 
     <Fact>
+    Public Sub ControlloAggiornamentiDopo180GiorniSenzaSito()
+        Dim cs As ConfigurazioniSoftware = Avvia()
+        cs.CurrentOptions.DataTestAggiornamenti = Now.AddDays(-200)
+        cs.CurrentOptions.Save()
+        Threading.Thread.Sleep(1200)
+        Dim Testi = ConRisposta(DialogResult.No, Sub() cs = Avvio.Programma.Inizializza())
+        Assert.StartsWith("Attenzione|" & cs.DescrizioniInLingua(179), Testi.Single)
+        ' Con No la data del controllo è salvata: l'avvio dopo non chiede più.
+        Threading.Thread.Sleep(1200)
+        Assert.Empty(ConRisposta(DialogResult.No, Sub() cs = Avvio.Programma.Inizializza()))
+        Assert.Equal(Today, cs.CurrentOptions.DataTestAggiornamenti.Date)
+    End Sub
+
+    <Fact>
     Public Sub MessaggioChiusoDaConRisposta()
         Dim Testi = ConRisposta(DialogResult.Yes, Sub() Assert.Equal(DialogResult.Yes, MessageBox.Show("Prova?", "T", MessageBoxButtons.YesNo)))
         Assert.Equal("T|Prova?", Assert.Single(Testi))
