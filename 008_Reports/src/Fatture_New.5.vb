@@ -799,14 +799,15 @@ Partial Public Class Fatture_New
         'Scorciatoia per escludere PageFooter dal PageStd
         If PageFooter1.Visible Then
             ' FooterMaxHeight was reset at the start of this handler, so it only holds this page
-            ' footer's height. If the detail is shorter than the footer, the footer height is
-            ' added back. Otherwise the difference is removed: a 4 in detail with a 1 in footer
-            ' takes 3 in off DetailHeight.
+            ' footer's height. If the detail's design height is below the footer's, the footer
+            ' height is added back. Otherwise the difference is removed: a 4 in detail with a 1 in
+            ' footer takes 3 in off DetailHeight. The design height is read, not Detail1.Height,
+            ' which still holds the previous record's height set below.
             FooterMaxHeight += PageFooter1.Height
-            If Detail1.Height - FooterMaxHeight < 0 Then
+            If Detail1DesignHeight - FooterMaxHeight < 0 Then
                 DetailHeight += FooterMaxHeight
             Else
-                DetailHeight -= Detail1.Height - FooterMaxHeight
+                DetailHeight -= Detail1DesignHeight - FooterMaxHeight
             End If
         End If
         ' Detail1 is sized from the dimensioning field so that the detail fills the page space

@@ -139,6 +139,11 @@ Partial Public Class Fatture_New
   Private PageStdWidth As Single = 0
   Private FooterMaxHeight As Single = 0
   ''' <summary>
+  ''' Detail1's height from the designer. Detail1_Format sets Detail1.Height for each record, so it
+  ''' reads this one where it needs the section's own height.
+  ''' </summary>
+  Private ReadOnly Detail1DesignHeight As Single
+  ''' <summary>
   ''' All of these default to False, so nothing they gate is printed until they are set.
   ''' </summary>
   Private QtaPrint As Boolean = False
@@ -180,6 +185,7 @@ Partial Public Class Fatture_New
   ''' </summary>
   Public Sub New()
     InitializeComponent()
+    Detail1DesignHeight = Detail1.Height
   End Sub
 
   ''' <summary>

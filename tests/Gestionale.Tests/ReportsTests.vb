@@ -138,6 +138,21 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub DueFattureConPiedeInUnPdfComeCiascunaDaSola()
+        Dim cs = Avvia()
+        cs.CurrentOptions.PiedeFattura = "Piede di prova"
+        cs.CurrentOptions.Save()
+        Dim Cliente = NuovoCliente(cs, "Condominio Le Rose", "Torino")
+        Dim Prima = NuovaFattura(cs, Cliente), Seconda = NuovaFattura(cs, Cliente)
+        Dim Lotto = Path.GetFullPath(cs.PercorsoFilesPdf & "lotto.pdf"), Sola = Path.GetFullPath(cs.PercorsoFilesPdf & "sola.pdf")
+        ConRisposta(DialogResult.OK, Sub() StampaFatture(cs, ReportConfig_New.valTipoDiStampa.Pdf, Lotto, Prima, Seconda))
+        ConRisposta(DialogResult.OK, Sub() StampaFatture(cs, ReportConfig_New.valTipoDiStampa.Pdf, Sola, Seconda))
+        ' La seconda fattura del lotto ha righe, totali e piede dove li ha stampata da sola.
+        Dim Righe = Function(t As String) Text.RegularExpressions.Regex.Replace(t, "[ \t]+", " ").Trim
+        Assert.Equal(Righe(TestoPdf(Sola).Split(ChrW(12))(0)), Righe(TestoPdf(Lotto).Split(ChrW(12))(1)))
+    End Sub
+
+    <Fact>
     Public Sub ElencoERubricaClienti()
         Dim cs = Avvia()
         NuovoCliente(cs, "Condominio Le Rose", "Torino")
