@@ -133,7 +133,7 @@ Public Class DipendentiSeleziona
             If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
                 Call ConfigurazioniSoftware.Help_Avvia
             Else
-                Call ConfigurazioniSoftware.Help_Avvia
+                Call ConfigurazioniSoftware.Help_Avvia("Appointment Management")
             End If
         End If
     End Sub
