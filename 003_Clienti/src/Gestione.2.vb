@@ -125,6 +125,7 @@ Partial Public Class Gestione
 
         ' The tab width is the widest right edge among the inner panels plus a scaled margin. For
         ' example, a widest edge of 600 with a factor of 1.5 gives 600 + 15 = 615.
+        panelIva.Left = CInt(panelFatturazioneRow1.Left + panelFatturazioneRow1.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         Dim nAppW As Integer = panelAnagraficaRow1.Width
         nAppW = Math.Max(nAppW, panelAnagraficaRow2.Width)
         nAppW = Math.Max(nAppW, panelAnagraficaRow3.Width)
@@ -141,7 +142,6 @@ Partial Public Class Gestione
         nAppH = Math.Max(nAppH, panelPagamentoDescrizione.Top + panelPagamentoDescrizione.Height)
         tabScheda.Height = CInt(nAppH + 50 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
 
-        panelIva.Left = CInt(panelFatturazioneRow1.Left + panelFatturazioneRow1.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         panelFatturazioneMesi.Left = CInt(panelFatturazioneGiorni.Left + panelFatturazioneGiorni.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         lblIvaPerc.Left = CInt(txtIvaAliquota.Left + txtIvaAliquota.Width + 5 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         optCorpoFatturaPersonalizzato.Left = CInt(optCorpoFatturaStandard.Left + optCorpoFatturaStandard.Width + 20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
