@@ -48,7 +48,7 @@ Partial Public Class Gestione
             panelFatturaElettronica.Visible = True
             ' The PEC choice is offered only to companies.
             optPecAzienda.Visible = optAnagraficaSoggettoAzienda.Checked
-            txtPecAzienda.Visible = optAnagraficaSoggettoAzienda.Checked
+            txtPecAzienda.Visible = optAnagraficaSoggettoAzienda.Checked AndAlso optPecAzienda.Checked
             lblRagioneSociale.Text = ConfigurazioniSoftware.DescrizioniInLingua(30) 'Ragione Sociale
             ' Public administration is forced onto the recipient-code option, relabelled as office
             ' reference. Other types get the standard label back when switching away.
