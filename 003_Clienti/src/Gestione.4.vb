@@ -235,9 +235,9 @@ Partial Public Class Gestione
 				txtCodice.Text = cliente.Codice.ToString.Trim
 
 				With cmbArchivioRiferimento
-					' FindString matches items that begin with the text. A name that is a prefix
-					' of an existing entry is therefore not added.
-					If .FindString(.Text.Trim) = -1 Then
+					' FindStringExact matches whole items only. A name that is a prefix of an
+					' existing entry is therefore still added.
+					If .FindStringExact(.Text.Trim) = -1 Then
 						.Items.Add(.Text.Trim)
 						.AutoCompleteSource = AutoCompleteSource.ListItems
 					End If
