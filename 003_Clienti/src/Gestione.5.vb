@@ -396,9 +396,9 @@ Partial Public Class Gestione
         If Me.VisualizzaPagamenti AndAlso AnniDefiniti.Count > 0 Then
 
             Dim AData As DateTime = DateAdd(DateInterval.Month, -Me.ConfigurazioniSoftware.CurrentOptions.ClientiVisualizzaSituazionePagamentiPerMesi, Now)
-            ' The call gets 1 and the last defined year minus 2 as its first pair, and the current
-            ' month and year as its second. If the last year is Y, loading starts from Y-2.
-            Dim PagTmp As List(Of PagamentoClass) = Me.GestionePagamenti.Load(1, AnniDefiniti.Item(AnniDefiniti.Count - 1) - 2, Now.Month, Now.Year, True, 0)
+            ' The call gets the month and year of AData as its first pair, and the current
+            ' month and year as its second, so loading covers the configured number of months.
+            Dim PagTmp As List(Of PagamentoClass) = Me.GestionePagamenti.Load(AData.Month, AData.Year, Now.Month, Now.Year, True, 0)
             For Each Pagamento As PagamentoClass In PagTmp
                 ' Each new client enters both dictionaries together, starting at state 0.
                 If Not Me.PagamentiList.ContainsKey(Pagamento.ClienteID) Then
@@ -411,12 +411,12 @@ Partial Public Class Gestione
                     ' Red is final: once a client is 2, its later items are not checked.
                     If Me.PagamentiSituazioneList.Item(Pagamento.ClienteID) <> 2 Then
                         ' With GiorniInsoluti 30 and ClientiPagamentiOrange 10: an item due 40
-                        ' days ago sets 2, one due 5 days ago or not yet due sets 1, and one due
-                        ' 20 days ago leaves the state as it is. Nothing here lowers a state, so 1
+                        ' days ago sets 2, one due 20 days ago sets 1, and one due 5 days ago or
+                        ' not yet due leaves the state as it is. Nothing here lowers a state, so 1
                         ' never returns to 0.
                         If DateDiff(DateInterval.Day, Pagamento.DataScadenza, Now.Date) >= Me.ConfigurazioniSoftware.CurrentOptions.Fattura_Pagamenti_GiorniInsoluti Then
                             Me.PagamentiSituazioneList.Item(Pagamento.ClienteID) = 2
-                        ElseIf DateDiff(DateInterval.Day, Pagamento.DataScadenza, Now.Date) < Me.ConfigurazioniSoftware.CurrentOptions.ClientiPagamentiOrange Then
+                        ElseIf DateDiff(DateInterval.Day, Pagamento.DataScadenza, Now.Date) >= Me.ConfigurazioniSoftware.CurrentOptions.ClientiPagamentiOrange Then
                             Me.PagamentiSituazioneList.Item(Pagamento.ClienteID) = 1
                         End If
                     End If
