@@ -571,8 +571,8 @@ Public Class GestioneAntennaImpianto
             .PosizioneRiga = lblIpTvDataAttivazione.PosizioneRiga
             .PosizioneColonna = lblIpTvDataAttivazione.PosizioneColonna + 1
             ' A real date switches the picker to Short format. Otherwise the picker shows
-            ' NoDataValue through a custom format. The picker still holds a Value underneath, and
-            ' that Value is what OK saves.
+            ' NoDataValue through a custom format. The picker still holds a Value underneath, but
+            ' OK saves it only when the picker is in Short format.
             If Not (AntennaImpianto.IpTvDataAttivazione = New Date()) Then
                 .Format = DateTimePickerFormat.Short
                 .Value = AntennaImpianto.IpTvDataAttivazione
@@ -976,12 +976,12 @@ Public Class GestioneAntennaImpianto
             .IpStatico = cmbIpStatico.Text
             .HasIpTv = chkHasIpTv.Checked
             .IpTvSeriale = txtIpTvSeriale.Text
-            .IpTvDataAttivazione = txtIpTvDataAttivazione.Value.Date
-            .IpTvDataScadenza = txtIpTvDataScadenza.Value.Date
+            .IpTvDataAttivazione = If(txtIpTvDataAttivazione.Format = DateTimePickerFormat.Short, txtIpTvDataAttivazione.Value.Date, New Date())
+            .IpTvDataScadenza = If(txtIpTvDataScadenza.Format = DateTimePickerFormat.Short, txtIpTvDataScadenza.Value.Date, New Date())
 
             .VoipUserID = txtVoipUserID.Text.Trim
             .VoipPassword = txtVoipPassword.Text.Trim
-            .VoipDataAttivazione = txtVoipDataAttivazione.Value.Date
+            .VoipDataAttivazione = If(txtVoipDataAttivazione.Format = DateTimePickerFormat.Short, txtVoipDataAttivazione.Value.Date, New Date())
             .VoipTipoApparecchio = cmbVoipTipoApparecchio.Text.Trim
             .VoipNumeroProvenienza = txtVoipNumeroProvenienza.Text.Trim
             .VoipOperatoreProvenienza = cmbVoipOperatoreProvenienza.Text.Trim
