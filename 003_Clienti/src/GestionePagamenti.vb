@@ -445,9 +445,9 @@ Public Class GestionePagamenti
         Dim ToolBarButton_Tag As String = e.Button.Tag.ToString
         If ToolBarButton_Tag = "HELP" Then
             If Me.ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
-                Me.ConfigurazioniSoftware.Help_Avvia("Ricerca Fattura")
+                Me.ConfigurazioniSoftware.Help_Avvia("Gestione Pagamenti ed Acconti su Clienti")
             Else
-                Me.ConfigurazioniSoftware.Help_Avvia("Invoice Search")
+                Me.ConfigurazioniSoftware.Help_Avvia("Client Payment")
             End If
             Exit Sub
         End If
