@@ -200,7 +200,7 @@ Public Class Visite_Advanced
             If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
                 ConfigurazioniSoftware.Help_Avvia("")
             Else
-                ConfigurazioniSoftware.Help_Avvia("")
+                ConfigurazioniSoftware.Help_Avvia("Appointment Management")
             End If
             Exit Sub
         End If
@@ -609,6 +609,9 @@ Public Class Visite_Advanced
             With Row
                 If .Item("ID") IsNot DBNull.Value Then
                     VisitaStandard.ID = CInt(.Item("ID"))
+                End If
+                If .Item("Periodicita") Is DBNull.Value Then
+                    Continue For
                 End If
                 ' Periodicita is read without a DBNull check, so every row reaching this point
                 ' must have a frequency.
