@@ -1097,8 +1097,8 @@ Partial Public Class FattureElettroniche
                 ' shows the name.
                 panelLimiti_txtClienteSelezionatoID.Text = .RowCliente("Codice").ToString
                 panelLimiti_txtClienteSelezionato.Text = .RowCliente("RagioneSociale").ToString
-                Me.Visible = True
             End If
+            Me.Visible = True
             .Dispose()
         End With
     End Sub
@@ -1133,8 +1133,8 @@ Partial Public Class FattureElettroniche
             If .bSeleziona Then
                 panelLimiti_txtAmministratoreSelezionatoID.Text = .RowRicerca("Codice").ToString
                 panelLimiti_txtAmministratoreSelezionato.Text = .RowRicerca("Descrizione").ToString
-                Me.Visible = True
             End If
+            Me.Visible = True
             .Dispose()
         End With
     End Sub
@@ -1157,6 +1157,7 @@ Partial Public Class FattureElettroniche
                     .ConfigurazioniSoftware = ConfigurazioniSoftware
                     .GridToExport = gridFatture
                     .ShowDialog()
+                    .Dispose()
                 End With
                 Me.Visible = True
             Case "OPZIONI"
@@ -1164,6 +1165,7 @@ Partial Public Class FattureElettroniche
                 With objRicercaAvanzata_Opzioni
                     .ConfigurazioniSoftware = ConfigurazioniSoftware
                     .ShowDialog()
+                    .Dispose()
                 End With
                 ' Visibility is re-evaluated after the options dialog. It still needs a reference
                 ' found by an earlier search.
