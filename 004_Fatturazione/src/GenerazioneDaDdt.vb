@@ -1310,6 +1310,8 @@ Public Class GenerazioneDaDdt
     ''' Other clients get status 0.
     ''' </summary>
     Private Sub GetSituazionePagamenti()
+        PagamentiScadutiList.Clear()
+        PagamentiSituazioneList.Clear()
         Dim ListAnni As List(Of Int32) = ConfigurazioniSoftware.GetAnniDefiniti
         If ListAnni.Count > 0 Then
             DateAdd(DateInterval.Month, -ConfigurazioniSoftware.CurrentOptions.ClientiVisualizzaSituazionePagamentiPerMesi, Now)
