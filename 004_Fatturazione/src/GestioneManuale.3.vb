@@ -66,11 +66,14 @@ Partial Public Class GestioneManuale
         ' Once set, this flag stays true here. Only the first keystroke that differs from OldValue
         ' matters, ignoring case and leading or trailing spaces. For example, "abc " against "ABC"
         ' does not count as a change.
+        ' The comparison is queued so that it runs once the key has been applied to the field.
         If Not bModifica Then
-            'tolgo gli spazi finali e iniziali e il WhiteSpace. Metto in maiuscolo
-            If MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                bModifica = True
-            End If
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 'tolgo gli spazi finali e iniziali e il WhiteSpace. Metto in maiuscolo
+                                                 If MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
+                                                     bModifica = True
+                                                 End If
+                                             End Sub))
         End If
     End Sub
 
