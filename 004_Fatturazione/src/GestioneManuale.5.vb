@@ -108,8 +108,8 @@ Partial Public Class GestioneManuale
 
                     Me.bModifica = True
                 End If
-                Me.Visible = True
             End If
+            Me.Visible = True
             .Dispose()
         End With
     End Sub
