@@ -378,7 +378,7 @@ Partial Public Class GestioneManuale
 
                 ' The same visibility condition as the payment block above. When payments are
                 ' hidden, TotImportoFattura stays 0 and no comparison is made.
-                If VisualizzaPagamenti AndAlso Me.gridPagamenti.Visible AndAlso TotImportoFattura <> dtDocumento.TotaleFattura Then
+                If VisualizzaPagamenti AndAlso Me.gridPagamenti.Visible AndAlso Math.Round(TotImportoFattura, 2) <> Math.Round(dtDocumento.TotaleFattura, 2) Then
                     Select Case MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(281) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(188), ConfigurazioniSoftware.DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                         Case DialogResult.No
                             Me.Cursor = Windows.Forms.Cursors.Default
