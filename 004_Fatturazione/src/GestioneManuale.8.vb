@@ -44,13 +44,13 @@ Partial Public Class GestioneManuale
             ' A code above 0 means the description matched a material. Quantity and amounts are
             ' reset to 0, so the line adds nothing until a quantity is entered.
             If materiale.Codice > 0 Then
-                RicalcolaImporti()
                 gridMateriali_colCodice.Text = materiale.Codice.ToString
                 gridMateriali_colImportoUnitario.Value = materiale.ImportoUnitario
                 gridMateriali_colQuantita.Value = 0
                 gridMateriali_colImportoTotale.Value = 0
                 gridMateriali_colImportoNetto.Value = 0
                 gridMateriali_colCodiceIva.Value = materiale.CodiceIva
+                RicalcolaImporti()
             Else
                 ' An unknown description stays as free text with no material code.
                 gridMateriali_colCodice.Value = DBNull.Value
@@ -251,12 +251,21 @@ Partial Public Class GestioneManuale
             End If
             bModifica = True
         End If
-        For Each riga In dtImportiGrid.Rows
-            total1 += DirectCast(riga("Imponibile"), Double)
-            total2 += DirectCast(riga("ImportoIva"), Double)
+        Dim grid As C1TrueDBGrid = CType(sender, C1TrueDBGrid)
+        For intRow As Integer = 0 To grid.RowCount - 1
+            total1 += CDbl(gridImporti_colImponibile.CellValue(intRow))
+            If intRow = grid.Row Then
+                total2 += CDbl(gridImporti_colIva.Value)
+            Else
+                total2 += CDbl(gridImporti_colIva.CellValue(intRow))
+            End If
             ' Withholding counts toward the total only while the box is checked.
             If chkRitenuta.Checked Then
-                total3 += DirectCast(riga("ImportoRitenuta"), Double)
+                If intRow = grid.Row Then
+                    total3 += CDbl(gridImporti_colRitenuta.Value)
+                Else
+                    total3 += CDbl(gridImporti_colRitenuta.CellValue(intRow))
+                End If
             End If
         Next
         spb = 0
