@@ -337,8 +337,9 @@ Public Class InviaEmail_Allegati
         oSelMultipla.PossibleSelections = PossibleSelections
         oSelMultipla.ShowDialog()
         If oSelMultipla.HasSelezione Then
-            ' Keys are added only when the selection dialog reports a selection, and they are
-            ' appended to the keys already held; only a change of type empties the list.
+            ' Keys are taken only when the selection dialog reports a selection, and they
+            ' replace the keys already held.
+            SelectedKeys.Clear()
             For Each sKeySel As String In oSelMultipla.KeySelezioni
                 SelectedKeys.Add(sKeySel)
             Next
