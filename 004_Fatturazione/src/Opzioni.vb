@@ -1698,9 +1698,9 @@ Partial Public Class Opzioni
 
     Private Sub Form_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If e.KeyChar = Chr(Keys.Return) Then
-            ' Enter moves focus the way Tab does, except in txtPiedeFattura, where it is left to
-            ' the multiline box.
-            If Me.ActiveControl IsNot Me.txtPiedeFattura Then System.Windows.Forms.SendKeys.Send(vbTab)
+            ' Enter moves focus the way Tab does, except in the multiline footer boxes, where it
+            ' is left to the box.
+            If Me.ActiveControl IsNot Me.txtPiedeFattura AndAlso Me.ActiveControl IsNot Me.txtPiedeProforma AndAlso Me.ActiveControl IsNot Me.txtPiedeDdt AndAlso Me.ActiveControl IsNot Me.txtPiedeFatturaPdf Then System.Windows.Forms.SendKeys.Send(vbTab)
         End If
     End Sub
 
@@ -1883,6 +1883,7 @@ Partial Public Class Opzioni
                         ' an image throws and lands in the catch before anything is copied. img is
                         ' not used after this line.
                         Dim img As System.Drawing.Image = Drawing.Image.FromFile(.FileName)
+                        img.Dispose()
                         Dim sLogo As String
                         sLogo = IO.Path.GetFileName(.FileName)
                         ' A file of the same name already in the folder is left in place. The
@@ -2051,6 +2052,7 @@ Partial Public Class Opzioni
                 If .FileName <> String.Empty Then
                     Try
                         Dim img As System.Drawing.Image = Drawing.Image.FromFile(.FileName)
+                        img.Dispose()
 
                         Dim sLogo As String
                         sLogo = IO.Path.GetFileName(.FileName)
@@ -2113,6 +2115,7 @@ Partial Public Class Opzioni
                 If .FileName <> String.Empty Then
                     Try
                         Dim img As System.Drawing.Image = Drawing.Image.FromFile(.FileName)
+                        img.Dispose()
 
                         Dim sLogo As String
                         sLogo = IO.Path.GetFileName(.FileName)
@@ -2173,6 +2176,7 @@ Partial Public Class Opzioni
                 If .FileName <> String.Empty Then
                     Try
                         Dim img As System.Drawing.Image = Drawing.Image.FromFile(.FileName)
+                        img.Dispose()
 
                         Dim sLogo As String
                         sLogo = IO.Path.GetFileName(.FileName)
@@ -2231,6 +2235,7 @@ Partial Public Class Opzioni
                 If .FileName <> String.Empty Then
                     Try
                         Dim img As System.Drawing.Image = Drawing.Image.FromFile(.FileName)
+                        img.Dispose()
 
                         Dim sLogo As String
                         sLogo = IO.Path.GetFileName(.FileName)
