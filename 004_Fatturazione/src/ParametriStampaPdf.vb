@@ -348,6 +348,7 @@ Partial Public Class ParametriStampaPdf
             txtPercorso.Text = dialog.SelectedPath & "\"
         End If
 
+        dialog.Dispose()
         dialog = Nothing
 
     End Sub
