@@ -86,10 +86,10 @@ Partial Public Class ExportToExcel
                 ' *************************************
                 ExcelFunctions.FormatCell(.Cells(nRiga, nColonna), ExcelEnum.tFormat.Font_Bold)
                 ' A1-style addresses are 1-based while Cells is 0-based, hence nRiga + 1. The
-                ' merge spans Columns.Count - 1 columns: with nColonna 0, nRiga 0 and 5 columns
-                ' this gives "A1:D1".
+                ' merge spans the exported columns: with nColonna 0, nRiga 0 and 5 exported columns
+                ' this gives "A1:E1".
                 .Range(ExcelFunctions.StringaColonna(nColonna) & (nRiga + 1).ToString & ":" & _
-                            ExcelFunctions.StringaColonna(nColonna + GridToExport.Columns.Count - 2) & (nRiga + 1).ToString).Merge()
+                            ExcelFunctions.StringaColonna(nColonna + GridToExport.Columns.Cast(Of C1DataColumn).Count(AddressOf Esportata) - 1) & (nRiga + 1).ToString).Merge()
                 nRiga += 1
             End If
 
