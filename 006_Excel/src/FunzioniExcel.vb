@@ -188,6 +188,7 @@ Public Class FunzioniExcel
 
         Finally
             Workbookview.ReleaseLock()
+            Workbookview.Dispose()
         End Try
     End Sub
 
