@@ -624,7 +624,7 @@ Public Class Amministratori
                     ' The hidden combo shows the sort column, so FindString in "initial text" mode
                     ' matches the start of that column, in the same row order as the grid.
                     .DisplayMember = strEsitoSort
-                    .SelectedIndex = 0
+                    If .Items.Count > 0 Then .SelectedIndex = 0
                 End With
 
                 'Azione completamente non standard dovuta alla non perfetta chiarezza di programmazione del controllo (Visual Basic)
@@ -710,6 +710,8 @@ Public Class Amministratori
             e.Handled = True
         Else
             ' An accepted character is not discarded, so the text box still receives it.
+            ' The search text ends with the character actually typed.
+            strRicerca = txtRicerca.Text & e.KeyChar
             cmbRicerca.Focus()
         End If
         If bRicerca Then
