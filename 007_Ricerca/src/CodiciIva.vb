@@ -385,7 +385,9 @@ Inherits Configurazioni.MyForm
             With cmbRicerca
                 .DisplayMember = strDalmenoRicerca
                 ' Each re-sort clears the search and goes back to the first row.
-                .SelectedIndex = 0
+                If .Items.Count > 0 Then
+                    .SelectedIndex = 0
+                End If
             End With
 
             Me.gridRicerca.AllowColSelect = False
@@ -439,10 +441,8 @@ Inherits Configurazioni.MyForm
                             Me.bRicerca = True
                             Me.bAccettaChar = True
                             ' KeyDown runs before the character reaches the textbox, so strRicerca
-                            ' is built by hand as the current text plus the key. ChrW of the key
-                            ' code gives the upper-case letter, which still matches because
-                            ' FindString ignores case.
-                            strRicerca = txtRicerca.Text & ChrW(e.KeyCode)
+                            ' is completed in KeyPress as the current text plus the typed character.
+                            strRicerca = txtRicerca.Text
                     End Select
             End Select
         End If
@@ -459,6 +459,10 @@ Inherits Configurazioni.MyForm
 
         If Me.bRicerca Then
             Dim iIndexRicerca As Integer
+
+            If bAccettaChar AndAlso Not Char.IsControl(e.KeyChar) Then
+                strRicerca = txtRicerca.Text & e.KeyChar
+            End If
 
             iIndexRicerca = cmbRicerca.FindString(strRicerca)
 
