@@ -494,9 +494,8 @@ Public Class Fatture
                             Me.bRicerca = True
                             Me.bAccettaChar = True
                             ' KeyPress fires before the character reaches the box, so the
-                            ' search string is built here from the key code. Letter key codes
-                            ' give upper-case characters, and FindString ignores case.
-                            Me.strRicerca = Me.txtRicerca.Text + ChrW(e.KeyCode)
+                            ' search string is completed there from the typed character.
+                            Me.strRicerca = Me.txtRicerca.Text
                     End Select
             End Select
         End If
@@ -515,6 +514,7 @@ Public Class Fatture
 
         ' On a prefix with no match, the selection stays on the last selected row.
         If Me.bRicerca Then
+            If Me.bAccettaChar Then Me.strRicerca = Me.txtRicerca.Text & e.KeyChar
             X = Me.cmbRicerca.FindString(strRicerca)
             If X = -1 Then
                 If oldRowSelected <> -1 Then Me.cmbRicerca.SelectedIndex = oldRowSelected
