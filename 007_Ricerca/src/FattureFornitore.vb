@@ -330,7 +330,7 @@ Public Class FattureFornitore
 
             With cmbRicerca
                 .DisplayMember = strSort
-                .SelectedIndex = 0
+                If .Items.Count > 0 Then .SelectedIndex = 0
             End With
             gridRicerca.AllowColSelect = False
         End If
@@ -381,9 +381,9 @@ Public Class FattureFornitore
                             bRicerca = True
                             bAccettaChar = True
                             ' KeyDown fires before KeyPress adds the character, so the text to
-                            ' match is built here from the key code. FindString matches as a
-                            ' prefix and ignores case.
-                            strRicerca = txtRicerca.Text & ChrW(CInt(e.KeyCode))
+                            ' match is completed in KeyPress from the typed character. FindString
+                            ' matches as a prefix and ignores case.
+                            strRicerca = txtRicerca.Text
                     End Select
             End Select
         End If
@@ -396,6 +396,7 @@ Public Class FattureFornitore
         ' Characters go into the text box only when KeyDown allowed it.
         If Not bAccettaChar Then e.Handled = True
 
+        If bRicerca AndAlso bAccettaChar Then strRicerca = txtRicerca.Text & e.KeyChar
         If bRicerca Then
             Dim i As Integer = cmbRicerca.FindString(strRicerca)
             If i = -1 Then
@@ -438,6 +439,7 @@ Public Class FattureFornitore
     Private Sub btnOK_Click(sender As Object, e As EventArgs)
         ' The returned row comes from the view in its current sort order, at the last index the
         ' combo selected, which is 0 at start.
+        If dvRicerca.Count = 0 Then Exit Sub
         RowFattura = dvRicerca(oldRowSelected).Row
         bSeleziona = True
         Close()
