@@ -542,7 +542,7 @@ Public Class Fornitori
                     ' The hidden combo displays the sort field, so the FindString search in Codice
                     ' mode matches typed text against the column the grid is sorted by.
                     .DisplayMember = CurrentSortingField
-                    .SelectedIndex = 0
+                    If .Items.Count > 0 Then .SelectedIndex = 0
                 End With
                 gridRicerca.AllowColSelect = False
 
@@ -619,10 +619,10 @@ Public Class Fornitori
                                 (e.KeyCode >= System.Windows.Forms.Keys.NumPad0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.NumPad9) Then
                                     strRicerca = txtRicerca.Text & ChrW(e.KeyValue)
                                 Else
-                                    ' The first character of the key name is appended, so letters
-                                    ' are always upper case regardless of Shift. The LIKE match
-                                    ' ignores case while the table's CaseSensitive is False, which
-                                    ' is its default.
+                                    ' The first character of the key name is appended here, and
+                                    ' KeyPress then replaces it with the character actually typed.
+                                    ' The LIKE match ignores case while the table's CaseSensitive
+                                    ' is False, which is its default.
                                     strRicerca = txtRicerca.Text & CType(e.KeyCode.ToString, Char)
                                 End If
                             End If
@@ -641,9 +641,11 @@ Public Class Fornitori
 
     Private Sub txtRicerca_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
-        ' KeyDown has already built strRicerca. A key that is not accepted is marked handled, so
-        ' the box keeps only what KeyDown wrote.
+        ' KeyDown has already built strRicerca, and an accepted key is rebuilt here from the typed
+        ' character. A key that is not accepted is marked handled, so the box keeps only what
+        ' KeyDown wrote.
         If bAccettaChar Then
+            strRicerca = txtRicerca.Text & e.KeyChar
             cmbRicerca.Focus()
         Else
             e.Handled = True
