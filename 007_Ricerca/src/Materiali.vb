@@ -285,7 +285,9 @@ Public Class Materiali
         Me.txtRicerca.Left = Me.lblRicerca.Left + Me.lblRicerca.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         Me.cmbRicerca.DisplayMember = strDalmeno
 
-        Me.cmbRicerca.SelectedIndex = 0
+        If Me.cmbRicerca.Items.Count > 0 Then
+            Me.cmbRicerca.SelectedIndex = 0
+        End If
 
         Me.gridRicerca.AllowColSelect = False
     End Sub
@@ -360,6 +362,7 @@ Public Class Materiali
         End If
 
         If bRicerca Then
+            If bAccettaChar Then strRicerca = Me.txtRicerca.Text & e.KeyChar
             nNewRow = Me.cmbRicerca.FindString(strRicerca)
             If nNewRow = -1 Then
                 ' With no prefix match, the selection returns to the last valid row instead of
