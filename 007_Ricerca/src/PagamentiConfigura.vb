@@ -252,7 +252,7 @@ Public Class PagamentiConfigura
             .DisplayMember = strDalmenoDv
             ' Every sort change puts the selection back on the first row of the newly ordered
             ' view.
-            .SelectedIndex = 0
+            If .Items.Count > 0 Then .SelectedIndex = 0
         End With
         gridRicerca.AllowColSelect = False
 
@@ -313,6 +313,7 @@ Public Class PagamentiConfigura
         If (Not bAccettaChar) Then e.Handled = True
 
         If bRicerca Then
+            If bAccettaChar Then strRicerca = txtRicerca.Text & e.KeyChar
             Dim n As Integer = cmbRicerca.FindString(strRicerca)
             ' With no prefix match, the selection goes back to the last valid row, so typing an
             ' unmatched character never moves the grid.
