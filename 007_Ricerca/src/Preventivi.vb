@@ -464,6 +464,7 @@ Public Class Preventivi
             DalmenoRicerca = strSort
 
             txtRicerca.Text = String.Empty
+            strRicerca = String.Empty
             With cmbRicerca
                 ' FindString on the hidden cmbRicerca matches against DisplayMember, so
                 ' closest-match search always works on the current sort column.
@@ -517,8 +518,9 @@ Public Class Preventivi
                                 txtRicerca.Text = txtRicerca.Text.Substring(0, txtRicerca.Text.Length - 1)
                                 strRicerca = txtRicerca.Text
                             End If
-                        ' The character is built here because KeyDown fires before the text box
-                        ' appends it. Letter keys add the first character of the key name, e.g.
+                        ' A provisional character is built here because KeyDown fires before the
+                        ' text box appends it; txtRicerca_KeyPress replaces it with the typed one.
+                        ' Letter keys add the first character of the key name, e.g.
                         ' Keys.A gives "A".
                         Case Else
                             bRicerca = True
@@ -539,6 +541,8 @@ Public Class Preventivi
     End Sub
 
     Private Sub txtRicerca_KeyPress(sender As Object, e As KeyPressEventArgs)
+        ' The typed character replaces the one derived from the key code in KeyDown.
+        If bAccettaChar AndAlso bRicerca Then strRicerca = txtRicerca.Text & e.KeyChar
         ' A rejected key is marked handled so it never reaches txtRicerca.
         If Not bAccettaChar Then
             e.Handled = True
@@ -561,9 +565,9 @@ Public Class Preventivi
                     End If
                 Case RicercaTipoEnum.VoceContenuta
                     ' Quotes are doubled for the filter syntax. Example: "D'A" gives
-                    ' "RagioneSociale LIKE '%D''A%'". The filter stays until the sort or the
-                    ' search type changes.
-                    dvRicerca.RowFilter = DalmenoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' "CONVERT(RagioneSociale, 'System.String') LIKE '%D''A%'". The filter stays
+                    ' until the sort or the search type changes.
+                    dvRicerca.RowFilter = "CONVERT(" & DalmenoRicerca.ToString & ", 'System.String') LIKE '%" & strRicerca.Replace("'", "''") & "%'"
             End Select
         End If
     End Sub
