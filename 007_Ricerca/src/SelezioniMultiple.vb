@@ -22,6 +22,7 @@ Public Class SelezioniMultiple
     Private _IDSelezioniOLD As String = String.Empty
     Private _IDSelezioni As New List(Of Integer)
     Private _KeySelezioni As New List(Of String)
+    Private ReadOnly _KeySelezioniOLD As New List(Of String)
     Private _HasSelezione As Boolean = False
     ''' <summary>
     ''' When non-empty, these entries replace loading customers or administrators. Nodes are then
@@ -183,6 +184,7 @@ Public Class SelezioniMultiple
         ElseIf KeySelezioni.Count > 0 Then
             optSeleziona.Checked = True
         End If
+        _KeySelezioniOLD.AddRange(KeySelezioni)
         FillTreeSelezioni()
 
         With ConfigurazioniSoftware
@@ -273,6 +275,8 @@ Public Class SelezioniMultiple
                 IDSelezioni.Add(sID)
             End If
         Next
+        KeySelezioni.Clear()
+        KeySelezioni.AddRange(_KeySelezioniOLD)
         tvwSelezione.Nodes.Clear()
 
         Dim Cliente As ClienteClass, Node As MyTreeViewNodeCheck
