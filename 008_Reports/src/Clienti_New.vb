@@ -83,7 +83,8 @@ Public Class Clienti_New
         lblTitolo.Top = lblRecapiti.Top
         lblTitolo.Font = PageStd.Font
         lblTitolo.Font = New Font(PageStd.Font.Name, PageStd.Font.Size, FontStyle.Bold, GraphicsUnit.Point)
-        lblTitolo.Width = lblRecapiti.Left + lblData.Left + lblData.Width
+        lblTitolo.Left = lblRecapiti.Left
+        lblTitolo.Width = lblData.Left + lblData.Width - lblRecapiti.Left
         lblTitolo.Alignment = TextAlignment.Center
         lblTitolo.Text = ConfigurazioniSoftware.DescrizioniInLingua(128)
         PageHeader1.Controls.Add(lblTitolo)
