@@ -46,6 +46,7 @@ Partial Public Class Fatture_New
                     Documento_Importo.ImportoRitenuta = -NotaCredito_Importo.ImportoRitenuta
                     .Importi.Add(Documento_Importo)
                 Next
+                .ImportoIVA = -txtIva.Value
                 .Ritenuta = -txtRitenuta.Value
                 .TotaleFattura = -txtTotale.Value
                 '##### NOTA DI CREDITO - FINE
@@ -557,7 +558,7 @@ Partial Public Class Fatture_New
 
                 If ImportoTotalePrint Then
                     With .txtMaterialeImportoTotale
-                        .OutputFormat = ImportiFormat
+                        .OutputFormat = TotaleFormat
                         ' The largest absolute total, in the final format, is used as the sample
                         ' for measuring the column width.
                         .Value = MaxImportoTotale
