@@ -45,21 +45,21 @@ Partial Public Class Fatture_New
             If lblImpostaBolloDicitura.Visible Then
                 With lblImpostaBolloDicitura
                     .Top = top - .Height
-                    top -= .Height - ActiveReport3.CmToInch(0.1)
+                    top -= .Height + ActiveReport3.CmToInch(0.1)
                     Me.FooterMaxHeight += .Height + ActiveReport3.CmToInch(0.1)
                 End With
             End If
             If lblRitenutaDicitura.Visible Then
                 With lblRitenutaDicitura
                     .Top = top - .Height
-                    top -= .Height - ActiveReport3.CmToInch(0.1)
+                    top -= .Height + ActiveReport3.CmToInch(0.1)
                     Me.FooterMaxHeight += .Height + ActiveReport3.CmToInch(0.1)
                 End With
             End If
             If lblIvaDicitura.Visible Then
                 With lblIvaDicitura
                     .Top = top - .Height
-                    top -= .Height - ActiveReport3.CmToInch(0.1)
+                    top -= .Height + ActiveReport3.CmToInch(0.1)
                     Me.FooterMaxHeight += .Height + ActiveReport3.CmToInch(0.1)
                 End With
             End If
@@ -167,11 +167,11 @@ Partial Public Class Fatture_New
 
     Private Sub Fatture_New_ReportEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ReportEnd
         If Me.RemoveMultiPages AndAlso Not Me.chkIsPreventivo.Checked Then
-            ' Entries are 1-based page numbers, hence the -1 when indexing Pages. Walking the list
+            ' Entries are 0-based page indexes (lastPage is the previous page's number). Walking the list
             ' from the end removes later pages first, so earlier indexes still point at the right
             ' page.
             For i As Integer = Me.PagesToRemove.Count - 1 To 0 Step -1
-                If i > 0 Then Me.Document.Pages.Remove(Me.Document.Pages(Me.PagesToRemove.Item(i) - 1))
+                Me.Document.Pages.Remove(Me.Document.Pages(Me.PagesToRemove.Item(i)))
             Next
         End If
     End Sub
