@@ -701,9 +701,9 @@ Partial Public Class Fatture_New
             maxWidth = Math.Max(maxWidth, lblDataScadenza.Width)
             maxWidth = Math.Max(maxWidth, lblLineaTipo.Width)
 
-            ' All values start at the widest label width, so they line up in one column whatever
-            ' the language.
-            Me.txtContrattoCodice.Left = maxWidth
+            ' All values start at the labels' left edge plus the widest label width, so they line
+            ' up in one column whatever the language.
+            Me.txtContrattoCodice.Left = Me.lblContrattoCodice.Left + maxWidth
             Me.txtDataAttivazione.Left = Me.txtContrattoCodice.Left
             Me.txtDataScadenza.Left = Me.txtContrattoCodice.Left
             Me.txtLineaTipo.Left = Me.txtContrattoCodice.Left
