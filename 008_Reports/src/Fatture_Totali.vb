@@ -194,7 +194,7 @@ Public Class Fatture_Totali
                 Space = lineImponibileIva.Top + lineImponibileIva.Height + CmToInch(0.05F)
             End If
 
-            lineImponibileIva.Visible = lblImponibile.Visible
+            lineImponibileIva.Visible = lblTotale.Visible
 
             If lblImponibileIva_S.Visible = True Then
                 With lblImponibileIva_S
