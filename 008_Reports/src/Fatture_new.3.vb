@@ -133,7 +133,7 @@ Partial Public Class Fatture_New
             Me.PageStd.Font = Me.lblPiede.Font
             ' The text is measured with the label font on PageStd and padded by 30%, e.g. 0.5 in
             ' measured gives 0.65 in.
-            Me.lblPiede.Height = CSng(Me.PageStd.MeasureText(Me.lblPiede.Text).Height * 1.3)
+            Me.lblPiede.Height = CSng(Me.PageStd.MeasureParagraphHeight(Me.lblPiede.Text, Me.lblPiede.Width).Height * 1.3)
             Me.PageFooter1.Height = Me.lblPiede.Height
             Me.PageFooter1.Visible = True
         End If
