@@ -90,7 +90,8 @@ Public Class Pagamenti_New
         lblTitle.Font = New Font(PageStd.Font.Name, PageStd.Font.Size, FontStyle.Bold, GraphicsUnit.Point)
         ' The title spans from the left edge of the program name to the right edge of the date, so
         ' centering uses the whole header line.
-        lblTitle.Width = lblNOMEprograma.Left + (lblData.Left + lblData.Width)
+        lblTitle.Left = lblNOMEprograma.Left
+        lblTitle.Width = (lblData.Left + lblData.Width) - lblNOMEprograma.Left
         lblTitle.Alignment = TextAlignment.Center
         lblTitle.Text = ConfigurazioniSoftware.DescrizioniInLingua(829)
         Me.PageHeader1.Controls.Add(lblTitle)
@@ -158,7 +159,7 @@ Public Class Pagamenti_New
             .DataField = "IsNotaCredito"
             .Visible = False
             ' Hidden and used only to read IsNotaCredito in Detail1_Format.
-            GroupHeader1.Controls.Add(chkIsNotaCredito)
+            Detail1.Controls.Add(chkIsNotaCredito)
         End With
         With txtFatturaTotale
             .Top = txtFatturaData.Top
