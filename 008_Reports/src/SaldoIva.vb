@@ -245,7 +245,7 @@ Public Class SaldoIva
         lineSaldo.Y1 = lineClienti.Y1
 
         lineImponibileIva.X1 = ShapeDettaglio.Left
-        lineImponibileIva.X2 = ShapeDettaglio.Width
+        lineImponibileIva.X2 = ShapeDettaglio.Left + ShapeDettaglio.Width
 
         lineTotale.X1 = lineImponibileIva.X1
         lineTotale.X2 = lineImponibileIva.X2
@@ -259,6 +259,6 @@ Public Class SaldoIva
         lblFornitori.Width = lineSaldo.Left - lineFornitori.Left
 
         lblSaldo.Left = lineSaldo.Left
-        lblSaldo.Width = ShapeDettaglio.Width - lineSaldo.Left
+        lblSaldo.Width = ShapeDettaglio.Left + ShapeDettaglio.Width - lineSaldo.Left
     End Sub
 End Class
