@@ -104,7 +104,8 @@ Public Class rptStandard
         lblTReport.Top = lblTitolo.Top
         lblTReport.Font = PageStd.Font
         lblTReport.Font = New Font(PageStd.Font.Name, PageStd.Font.Size, FontStyle.Bold, GraphicsUnit.Point)
-        lblTReport.Width = lblTitolo.Left + (lblDataCorrente.Left + lblDataCorrente.Width)
+        lblTReport.Left = lblTitolo.Left
+        lblTReport.Width = (lblDataCorrente.Left + lblDataCorrente.Width) - lblTitolo.Left
         lblTReport.Alignment = DataDynamics.ActiveReports.TextAlignment.Center
         Me.PageHeader1.Controls.Add(lblTReport)
 
@@ -268,7 +269,9 @@ Public Class rptStandard
     If HasImage Then
       ' PathImages is joined to the file name as is, so it must end with a path separator.
       If txtImage.Text.Length > 0 AndAlso FunzioniFiles.File.TestaEsistenza(Me.PathImages & txtImage.Text) Then
-        picImage.Image = Drawing.Image.FromFile((Me.PathImages & txtImage.Text).Replace("\"c, IO.Path.DirectorySeparatorChar))
+        Using Img As Drawing.Image = Drawing.Image.FromFile((Me.PathImages & txtImage.Text).Replace("\"c, IO.Path.DirectorySeparatorChar))
+          picImage.Image = New Drawing.Bitmap(Img)
+        End Using
         picImage.Visible = True
       Else
         picImage.Image = Nothing
