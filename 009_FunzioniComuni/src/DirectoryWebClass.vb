@@ -133,13 +133,17 @@ Public Class DirectoryWebClass
         MainClass.TestaConnessione()
         If Me.TestaEsistenza(PathWeb, PercorsoCartella) Then
             Try
-                ' PathWeb is always joined with "/", so an empty PathWeb points under the root. An
+                ' An empty PathWeb stays empty, so the folder is taken relative to the current
+                ' working directory, as in TestaEsistenza. An
                 ' empty folder is removed with DeleteDirectory, otherwise the whole tree is
                 ' removed; exceptions do not reach the caller.
-                If ftpSito.GetFileInfos(PathWeb & "/" & PercorsoCartella).Length = 0 Then
-                    Me.ftpSito.DeleteDirectory(PathWeb & "/" & PercorsoCartella)
+                If PathWeb.Length > 0 AndAlso Not PathWeb.EndsWith("/") Then
+                    PathWeb &= "/"
+                End If
+                If ftpSito.GetFileInfos(PathWeb & PercorsoCartella).Length = 0 Then
+                    Me.ftpSito.DeleteDirectory(PathWeb & PercorsoCartella)
                 Else
-                    Me.ftpSito.DeleteDirectoryTree(PathWeb & "/" & PercorsoCartella)
+                    Me.ftpSito.DeleteDirectoryTree(PathWeb & PercorsoCartella)
                 End If
             Catch ex As Exception
             End Try
