@@ -124,6 +124,14 @@ Public Class Appunti
                 CrrAppuntiDaview = Daviewss.Item(CrrFiccKey)
                 'recupero il datatable associato alla chiave
                 CrrAppuntidt = AppuntiDataTables.Item(CrrFiccKey)
+
+                'recupero il maggiore id per poter gestire gli id dei nuovi record
+                If CrrAppuntidt.Rows.Count > 0 Then
+                    Dim AppuntiDaview As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                    NewID = CInt(AppuntiDaview(0).Row("ID")) + 1
+                Else
+                    NewID = 1
+                End If
             End If
 
             'se voglio elimare un appunto oppure se ho modificato la data di segnalazione 
