@@ -158,10 +158,13 @@ Public Class ClientiArchiviRiferimento
         ' Dispose lets the next save add it again without an ArgumentException. dtArchivio must
         ' not already sit in another DataSet.
         tsXml.Tables.Add(dtArchivio)
-        ' WriteSchema stores the column types alongside the data in the file.
-        tsXml.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        tsXml.Tables.Clear()
-        tsXml.Dispose()
+        Try
+            ' WriteSchema stores the column types alongside the data in the file.
+            tsXml.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            tsXml.Tables.Clear()
+            tsXml.Dispose()
+        End Try
     End Sub
 
 End Class
