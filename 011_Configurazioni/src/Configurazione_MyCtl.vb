@@ -954,7 +954,7 @@ Public Class MyDataGrid
             ' A MaxLength of 0 or less means no limit. Otherwise typing stops once the cell text
             ' reaches MaxLength characters.
             If cd.MaxLength > 0 Then
-                If cd.Text.ToString.Length = cd.MaxLength Then
+                If cd.Text.ToString.Length = cd.MaxLength AndAlso Not Char.IsControl(e.KeyChar) AndAlso Me.SelectionLength = 0 Then
                     e.KeyChar = String.Empty
                 End If
             End If
@@ -1043,14 +1043,14 @@ Public Class MyDataGrid
                             File.Copy(Of1.FileName, Dc.FilesPath & "\" & NomeFile)
                         End If
                         ' The cell and FilesPath_UserLastSelected change only after the copy
-                        ' succeeds. A copy error is swallowed and leaves both as they were.
+                        ' succeeds. A copy error is reported and leaves both as they were.
                         Dc.MyColFile.Text = NomeFile
 
                         ' salvo per la prossima volta il filesPaths_userLastSelected 
                         Dc.FilesPath_UserLastSelected = Path.GetDirectoryName(Of1.FileName)
                     Catch ex As Exception
                         ' errore di copia file o non trovato...
-                        ' non faccio nulla
+                        MessageBox.Show(ex.Message, String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End Try
                 End If
                 ' Restores the cursor whether the copy worked or failed. When the dialog is
@@ -1058,6 +1058,7 @@ Public Class MyDataGrid
                 Me.Cursor = Cursors.Default
 
             End If
+            Of1.Dispose()
             Of1 = Nothing
 
         ElseIf TypeOf Me.Columns(Me.Col) Is MyDataGridFileOpenColumn Then
@@ -1079,6 +1080,7 @@ Public Class MyDataGrid
                     ' (started in the folder with "/", which MONO_IOMAP does not map for it).
                     If Environment.OSVersion.Platform = PlatformID.Unix Then p.StartInfo.WorkingDirectory = Dc.FilesPath.Replace("\", "/") : p.StartInfo.FileName = "xdg-open" : p.StartInfo.Arguments = """" & Dc.MyColFile.Text & """"
                     p.Start()
+                    p.Dispose()
                 Else
                     ' guardo allora se il file è sul web..
                     If Dc.MyColFile.Text.ToLower.StartsWith("http") OrElse Dc.MyColFile.Text.ToLower.StartsWith("www") Then

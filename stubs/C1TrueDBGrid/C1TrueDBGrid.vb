@@ -118,6 +118,13 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
+        Public ReadOnly Property SelectionLength As Integer
+            Get
+                Dim tb As TextBoxBase = TryCast(EditingControl, TextBoxBase)
+                Return If(tb Is Nothing, 0, tb.SelectionLength)
+            End Get
+        End Property
+
         Public Property EditActive As Boolean
             Get
                 Return IsCurrentCellInEditMode
