@@ -705,6 +705,7 @@ Public Class ConfigurazioniSoftware
             ' popolo il nome della tabella in caso in cui non sia definito
             If dtcurrTable.TableName.Length = 0 Then
                 dtcurrTable.TableName = "Table" & TableIndex.ToString.Trim
+                TableIndex += 1
             End If
         Next
 
@@ -737,6 +738,7 @@ Public Class ConfigurazioniSoftware
         ' leggo il file Xml se correttamente formato
         If XmlFileCorrect Then
             Dim reader As New XmlTextReader(XmlFileName)
+            Try
             reader.XmlResolver = Nothing
 
             Dim blnCreaNuovaRiga As Boolean
@@ -883,7 +885,11 @@ Public Class ConfigurazioniSoftware
                                                             drCurrentRow.Item(NomeDalmeno) = 0
                                                         End If
                                                         If ValoreDopo.Length > 0 Then
-                                                            drCurrentRow.Item(NomeDalmeno) = CDbl(drCurrentRow.Item(NomeDalmeno)) + (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                            If ValorePrima.StartsWith("-") Then
+                                                                drCurrentRow.Item(NomeDalmeno) = CDbl(drCurrentRow.Item(NomeDalmeno)) - (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                            Else
+                                                                drCurrentRow.Item(NomeDalmeno) = CDbl(drCurrentRow.Item(NomeDalmeno)) + (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                            End If
                                                         End If
                                                     End If
                                                 Catch ex As Exception
@@ -918,7 +924,9 @@ Public Class ConfigurazioniSoftware
                 End Select
 
             End While
-            reader.Close()
+            Finally
+                reader.Close()
+            End Try
 
         End If
 
@@ -993,7 +1001,7 @@ Public Class ConfigurazioniSoftware
                             Dim valoreDalmeno As String = strValuesCurr.Substring(IndexLowProp + prop.Name.Length + 2, IndexHighProp - IndexLowProp - prop.Name.Length - 2).Trim
                             ' controllo sia un dalmeno diverso dell'oggetto
                             If prop.PropertyType Is GetType(System.Double) OrElse prop.PropertyType Is GetType(System.Single) Then
-                                ' Same comma-or-dot split as in FastOpenXml, but a negative
+                                ' Same comma-or-dot split as in FastOpenXml, and a negative
                                 ' integer part subtracts the fraction: "-3,25" gives -3 - 0.25
                                 ' = -3.25. Errors are swallowed, and the property keeps its
                                 ' default.
@@ -1304,9 +1312,6 @@ Public Class ConfigurazioniSoftware
                 MyTabControl = Nothing
                 ConfigurazioneStandardSingleObj(ActiveForm, Obj, RigaDB)
                 ' per ogni TabPage richiamo la sub che configura gli oggetti standard dentro la pagina
-                For Each ChildControl As Control In CType(Obj, MyTabControl).Controls
-                    ConfigurazioneStandardOggettiChild(ActiveForm, ChildControl, RigaDB)
-                Next
                 ' devo settare l'height ed il width del panel uguale a quello della pagina stessa
                 Dim ChildTabHeight As Integer = 0
                 ' The tab control takes the largest page size in each direction. For example,
@@ -1583,12 +1588,12 @@ Public Class ConfigurazioniSoftware
 
             ElseIf TypeOf Obj Is MyTabControl OrElse TypeOf Obj Is DevComponents.DotNetBar.SuperTabControlPanel Then
 
-                Dim MyTabControl As MyTabControl = CType(Obj, MyTabControl)
-                With MyTabControl
-                    PositioningCollections(Obj, .PosizioneRiga, 0, collControlsPosRigaChild, collControlsPosColonnaChild)
-                End With
+                Dim MyTabControl As MyTabControl = TryCast(Obj, MyTabControl)
+                If MyTabControl IsNot Nothing Then
+                    PositioningCollections(Obj, MyTabControl.PosizioneRiga, 0, collControlsPosRigaChild, collControlsPosColonnaChild)
+                End If
                 ConfigurazioneStandardSingleObj(ActiveForm, Obj, RigaDB)
-                ConfigurazioneStandardOggettiChild(ActiveForm, MyTabControl, RigaDB)
+                ConfigurazioneStandardOggettiChild(ActiveForm, Obj, RigaDB)
 
             End If
 
@@ -1626,7 +1631,7 @@ Public Class ConfigurazioniSoftware
                         ' differenza tra Altezza Oggetti nella riga
                         If TypeOf Oggetto Is MyDataGrid Then
                             PosLeftRiga += CInt(My.Computer.Screen.Bounds.Height * 0.01)
-                        ElseIf TypeOf objControl Is MyDateBox Then
+                        ElseIf TypeOf Oggetto Is MyDateBox Then
                             PosLeftRiga += CInt(My.Computer.Screen.Bounds.Height * 0.02)
                         End If
                     End If
@@ -1843,6 +1848,7 @@ Public Class ConfigurazioniSoftware
                     .BackgroundStyle.PaddingRight = 5
                 End If
                 ActiveForm.Controls.Remove(Isx)
+                Isx.Dispose()
 
             End With
 
@@ -2599,7 +2605,7 @@ Public Class ConfigurazioniSoftware
                             Else
                                 .SelectedValue = drAttivo.Item(.DataField)
                             End If
-                        ElseIf .DataSource IsNot Nothing Then
+                        ElseIf .DataSource IsNot Nothing AndAlso drAttivo.Item(.DataField) IsNot DBNull.Value Then
                             .SelectedValue = Integer.Parse(CStr(drAttivo.Item(.DataField)))
                         Else
                             If drAttivo.Item(.DataField) IsNot DBNull.Value Then
