@@ -279,6 +279,8 @@ Public Class MyBubbleBar : Inherits BubbleBar
 			.Width = lblTemp.Width + 20 * Constants.Screen.Width_FattoreMoltiplicativo
 		End With
 		lblForm.Controls.Remove(lblTemp)
+		lblTemp.Dispose()
+		lblForm.Dispose()
 		' The sample text was only for measuring; the timer fills in the real text.
 		ToolTip.Text = String.Empty
 
@@ -377,6 +379,14 @@ Public Class MyBubbleBar : Inherits BubbleBar
 		MenuBarMuoviTab.Buttons.Add(tlbBtnTrova)
 
 	End Sub
+
+	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+		If disposing Then
+			Timer1.Stop()
+			Timer1.Dispose()
+		End If
+		MyBase.Dispose(disposing)
+	End Sub
 End Class
 Public Class MyBubbleBarButton : Inherits BubbleButton
 	Public Sub New()
@@ -423,6 +433,8 @@ Public Class MyToolBar : Inherits ToolBar
 			.Width = lblTemp.Width + 20 * Constants.Screen.Width_FattoreMoltiplicativo
 		End With
 		lblForm.Controls.Remove(lblTemp)
+		lblTemp.Dispose()
+		lblForm.Dispose()
 		ToolTip.Text = String.Empty
 
 		Me.Controls.Add(ToolTip)
@@ -447,6 +459,14 @@ Public Class MyToolBar : Inherits ToolBar
 			Timer1.Stop()
 			Timer1.Dispose()
 		End Try
+	End Sub
+
+	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+		If disposing Then
+			Timer1.Stop()
+			Timer1.Dispose()
+		End If
+		MyBase.Dispose(disposing)
 	End Sub
 
 End Class
