@@ -170,9 +170,9 @@ Public Class Dipendenti
     ''' written by the next SaveTable. Returns Nothing when no row has that code.
     ''' </summary>
     Public Function GetDipendenteRow(ByVal CodiceDipendente As Integer) As DataRow
-        ' Loads only when the table is Nothing. An empty but existing table is searched as it
-        ' is.
-        If dtArchivio Is Nothing Then LoadTable()
+        ' Loads only when the table is Nothing or has no columns yet. A structured table with
+        ' no rows is searched as it is.
+        If dtArchivio Is Nothing OrElse dtArchivio.Columns.Count = 0 Then LoadTable()
         Dim VistaRuolo As New DataView(dtArchivio, "Codice = " & CodiceDipendente.ToString, String.Empty, DataViewRowState.CurrentRows)
         Dim ritorno As DataRow
         If VistaRuolo.Count > 0 Then
@@ -241,7 +241,7 @@ Public Class Dipendenti
     End Function
 
     Public Function GetDipendente_ByCognomeNome(ByVal Cognome As String, ByVal Nome As String) As DipendenteClass
-        If dtArchivio Is Nothing Then LoadTable()
+        If dtArchivio Is Nothing OrElse dtArchivio.Columns.Count = 0 Then LoadTable()
         Dim ritorno As New DipendenteClass
         ' Single quotes are doubled so they fit inside a RowFilter literal: a'b becomes
         ' 'a''b'. Only Codice, Cognome and Nome are filled on the result. If several employees
@@ -370,6 +370,7 @@ Public Class Dipendenti
         Dim ds As New DataSet
         ds.Tables.Add(TabellaAllegati)
         ds.WriteXml(NomeFileDipendentiAllegati, XmlWriteMode.WriteSchema)
+        Ritorno = True
         ds.Tables.Clear()
         ds.Dispose()
 
