@@ -75,6 +75,28 @@ Public Class Fornitori
                 .Tables.Clear()
                 .Dispose()
             End With
+        ElseIf dtArchivio.Columns.Count = 0 Then
+            ' No file yet: the columns read in Load and written in Save are created here.
+            With dtArchivio.Columns
+                .Add("Codice", GetType(System.Int32))
+                .Add("RagioneSociale", GetType(System.String))
+                .Add("CodiceFiscale", GetType(System.String))
+                .Add("PartitaIVA", GetType(System.String))
+                .Add("Indirizzo", GetType(System.String))
+                .Add("CAP", GetType(System.String))
+                .Add("Citta", GetType(System.String))
+                .Add("Provincia", GetType(System.String))
+                .Add("Telefono", GetType(System.String))
+                .Add("Fax", GetType(System.String))
+                .Add("Riferimento", GetType(System.String))
+                .Add("Mail", GetType(System.String))
+                .Add("PagamentoDescrizione", GetType(System.String))
+                .Add("IvaPers", GetType(System.Boolean))
+                .Add("IvaAliquota", GetType(System.Double))
+                .Add("Ritenuta", GetType(System.Boolean))
+                .Add("Note", GetType(System.String))
+                .Add("PagamentoConfigurazione", GetType(System.Int32))
+            End With
         End If
     End Sub
 
@@ -390,6 +412,7 @@ Public Class Fornitori
             .Tables.Clear()
             .Dispose()
         End With
+        Return True
     End Function
 
     Public Function DeleteAllegati(ByVal FornitoreCodice As Integer) As Boolean
