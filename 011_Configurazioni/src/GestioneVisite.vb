@@ -93,14 +93,13 @@ Public Class Visite
                     'Visite standard
                     Dim IDVisita As Integer = 1
                     ' A month with no saved rows gets visits generated from every customer's
-                    ' standard plans. The range passed below is the whole requested range, not
-                    ' only meseCorrente.
+                    ' standard plans. The range passed below covers only meseCorrente.
                     For Each cliente As ClienteClass In clienti.Load("", False, False, False, 0, False)
                         Dim Codice = cliente.Codice
                         Dim RagSoc = cliente.RagioneSociale
 
-                        For Each VisitaStandard As VisitaClass In GetVisiteStandard_ForCliente(New Date(AnnoDa, MeseDa, 1, New GregorianCalendar),
-                                                                                               New Date(AnnoA, MeseA, Date.DaysInMonth(AnnoA, MeseA), New GregorianCalendar),
+                        For Each VisitaStandard As VisitaClass In GetVisiteStandard_ForCliente(New Date(annoCorrente, meseCorrente, 1, New GregorianCalendar),
+                                                                                               New Date(annoCorrente, meseCorrente, Date.DaysInMonth(annoCorrente, meseCorrente), New GregorianCalendar),
                                                                                                clienti.LoadVisiteStandard(Codice), GetVisiteDipendenti)
                             ' Generated visits get negative IDs, restarting at -1 for each empty
                             ' month, so they never match a stored row; Save treats an ID of zero
@@ -272,7 +271,7 @@ Public Class Visite
                             dtData = DateAdd(DateInterval.Day, 1, dtData)
                         End While
 
-                        If dtData >= DataDa AndAlso dtData <= DataA Then
+                        If dtData >= DataDa AndAlso dtData <= DataA AndAlso dtData >= dtStart AndAlso dtData <= dtEnd Then
                             If mesiPerCalcolo.Count = 0 OrElse mesiPerCalcolo.Contains(dtData.Month) Then
 
                                 Dim classe As New VisitaClass With {
@@ -305,9 +304,9 @@ Public Class Visite
         Dim dtArchivio = LoadTable(Visita.Data.Month, Visita.Data.Year)
 
         Dim drVisita As DataRow
-        ' Only ID 0 gets a new ID here; a negative or unknown ID is stored as a new row with that
-        ' same ID. Employees are not saved by this method.
-        If Visita.ID = 0 Then
+        ' A zero or negative ID gets a new ID here; an unknown positive ID is stored as a new row
+        ' with that same ID. Employees are not saved by this method.
+        If Visita.ID <= 0 Then
             Visita.ID = GetFreeID(dtArchivio)
             drVisita = dtArchivio.Rows.Add
         Else
