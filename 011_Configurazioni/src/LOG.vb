@@ -56,8 +56,11 @@ Public Class LOG
         ' A DataTable can belong to only one DataSet. Tables.Clear detaches it, so the next save
         ' can add it again.
         ds.Tables.Add(dtLOG)
-        ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        ds.Tables.Clear()
-        ds.Dispose()
+        Try
+            ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            ds.Tables.Clear()
+            ds.Dispose()
+        End Try
     End Sub
 End Class
