@@ -173,6 +173,7 @@ Public Class Materiali
                 With X
                     .Codice = CInt(dv(0)("Codice"))
                     If Not dv(0)("Descrizione") Is DBNull.Value Then .Descrizione = dv(0)("Descrizione").ToString
+                    .ImportoUnitario = CDbl(dv(0)("ImportoUnitario"))
                     .CodiceIva = DirectCast(dv(0)("CodiceIva"), Integer)
                 End With
             End If
@@ -186,8 +187,11 @@ Public Class Materiali
         ' Detach with Tables.Clear, as in LOG.SaveTable, or the next save throws because the table
         ' is still owned.
         ds.Tables.Add(dtArchivio)
-        ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        ds.Tables.Clear()
+        Try
+            ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            ds.Tables.Clear()
+        End Try
         ds.Dispose()
     End Sub
 
@@ -211,6 +215,7 @@ Public Class Materiali
     ''' empty table gives 1.
     ''' </summary>
     Public Function GetFreeNumber() As Integer
+        If Not _HasLoaded Then LoadTable()
         Dim NewCodice As Integer
         If dtArchivio.Rows.Count > 0 Then
             Dim dv As New DataView(dtArchivio, String.Empty, "Codice DESC", DataViewRowState.CurrentRows)
