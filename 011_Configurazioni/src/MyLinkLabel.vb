@@ -75,13 +75,13 @@ Public Class MyLinkLabel
 
         Dim Contenuto As String = CType(e.Link.LinkData, String)
 
-        ' The prefix checks are case-sensitive. Anything that does not start with www or http: is
+        ' The prefix checks are case-sensitive. Anything that does not start with www, http: or https: is
         ' treated as an e-mail address.
-        If Contenuto.StartsWith("www") OrElse Contenuto.StartsWith("http:") Then
+        If Contenuto.StartsWith("www") OrElse Contenuto.StartsWith("http:") OrElse Contenuto.StartsWith("https:") Then
             ' si tratta di un Link Web
             Dim www As String = Contenuto
 
-            If Not Contenuto.StartsWith("http:") Then
+            If Not (Contenuto.StartsWith("http:") OrElse Contenuto.StartsWith("https:")) Then
                 www = "http://" & Contenuto
             End If
 
