@@ -101,6 +101,7 @@ Public Module MyObjDefinition
                     End With
                 ElseIf TypeOf objControl Is PictureBox OrElse TypeOf objControl Is MyTextBox Then
                     'Non operare
+                    BackImage.Dispose()
                 Else
                     ' Panels lose their border, then take the image like any other control.
                     If TypeOf objControl Is MyPanel Then
