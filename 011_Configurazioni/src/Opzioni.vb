@@ -339,7 +339,7 @@ Public Class Opzioni
             ' is compared case-insensitively on its first eight characters: a name starting
             ' with "italiano" gives ITALIANO, and anything else gives ENGLISH.
             LinguaUtente = System.Globalization.CultureInfo.CurrentCulture.NativeName
-            If LinguaUtente.Substring(0, 8).ToUpper = "ITALIANO" Then
+            If LinguaUtente.ToUpper.StartsWith("ITALIANO", StringComparison.Ordinal) Then
                 LinguaUtente = "ITALIANO"
             Else
                 LinguaUtente = "ENGLISH"
@@ -782,7 +782,7 @@ Public Class Opzioni
             ' HasData stays False, which tells these built-in defaults apart from loaded
             ' values.
             LinguaUtente = System.Globalization.CultureInfo.CurrentCulture.NativeName
-            If LinguaUtente.Substring(0, 8).ToUpper = "ITALIANO" Then
+            If LinguaUtente.ToUpper.StartsWith("ITALIANO", StringComparison.Ordinal) Then
                 LinguaUtente = "ITALIANO"
                 Valuta = "€"
                 AliquotaIVA = 22
