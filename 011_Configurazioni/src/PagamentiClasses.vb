@@ -249,7 +249,7 @@ Public Class Pagamenti
                         ' The collection year is taken from DataPagamento, or from the invoice
                         ' date when the row has none.
                         Dim DataPagamentoElab As Date
-                        If drvPag("DataPagamento") IsNot DBNull.Value Then
+                        If drvPag("DataPagamento") IsNot DBNull.Value AndAlso CDate(drvPag("DataPagamento")) <> DateTime.MinValue Then
                             DataPagamentoElab = CDate(drvPag("DataPagamento"))
                         Else
                             DataPagamentoElab = cFattura.Data
@@ -396,18 +396,18 @@ Public Class Pagamenti
                 ListaAnniMesiCaricati.Add(keypag)
                 dtPagamenti = LoadTable(FileNamePag)
 
-                ' New IDs continue from the highest ID in the month last opened by this call. With
-                ' existing IDs 3, 7 and 5, the next is 8. An empty month starts from 1.
-                If dtPagamenti.Rows.Count > 0 Then
-                    Dim dvPag As New DataView(dtPagamenti, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                    Pagamento_lastID = CInt(dvPag(0).Row("ID")) + 1
-                Else
-                    Pagamento_lastID = 1
-                End If
-
                 dtPagamenti_List.Add(keypag, dtPagamenti)
             Else
                 dtPagamenti = dtPagamenti_List(keypag)
+            End If
+
+            ' New IDs continue from the highest ID in the month of this payment. With
+            ' existing IDs 3, 7 and 5, the next is 8. An empty month starts from 1.
+            If dtPagamenti.Rows.Count > 0 Then
+                Dim dvPag As New DataView(dtPagamenti, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                Pagamento_lastID = CInt(dvPag(0).Row("ID")) + 1
+            Else
+                Pagamento_lastID = 1
             End If
 
             '----------------------------------------------------------------
