@@ -146,6 +146,8 @@ Public Class PagamentiFornitori
                                 .DataScadenza = New Date(AnnoCorrente, MeseCorrente, dtRowView("Giorno"), New System.Globalization.GregorianCalendar)
                                 .Importo = dtRowView("Importo")
                                 .Pagato = dtRowView("Pagato")
+                                .FornitoreID = dtRowView("FornitoreID")
+                                .FatturaID = dtRowView("FatturaID")
                                 If dtRowView("DataPagamento") IsNot DBNull.Value Then
                                     .DataPagamento = dtRowView("DataPagamento")
                                 End If
@@ -204,20 +206,20 @@ Public Class PagamentiFornitori
             Dim dtPagamentiNuovo As New DataTable
             Dim dtPagamentiOld As New DataTable
 
-            ' A month's table is loaded only once per call. The next ID for it is taken at that
-            ' moment as its highest ID plus 1, or 1 if it is empty.
+            ' A month's table is loaded only once per call. The next ID for it is taken for each
+            ' instalment as its highest ID plus 1, or 1 if it is empty.
             If Not dtTableList.ContainsKey(RiferimentoFile) Then
                 dtListFiles.Add(RiferimentoFile)
                 dtPagamentiNuovo = LoadTable(NomeFilePagamentiNuovo)
-                If dtPagamentiNuovo.Rows.Count > 0 Then
-                    Dim DtView As New DataView(dtPagamentiNuovo, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                    ID = DtView(0).Row("ID") + 1
-                Else
-                    ID = 1
-                End If
                 dtTableList.Add(RiferimentoFile, dtPagamentiNuovo)
             Else
                 dtPagamentiNuovo = dtTableList(RiferimentoFile)
+            End If
+            If dtPagamentiNuovo.Rows.Count > 0 Then
+                Dim DtView As New DataView(dtPagamentiNuovo, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                ID = DtView(0).Row("ID") + 1
+            Else
+                ID = 1
             End If
 
             ' This branch runs for deletions, and for stored instalments (DataScadenzaOld not
