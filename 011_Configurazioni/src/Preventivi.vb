@@ -233,11 +233,14 @@ Public Class Preventivi
         ' A DataTable can belong to only one DataSet. Clearing the tables detaches dtArchivio
         ' again, so later saves can add it without throwing.
         dsXML.Tables.Add(Me.dtArchivio)
-        ' WriteSchema stores the column types alongside the data, so reading the file restores
-        ' them.
-        dsXML.WriteXml(Me.FileArchivio, XmlWriteMode.WriteSchema)
-        dsXML.Tables.Clear()
-        dsXML.Dispose()
+        Try
+            ' WriteSchema stores the column types alongside the data, so reading the file restores
+            ' them.
+            dsXML.WriteXml(Me.FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            dsXML.Tables.Clear()
+            dsXML.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
