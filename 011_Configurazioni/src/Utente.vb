@@ -6,7 +6,7 @@ Public Class User
 
     Private key() As Byte
     Private IV() As Byte
-    Private ReadOnly textConverter As New System.Text.ASCIIEncoding
+    Private ReadOnly textConverter As New System.Text.UTF8Encoding
 
     Private Shared myRijndael As New System.Security.Cryptography.RijndaelManaged
 
