@@ -56,12 +56,14 @@ Public Class WEBhtml
     Private Sub WEB_POST()
         Dim StartTime As Integer = My.Computer.Clock.TickCount
         Try
-            Dim cl As New WebClient
-            Dim s As String = cl.DownloadString(Url)
-            Html = s
+            Using cl As New WebClient
+                Dim s As String = cl.DownloadString(Url)
+                Html = s
+            End Using
+            Time = My.Computer.Clock.TickCount - StartTime
         Catch ex As Exception
             Err = ex
-            ' TimeTook is set only here; after a successful download it stays 0.
+            ' TimeTook is also set here when the download fails.
             Time = My.Computer.Clock.TickCount - StartTime
             ' Empty on failure too; check Exception to tell it from an empty page.
             Html = ""
