@@ -82,7 +82,7 @@ Sub New()
         End If
         ' Last recorded time scaled to all steps, plus 10%: {2, 5, 9} over 3 steps gives 9, then
         ' 9.9, stored as 10.
-        ProgressExport.Maximum = LastExecutionProgress(LastExecutionProgress.Count - 1) * OperationsInProgress.Count / LastExecutionProgress.Count
+        ProgressExport.Maximum = Math.Max(1, LastExecutionProgress(LastExecutionProgress.Count - 1) * OperationsInProgress.Count / LastExecutionProgress.Count)
         ProgressExport.Maximum *= 1.1
         ProgressExport.Value = 1
         WaitingTimer.Start()
@@ -106,12 +106,12 @@ Sub New()
             If ProgressExport.Value < ProgressExport.Maximum - 3 Then ProgressExport.Value += 1
             If LastExecutedProcess < ActiveOperation Then
                 ' One elapsed-seconds entry per step index.
-                For i = ActiveExecutionProgress.Count To ActiveOperation
+                For i = ActiveExecutionProgress.Count To ActiveOperation - 1
                     ActiveExecutionProgress.Add(DateDiff(DateInterval.Second, StartingTime, Now))
                 Next
                 ' Scales the interval by current value over the previous run's time for the
                 ' finished step, or over 10; value 20 over 10 doubles it.
-                If Not LastExecutionProgress.Contains(LastExecutedProcess) OrElse LastExecutionProgress(LastExecutedProcess) = 0 Then
+                If LastExecutionProgress.Count <= LastExecutedProcess OrElse LastExecutionProgress(LastExecutedProcess) = 0 Then
                     If LastExecutionProgress.Count > LastExecutedProcess Then WaitingTimer.Interval *= ProgressExport.Value / 10
                 Else
                     If LastExecutionProgress.Count > LastExecutedProcess Then WaitingTimer.Interval *= ProgressExport.Value / LastExecutionProgress(LastExecutedProcess)
