@@ -465,7 +465,7 @@ Public Class Configura
                     ' The total counts only the complete rows kept above. For example, 30 + 70 =
                     ' 100 is saved, while 30 + 60 = 90 shows message 262 and saves nothing. The
                     ' cursor is reset here because Exit Select skips the reset at the end.
-                    If PercentualeTotale <> 100 Then
+                    If Math.Round(PercentualeTotale, 2) <> 100 Then
                         MessageBox.Show(Me.ConfigurazioniSoftware.DescrizioniInLingua(262), Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Me.Cursor = Cursors.Default
                         Exit Select
@@ -477,6 +477,8 @@ Public Class Configura
                 '### LOAD E FOCALIZZAZIONE ELEMENTO CORRENTE
                 Me.cmbPagamentiConfiguraMuovi.DataSource = Me.GestionePagamentiConfigura.Load(False)
                 Me.cmbPagamentiConfiguraMuovi.Text = objPagamento.ID.ToString
+                Me.txtCodice.Text = objPagamento.ID.ToString
+                Me.RowPagamentoConfigura = Me.GestionePagamentiConfigura.GetPagamentoConfiguraRow(objPagamento.ID)
 
                 Me.bModifica = False
                 Me.Cursor = Cursors.Default
