@@ -818,7 +818,7 @@ Public Class Gestione : Inherits MyForm
                 DocumentoCliente = GestioneFatture.GetByID(DirectCast(gridPagamenti_colDataFattura.Value, Date), gridPagamenti_colDocumentoID.Value)
                 ' Invariant culture gives the #M/d/yyyy# literal that DataView expressions
                 ' require. The time of day is dropped from the invoice date.
-                SearchStr = String.Format(System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat, "DataFattura = #{0}#", New Date(DocumentoCliente.Data.Year, DocumentoCliente.Data.Month, DocumentoCliente.Data.Day, New System.Globalization.GregorianCalendar))
+                SearchStr = String.Format(System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat, "DataFattura >= #{0}# AND DataFattura < #{1}#", New Date(DocumentoCliente.Data.Year, DocumentoCliente.Data.Month, DocumentoCliente.Data.Day, New System.Globalization.GregorianCalendar), New Date(DocumentoCliente.Data.Year, DocumentoCliente.Data.Month, DocumentoCliente.Data.Day, New System.Globalization.GregorianCalendar).AddDays(1))
                 SearchStr &= " AND DocumentoID = " & DocumentoCliente.ID.ToString
                 FilterRowView = New DataView(dtPagamentiGrid, SearchStr, String.Empty, DataViewRowState.CurrentRows)
                 For Each rowView As DataRowView In FilterRowView
@@ -1359,6 +1359,7 @@ Public Class Gestione : Inherits MyForm
                     .ShowDialog()
 
                     Me.Visible = True
+                    .Dispose()
                 End With
             Case "OPZIONI"
                 With New Opzioni
