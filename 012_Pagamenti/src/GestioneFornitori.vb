@@ -882,6 +882,7 @@ Public Class GestioneFornitori
                     .ConfigurazioniSoftware = ConfigurazioniSoftware
                     .GridToExport = gridPagamenti
                     .ShowDialog()
+                    .Dispose()
                 End With
                 Me.Visible = True
             Case Else
@@ -928,7 +929,7 @@ Public Class GestioneFornitori
                         Dim fattura As FatturaFornitoreClass = fatture.Item(FornitoreID.ToString.Trim & "-" & FatturaID.ToString.Trim)
                         ' Several instalments of one invoice can fall in the same month. The check
                         ' keeps each reference only once in the invoice's list.
-                        If Not fattura.PagamentiRiferimenti.Contains(PagamentoRif) Then
+                        If Not fattura.PagamentiRiferimenti.Contains(PagamentoRif) AndAlso Not (row.Item("Elimina") IsNot DBNull.Value AndAlso DirectCast(row.Item("Elimina"), Boolean)) Then
                             fattura.PagamentiRiferimenti.Add(PagamentoRif)
                         End If
                         Dim datrow As New PagamentoFornitoreClass
