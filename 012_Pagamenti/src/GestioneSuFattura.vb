@@ -104,6 +104,7 @@ Public Class GestioneSuFattura
 
         AddHandler gridPagamenti.AfterColUpdate, AddressOf gridPagamenti_AfterColUpdate
         AddHandler gridPagamenti.ButtonClick, AddressOf gridPagamenti_ButtonClick
+        AddHandler gridAcconti.ButtonClick, AddressOf gridAcconti_ButtonClick
 
         AddHandler btnOK.Click, AddressOf btnOK_Click
         AddHandler btnAnnulla.Click, AddressOf btnAnnulla_Click
@@ -585,6 +586,20 @@ Public Class GestioneSuFattura
         End With
     End Sub
 
+    ''' <summary>
+    ''' Clicking the delete cell of an advance row removes that row after confirmation.
+    ''' </summary>
+    Private Sub gridAcconti_ButtonClick(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+        If e.Column.DataColumn Is gridAcconti_colDeleteRow Then
+            Dim dv As DataView = CType(gridAcconti.DataSource, DataView)
+            If gridAcconti.Row >= 0 AndAlso gridAcconti.Row < dv.Count Then
+                If System.Windows.Forms.MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.EliminaRigaGrid), String.Empty, System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
+                    dv(gridAcconti.Row).Delete()
+                End If
+            End If
+        End If
+    End Sub
+
     Private Sub btnAnnulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.Close()
     End Sub
@@ -595,9 +610,9 @@ Public Class GestioneSuFattura
         Select Case strButtonTag
             Case "HELP"
                 If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
-                    ConfigurazioniSoftware.Help_Avvia("Ricerca Fattura")
+                    ConfigurazioniSoftware.Help_Avvia("Gestione Pagamenti su Fattura")
                 Else
-                    ConfigurazioniSoftware.Help_Avvia("Invoice Search")
+                    ConfigurazioniSoftware.Help_Avvia("Invoice Payment")
                 End If
         End Select
     End Sub
@@ -656,7 +671,9 @@ Public Class GestioneSuFattura
                         .ID = dr("ID")
                     End If
                     .DataScadenza = dr("Data")
-                    .Importo = dr("Importo")
+                    If dr("Importo") IsNot System.DBNull.Value Then
+                        .Importo = dr("Importo")
+                    End If
                     .Pagato = dr("Pagato")
                     If dr("DataPagamento") IsNot System.DBNull.Value Then
                         .DataPagamento = dr("DataPagamento")
@@ -681,9 +698,9 @@ Public Class GestioneSuFattura
             End If
         Next
 
-        ' The sum is compared exactly with the invoice total, with no tolerance. Answering No, the
+        ' The sum is compared with the invoice total, both rounded to the amount decimals. Answering No, the
         ' default, keeps the dialog open with the edits intact and nothing written back.
-        If TotalePagamento <> Documento.TotaleFattura Then
+        If Math.Round(TotalePagamento, ConfigurazioniSoftware.CurrentOptions.DecimaliArrotondamentoIVA) <> Math.Round(Documento.TotaleFattura, ConfigurazioniSoftware.CurrentOptions.DecimaliArrotondamentoIVA) Then
             With ConfigurazioniSoftware
                 If System.Windows.Forms.MessageBox.Show(.DescrizioniInLingua(270) & " (" & .CurrentOptions.Valuta & " " & TotalePagamento.ToString(.GetFormatoNumeri) & ")" & Environment.NewLine & .DescrizioniInLingua(271) & " (" & .CurrentOptions.Valuta & " " & Documento.TotaleFattura.ToString(.GetFormatoNumeri) & ")" & Environment.NewLine & .DescrizioniInLingua(113), .DescrizioniInLingua(.Constants.Messages.Attenzione), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                     Exit Sub
