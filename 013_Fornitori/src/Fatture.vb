@@ -701,7 +701,11 @@ Public Class Fatture
                     ' A material chosen from the archive replaces the row. Its old total is
                     ' removed from the running amount before quantity and totals are reset to 0,
                     ' so the row adds nothing until a quantity is entered.
-                    ImportoTotale -= CDbl(gridMateriali_colImportoTotale.Value)
+                    If gridMateriali_colSconto.Value Is System.DBNull.Value Then
+                        ImportoTotale -= CDbl(gridMateriali_colImportoTotale.Value)
+                    Else
+                        ImportoTotale -= CDbl(gridMateriali_colImportoTotale.Value) * (1 - CDbl(gridMateriali_colSconto.Value) / 100)
+                    End If
                 End If
                 txtImponibile.Text = ImportoTotale.ToString(ConfigurazioniSoftware.GetFormatoNumeri)
 
@@ -1491,8 +1495,8 @@ Public Class Fatture
             .AliquotaIVA = Double.Parse(txtIvaAliquta.Text)
             .ImportoIVA = Double.Parse(txtImportoIVA.Text)
             .Ritenuta = Double.Parse(txtRitenuta.Text)
-            ' AliquotaRitenuta is assigned only when a withholding amount exists.
-            If .Ritenuta > 0 Then .AliquotaRitenuta = ConfigurazioniSoftware.CurrentOptions.Fornitori_Ritenuta
+            ' AliquotaRitenuta is taken from the options when a withholding amount exists, and is 0 otherwise.
+            If .Ritenuta > 0 Then .AliquotaRitenuta = ConfigurazioniSoftware.CurrentOptions.Fornitori_Ritenuta Else .AliquotaRitenuta = 0
             .TotaleFattura = Double.Parse(txtTotaleFattura.Text)
             .IsNotaCredito = chkIsNotaCredito.Checked
 
