@@ -583,14 +583,14 @@ Public Class FattureRicercaAvanzata
     End Sub
 
     Private Sub AggiornaGrid()
-        ' The year boxes accept typed text of up to four characters. Integer.Parse throws on an
-        ' empty or non-numeric entry before the range check below runs.
-        Dim AnnoDal As Integer = Integer.Parse(panelLimiti_cmbAnnoDa.Text)
-        Dim AnnoAl As Integer = Integer.Parse(panelLimiti_cmbAnnoA.Text)
+        ' The year boxes accept typed text of up to four characters. An empty or non-numeric
+        ' entry is rejected by the check below with the same message as an invalid range.
+        Dim AnnoDal As Integer
+        Dim AnnoAl As Integer
         ' Months are compared by list position, not by ID, and only when both years are equal.
         ' Across different years any months pass, so month 11 of year Y to month 2 of year Y+1 is
         ' accepted.
-        If (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDal = AnnoAl) OrElse AnnoDal > AnnoAl Then
+        If Not Integer.TryParse(panelLimiti_cmbAnnoDa.Text, AnnoDal) OrElse Not Integer.TryParse(panelLimiti_cmbAnnoA.Text, AnnoAl) OrElse (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDal = AnnoAl) OrElse AnnoDal > AnnoAl Then
             MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua.Item(200), ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -679,6 +679,7 @@ Public Class FattureRicercaAvanzata
                     .GridToExport = gridFatture
                     .ShowDialog()
                 End With
+                FormEsportaInExcel.Dispose()
                 Me.Visible = True
         End Select
     End Sub
