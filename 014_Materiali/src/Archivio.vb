@@ -256,9 +256,9 @@ Public Class Archivio
             SendKeys.Send(Chr(9))
         Else
             If Not bModifica Then
-                ' An entry counts as modified only when the active control's text differs from its
-                ' old value, ignoring case and surrounding spaces.
-                If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then bModifica = True
+                ' An entry counts as modified when a printable character or Backspace is typed or the active
+                ' control's text differs from its old value, ignoring case and surrounding spaces.
+                If Not Char.IsControl(e.KeyChar) OrElse e.KeyChar = ControlChars.Back OrElse Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then bModifica = True
             End If
         End If
     End Sub
@@ -508,6 +508,7 @@ Public Class Archivio
             Else
                 ' Closing the search window without a selection also closes this window.
                 Me.Close()
+                If Not Me.IsDisposed Then Me.Visible = True
             End If
             .Dispose()
         End With
