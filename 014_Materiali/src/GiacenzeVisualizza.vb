@@ -256,6 +256,7 @@ Public Class GiacenzeVisualizza
                 Form.ConfigurazioniSoftware = ConfigurazioniSoftware
                 Form.GridToExport = gridVisualizza
                 Form.ShowDialog()
+                Form.Dispose()
                 Me.Visible = True
         End Select
 
