@@ -505,11 +505,11 @@ Public Class Movimenti
     Private Sub FindDipendente()
 
         If cmbDipendente.SelectedIndex > -1 Then
-            ' The name is split at the first "-": the part before it, end-trimmed, is the surname
+            ' The name is split at the " - " separator: the part before it, end-trimmed, is the surname
             ' and the part after it, trimmed, is the name. This relies on the "Cognome - Nome"
             ' format built in Load. A Codice of 0 means no employee matched, so the selection is
             ' cleared.
-            With GestioneDipendenti.GetDipendente_ByCognomeNome(cmbDipendente.Text.Split("-")(0).TrimEnd, cmbDipendente.Text.Split("-")(1).Trim)
+            With GestioneDipendenti.GetDipendente_ByCognomeNome(cmbDipendente.Text.Split(New String() {" - "}, StringSplitOptions.None)(0).TrimEnd, cmbDipendente.Text.Split(New String() {" - "}, StringSplitOptions.None)(1).Trim)
                 If .Codice = 0 Then
                     cmbDipendente.SelectedIndex = -1
                     Exit Sub
@@ -576,7 +576,7 @@ Public Class Movimenti
             ' An employee code is stored only when a name is present in the combo. Otherwise
             ' DipendenteCodice keeps its default.
             If cmbDipendente.Visible = True AndAlso cmbDipendente.Text.Length > 0 Then _
-                .DipendenteCodice = GestioneDipendenti.GetDipendente_ByCognomeNome(cmbDipendente.Text.Split("-")(0).TrimEnd, cmbDipendente.Text.Split("-")(1).Trim).Codice
+                .DipendenteCodice = GestioneDipendenti.GetDipendente_ByCognomeNome(cmbDipendente.Text.Split(New String() {" - "}, StringSplitOptions.None)(0).TrimEnd, cmbDipendente.Text.Split(New String() {" - "}, StringSplitOptions.None)(1).Trim).Codice
         End With
 
         ' Save takes a list, so the single movement is wrapped in one.
