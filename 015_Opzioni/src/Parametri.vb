@@ -624,6 +624,7 @@ Public Class Parametri
         Dim objTmp As New Parametri_Advanced()
         objTmp.ConfigurazioniSoftware = ConfigurazioniSoftware
         objTmp.ShowDialog()
+        objTmp.Dispose()
         Me.Visible = True
     End Sub
 #End Region
