@@ -1089,6 +1089,10 @@ Public Class Gestione
                 End If
 
                 If Not ConfigurazioniSoftware.SalvataggioDati(Me, row) Then
+                    If row IsNot RowPreventivo Then
+                        GestionePreventivi.dtArchivio.Rows.Remove(row)
+                        txtID.Text = String.Empty
+                    End If
                     Me.Cursor = Cursors.Default
 
                     Exit Sub
@@ -1287,7 +1291,6 @@ Public Class Gestione
                 End If
 
                 RicercaPreventivo()
-                bModifica = False
 
             Case "ALLEGATI"
                 Dim Allegati As New Scanner.Allegati
