@@ -594,6 +594,18 @@ Public Class ExportArchivi
         ' in the grid.
         CType(gridExport.DataSource, DataView).RowFilter = String.Empty
 
+        For Each _Colonna As C1DataColumn In gridExport.Columns
+            If (TypeOf _Colonna Is Configurazioni.MyDataGridTextColumn) Then
+                With CType(_Colonna, Configurazioni.MyDataGridTextColumn)
+                    .Visibile = lstCampiVisible.Contains(.DataField)
+                End With
+            ElseIf (TypeOf _Colonna Is Configurazioni.MyDataGridNumericColumn) Then
+                With CType(_Colonna, Configurazioni.MyDataGridNumericColumn)
+                    .Visibile = lstCampiVisible.Contains(.DataField)
+                End With
+            End If
+        Next
+
         Me.Visible = True
     End Sub
 End Class
