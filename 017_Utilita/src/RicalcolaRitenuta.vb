@@ -242,7 +242,7 @@ Public Class RicalcolaRitenuta
         'accetto le 'modifiche'
         Me.dtRicalcolo.AcceptChanges()
         'ottengo i dati ordinati per data da decrescente
-        ordinati = New DataView(Me.dtRicalcolo, String.Empty, "DataDa DESC", DataViewRowState.CurrentRows)
+        ordinati = New DataView(Me.dtRicalcolo, "DataDa IS NOT NULL", "DataDa DESC", DataViewRowState.CurrentRows)
 
         Dim GestioneFatture As New Configurazioni.Fatture
         GestioneFatture.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
