@@ -187,6 +187,7 @@ Public Class ExportData
         ' Repaints at once instead of waiting for the message loop, so the label and bar show each
         ' record as it arrives.
         ProgressExport.Refresh()
+        lblInProcess.Refresh()
     End Sub
 
     Private Sub ProgressProcessEnd()
