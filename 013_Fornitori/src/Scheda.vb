@@ -1126,7 +1126,7 @@ Public Class Scheda
                     With cmbRiferimento
                         ' A new reference is added to the combo so autocomplete offers it from now
                         ' on.
-                        If .FindString(.Text.Trim) = -1 Then
+                        If .FindStringExact(.Text.Trim) = -1 Then
                             .Items.Add(.Text.Trim)
                             .AutoCompleteSource = AutoCompleteSource.ListItems
                         End If
