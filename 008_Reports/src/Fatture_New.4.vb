@@ -324,15 +324,14 @@ Partial Public Class Fatture_New
                     Me.lblDataAttivazione.Width = Me.PageStd.MeasureText(Me.lblDataAttivazione.Text).Width * 1.2
                     Me.lblDataScadenza.Width = Me.PageStd.MeasureText(Me.lblDataScadenza.Text).Width * 1.2
                     Me.lblLineaTipo.Width = Me.PageStd.MeasureText(Me.lblLineaTipo.Text).Width * 1.2
-                    ' The values column begins at the widest label's width, measured from the
-                    ' section's left edge. This keeps all values aligned whatever the label
-                    ' language.
+                    ' The values column begins at the labels' left edge plus the widest label's
+                    ' width. This keeps all values aligned whatever the label language.
                     Dim max As Single = Me.lblContrattoCodice.Width
                     max = Math.Max(max, Me.lblDataAttivazione.Width)
                     max = Math.Max(max, Me.lblDataScadenza.Width)
                     max = Math.Max(max, Me.lblLineaTipo.Width)
 
-                    Me.txtContrattoCodice.Left = max
+                    Me.txtContrattoCodice.Left = Me.lblContrattoCodice.Left + max
                     Me.txtDataAttivazione.Left = Me.txtContrattoCodice.Left
                     Me.txtDataScadenza.Left = Me.txtContrattoCodice.Left
                     Me.txtLineaTipo.Left = Me.txtContrattoCodice.Left
