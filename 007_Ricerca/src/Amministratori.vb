@@ -620,6 +620,7 @@ Public Class Amministratori
                 DalmenoRicerca = strEsitoSort
 
                 txtRicerca.Text = [String].Empty
+                strRicerca = [String].Empty
                 With cmbRicerca
                     ' The hidden combo shows the sort column, so FindString in "initial text" mode
                     ' matches the start of that column, in the same row order as the grid.
@@ -724,7 +725,7 @@ Public Class Amministratori
                     Dim intCodiceRicerca As Integer = cmbRicerca.FindString(strRicerca)
                     If Not (intCodiceRicerca = -1) Then
                         cmbRicerca.SelectedIndex = intCodiceRicerca
-                    ElseIf oldRowSelected <> -1 Then
+                    ElseIf oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                         ' When nothing matches, the selection goes back to the last row synced
                         ' with the grid instead of jumping.
                         cmbRicerca.SelectedIndex = oldRowSelected

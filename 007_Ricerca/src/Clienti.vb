@@ -853,9 +853,10 @@ Public Class Clienti
 			dvRicerca.RowFilter = String.Empty
 			DalmenoRicerca = dalmeno
 			txtRicerca.Text = String.Empty
+			strRicerca = String.Empty
 			With cmbRicerca
 				.DisplayMember = dalmeno
-				.SelectedIndex = 0
+				If .Items.Count > 0 Then .SelectedIndex = 0
 			End With
 			gridRicerca.AllowColSelect = False
 		End If
@@ -946,6 +947,7 @@ Public Class Clienti
 		If Not bAccettaChar Then
 			e.Handled = True
 		Else
+			strRicerca = txtRicerca.Text & e.KeyChar
 			cmbRicerca.Focus()
 		End If
 
@@ -959,7 +961,7 @@ Public Class Clienti
 					' stays selected.
 					Dim newSelect As Integer = cmbRicerca.FindString(strRicerca)
 					If newSelect = -1 Then
-						If oldRowSelected <> -1 Then
+						If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
 							cmbRicerca.SelectedIndex = oldRowSelected
 						End If
 					Else
@@ -1081,6 +1083,7 @@ Public Class Clienti
 				ExportExcel.ConfigurazioniSoftware = ConfigurazioniSoftware
 				ExportExcel.GridToExport = gridRicerca
 				ExportExcel.ShowDialog()
+				ExportExcel.Dispose()
 				Me.Visible = True
 
 			Case "VIDEO", _

@@ -469,7 +469,7 @@ Inherits Configurazioni.MyForm
             ' With no prefix match the previous row stays selected. The typed character still
             ' appears, so text and selection can differ.
             If iIndexRicerca = -1 Then
-                If oldRowSelected <> -1 Then
+                If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                     cmbRicerca.SelectedIndex = oldRowSelected ' Rimetto la vecchia riga selezionata
                 End If
             Else

@@ -442,11 +442,12 @@ Public Class Dipendenti
                 dvRicerca.RowFilter = String.Empty
                 DalmenoRicerca = SortingField
                 txtRicerca.Text = String.Empty
+                strRicerca = String.Empty
                 With cmbRicerca
                     ' The combo shows the sorted column, so FindString matches on the same column
                     ' the grid is ordered by.
                     .DisplayMember = SortingField
-                    .SelectedIndex = 0
+                    If .Items.Count > 0 Then .SelectedIndex = 0
                 End With
                 gridRicerca.AllowColSelect = False
             End If
@@ -527,6 +528,7 @@ Public Class Dipendenti
         If bAccettaChar = False Then
             e.Handled = True
         Else
+            strRicerca = txtRicerca.Text & e.KeyChar
             cmbRicerca.Focus()
         End If
 
@@ -545,7 +547,7 @@ Public Class Dipendenti
                     Else
                         ' When nothing matches, the selection goes back to the last row that did
                         ' match.
-                        If oldRowSelected <> -1 Then
+                        If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                             cmbRicerca.SelectedIndex = oldRowSelected
                         End If
                     End If
@@ -660,6 +662,7 @@ Public Class Dipendenti
                     .ConfigurazioniSoftware = ConfigurazioniSoftware
                     .GridToExport = gridRicerca
                     .ShowDialog()
+                    .Dispose()
                     Me.Visible = True
                 End With
 

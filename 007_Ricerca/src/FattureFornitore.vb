@@ -401,7 +401,7 @@ Public Class FattureFornitore
             Dim i As Integer = cmbRicerca.FindString(strRicerca)
             If i = -1 Then
                 ' When nothing matches, the previously selected row stays selected.
-                If oldRowSelected <> -1 Then
+                If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                     cmbRicerca.SelectedIndex = oldRowSelected
                 End If
             Else

@@ -538,6 +538,7 @@ Public Class Fornitori
                 dvRicerca.RowFilter = String.Empty
                 DalmenoRicerca = CurrentSortingField
                 txtRicerca.Text = String.Empty
+                strRicerca = String.Empty
                 With cmbRicerca
                     ' The hidden combo displays the sort field, so the FindString search in Codice
                     ' mode matches typed text against the column the grid is sorted by.
@@ -661,7 +662,7 @@ Public Class Fornitori
                     ' sort field. With no match, the selection falls back to the last row reached.
                     Dim iRow As Integer = cmbRicerca.FindString(strRicerca)
                     If iRow = -1 Then
-                        If oldRowSelected <> -1 Then
+                        If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                             cmbRicerca.SelectedIndex = oldRowSelected
                         End If
                     Else

@@ -367,7 +367,7 @@ Public Class Materiali
             If nNewRow = -1 Then
                 ' With no prefix match, the selection returns to the last valid row instead of
                 ' moving.
-                If oldRowSelected <> -1 Then
+                If oldRowSelected <> -1 AndAlso oldRowSelected < Me.cmbRicerca.Items.Count Then
                     Me.cmbRicerca.SelectedIndex = oldRowSelected
                 End If
             Else

@@ -318,7 +318,7 @@ Public Class PagamentiConfigura
             ' With no prefix match, the selection goes back to the last valid row, so typing an
             ' unmatched character never moves the grid.
             If n = -1 Then
-                If oldRowSelected <> -1 Then
+                If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                     cmbRicerca.SelectedIndex = oldRowSelected
                 End If
             Else

@@ -471,7 +471,7 @@ Public Class Preventivi
                 .DisplayMember = strSort
                 ' The hidden combo shares dvRicerca with the grid, so its index is the grid row in
                 ' sorted order.
-                .SelectedIndex = 0
+                If .Items.Count > 0 Then .SelectedIndex = 0
             End With
             gridRicerca.AllowColSelect = False
         End If
@@ -557,7 +557,7 @@ Public Class Preventivi
                     ' ignoring case. With no match the last selected row is kept.
                     Dim IDsimile As Integer = cmbRicerca.FindString(strRicerca)
                     If IDsimile = -1 Then
-                        If oldRowSelected <> -1 Then
+                        If oldRowSelected <> -1 AndAlso oldRowSelected < cmbRicerca.Items.Count Then
                             cmbRicerca.SelectedIndex = oldRowSelected
                         End If
                     Else
