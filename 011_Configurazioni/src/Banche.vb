@@ -103,9 +103,11 @@ Public Class Banche
     Public Sub SaveTable()
         Dim ds As New DataSet
         ds.Tables.Add(dtArchivio)
-        ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-
-        ds.Tables.Clear()
-        ds.Dispose()
+        Try
+            ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            ds.Tables.Clear()
+            ds.Dispose()
+        End Try
     End Sub
 End Class

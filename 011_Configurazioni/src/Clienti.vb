@@ -456,12 +456,15 @@ Public Class Clienti
 
         With IoDataSet
             .Tables.AddRange(New DataTable() {dtArchivio})
-            .WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-            ' A DataTable can belong to only one DataSet at a time. Clearing the tables releases
-            ' dtArchivio so the next save, or any other caller, can attach it to a new DataSet
-            ' without an ArgumentException.
-            .Tables.Clear()
-            .Dispose()
+            Try
+                .WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+            Finally
+                ' A DataTable can belong to only one DataSet at a time. Clearing the tables releases
+                ' dtArchivio so the next save, or any other caller, can attach it to a new DataSet
+                ' without an ArgumentException.
+                .Tables.Clear()
+                .Dispose()
+            End Try
         End With
     End Sub
 
@@ -857,9 +860,12 @@ Public Class Clienti
 
         With IoDataSet
             .Tables.AddRange(New DataTable() {dtVisiteStandard})
-            .WriteXml(NomeFileClientiVisiteStandard, XmlWriteMode.WriteSchema)
-            .Tables.Clear()
-            .Dispose()
+            Try
+                .WriteXml(NomeFileClientiVisiteStandard, XmlWriteMode.WriteSchema)
+            Finally
+                .Tables.Clear()
+                .Dispose()
+            End Try
         End With
     End Function
 

@@ -256,12 +256,15 @@ Public Class CodiciIva
         With wDataSet
             ' A DataTable can belong to only one DataSet at a time.
             .Tables.Add(Me.dtArchivio)
-            .WriteXml( _
-                FileArchivio, _
-                System.Data.XmlWriteMode.WriteSchema)
-            ' Detaching the table lets dtArchivio be added to a new DataSet on the next save.
-            .Tables.Clear()
-            .Dispose()
+            Try
+                .WriteXml( _
+                    FileArchivio, _
+                    System.Data.XmlWriteMode.WriteSchema)
+            Finally
+                ' Detaching the table lets dtArchivio be added to a new DataSet on the next save.
+                .Tables.Clear()
+                .Dispose()
+            End Try
         End With
     End Sub
 

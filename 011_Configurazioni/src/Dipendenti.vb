@@ -193,11 +193,14 @@ Public Class Dipendenti
         ' A DataTable can belong to only one DataSet, and Add throws ArgumentException
         ' otherwise. dtArchivio must not be attached elsewhere when this runs.
         ds.Tables.Add(dtArchivio)
-        ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        ' Detaches dtArchivio before disposing the DataSet, so the table stays usable and can
-        ' be added again on the next save.
-        ds.Tables.Clear()
-        ds.Dispose()
+        Try
+            ds.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            ' Detaches dtArchivio before disposing the DataSet, so the table stays usable and can
+            ' be added again on the next save.
+            ds.Tables.Clear()
+            ds.Dispose()
+        End Try
     End Sub
 
 #End Region

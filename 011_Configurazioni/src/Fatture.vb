@@ -1163,9 +1163,12 @@ Public Class Fatture
         ' releases it, so the same table can be saved again. WriteSchema keeps the column types in
         ' the file.
         dsDataSet.Tables.Add(dtArchivio)
-        dsDataSet.WriteXml(NomeFile, XmlWriteMode.WriteSchema)
-        dsDataSet.Tables.Clear()
-        dsDataSet.Dispose()
+        Try
+            dsDataSet.WriteXml(NomeFile, XmlWriteMode.WriteSchema)
+        Finally
+            dsDataSet.Tables.Clear()
+            dsDataSet.Dispose()
+        End Try
 
         'LA CANCELLO PER FORZARE LA RILETTURA DEI DATI E RICALCOLARMI I TOTALI
         If dtArchiviList.ContainsKey(NomeFile) Then

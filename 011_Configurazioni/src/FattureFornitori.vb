@@ -387,9 +387,12 @@ Public Class FattureFornitori
         ds.Tables.Add(dtFattureFornitori(IDFornitore))
         ' WriteSchema stores the column types in the file next to the rows, so the columns come
         ' back with their declared types when the file is read.
-        ds.WriteXml(ConfigurazioniSoftware.PercorsoFilesFornitori & IDFornitore.ToString.PadLeft(5, "0"c) & ".xml", XmlWriteMode.WriteSchema)
-        ds.Tables.Clear()
-        ds.Dispose()
+        Try
+            ds.WriteXml(ConfigurazioniSoftware.PercorsoFilesFornitori & IDFornitore.ToString.PadLeft(5, "0"c) & ".xml", XmlWriteMode.WriteSchema)
+        Finally
+            ds.Tables.Clear()
+            ds.Dispose()
+        End Try
     End Sub
 
     ''' <summary>

@@ -228,9 +228,12 @@ Public Class Fornitori
             .Tables.Add(dtArchivio)
             ' The schema is written with the data so that ReadXml restores the Boolean and Double
             ' column types on reload instead of reading every column as text.
-            .WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-            .Tables.Clear()
-            .Dispose()
+            Try
+                .WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+            Finally
+                .Tables.Clear()
+                .Dispose()
+            End Try
         End With
     End Sub
 

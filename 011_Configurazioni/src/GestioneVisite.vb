@@ -425,9 +425,12 @@ Public Class Visite
         dsArchivio.Tables.Add(dtArchivio)
         ' WriteSchema stores the column types in the file so they are restored when it is read
         ' back.
-        dsArchivio.WriteXml(PathFile, XmlWriteMode.WriteSchema)
-        dsArchivio.Tables.Clear()
-        dsArchivio.Dispose()
+        Try
+            dsArchivio.WriteXml(PathFile, XmlWriteMode.WriteSchema)
+        Finally
+            dsArchivio.Tables.Clear()
+            dsArchivio.Dispose()
+        End Try
     End Sub
 
     ''' <summary>

@@ -288,10 +288,13 @@ Public Class MaterialiMovimenti
     Public Sub SaveTable(ByVal MaterialeID As Integer)
         Dim DS As New DataSet
         DS.Tables.Add(dtMaterialiMovimenti(MaterialeID))
-        DS.WriteXml(Me.ConfigurazioniSoftware.PercorsoFilesMagazzino & MaterialeID.ToString.PadLeft(5, "0"c) & ".xml", XmlWriteMode.WriteSchema)
-        ' Detaches the table again so the next save can add it to a new DataSet.
-        DS.Tables.Clear()
-        DS.Dispose()
+        Try
+            DS.WriteXml(Me.ConfigurazioniSoftware.PercorsoFilesMagazzino & MaterialeID.ToString.PadLeft(5, "0"c) & ".xml", XmlWriteMode.WriteSchema)
+        Finally
+            ' Detaches the table again so the next save can add it to a new DataSet.
+            DS.Tables.Clear()
+            DS.Dispose()
+        End Try
     End Sub
 
     ''' <summary>

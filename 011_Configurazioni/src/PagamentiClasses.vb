@@ -522,12 +522,14 @@ Public Class Pagamenti
     Public Sub SaveTable(ByVal dtArchivio As DataTable, ByVal FileName As String)
         Dim dtArchiviXML As New DataSet
         dtArchiviXML.Tables.Add(dtArchivio)
-        dtArchiviXML.WriteXml(FileName, XmlWriteMode.WriteSchema)
-
-        ' A DataTable can belong to only one DataSet. Detaching it here lets the same table be
-        ' saved again later and used elsewhere.
-        dtArchiviXML.Tables.Clear()
-        dtArchiviXML.Dispose()
+        Try
+            dtArchiviXML.WriteXml(FileName, XmlWriteMode.WriteSchema)
+        Finally
+            ' A DataTable can belong to only one DataSet. Detaching it here lets the same table be
+            ' saved again later and used elsewhere.
+            dtArchiviXML.Tables.Clear()
+            dtArchiviXML.Dispose()
+        End Try
     End Sub
 End Class
 

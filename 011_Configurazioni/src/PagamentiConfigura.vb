@@ -257,10 +257,12 @@ Public Class PagamentiConfigura
 
         ' WriteSchema stores the column types with the data, so Integer and Double columns come
         ' back typed.
-        dsArchivio.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-
-        dsArchivio.Tables.Clear()
-        dsArchivio.Dispose()
+        Try
+            dsArchivio.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
+        Finally
+            dsArchivio.Tables.Clear()
+            dsArchivio.Dispose()
+        End Try
 
     End Sub
 

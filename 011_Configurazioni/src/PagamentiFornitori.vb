@@ -317,9 +317,12 @@ Public Class PagamentiFornitori
         Dim dsImportazioni As New DataSet
         dsImportazioni.Tables.Add(dtArchivio)
 
-        dsImportazioni.WriteXml(FileName, XmlWriteMode.WriteSchema)
-        dsImportazioni.Tables.Clear()
-        dsImportazioni.Dispose()
+        Try
+            dsImportazioni.WriteXml(FileName, XmlWriteMode.WriteSchema)
+        Finally
+            dsImportazioni.Tables.Clear()
+            dsImportazioni.Dispose()
+        End Try
     End Sub
 
 
