@@ -1001,10 +1001,10 @@ Public Class ConfigurazioniSoftware
                             Dim valoreDalmeno As String = strValuesCurr.Substring(IndexLowProp + prop.Name.Length + 2, IndexHighProp - IndexLowProp - prop.Name.Length - 2).Trim
                             ' controllo sia un dalmeno diverso dell'oggetto
                             If prop.PropertyType Is GetType(System.Double) OrElse prop.PropertyType Is GetType(System.Single) Then
-                                ' Same comma-or-dot split as in FastOpenXml, and a negative
-                                ' integer part subtracts the fraction: "-3,25" gives -3 - 0.25
-                                ' = -3.25. Errors are swallowed, and the property keeps its
-                                ' default.
+                                ' Same comma-or-dot split as in FastOpenXml, and a leading minus
+                                ' subtracts the fraction: "-3,25" gives -3 - 0.25 = -3.25 and
+                                ' "-0,5" gives -0.5. Errors are swallowed, and the property keeps
+                                ' its default.
                                 Try
                                     If valoreDalmeno.Trim.Length = 0 Then
                                         prop.SetValue(NuovoOggettoDaAggiungere, 0, Nothing) ' imposto il valore a 0 se non impostato
@@ -1027,7 +1027,7 @@ Public Class ConfigurazioniSoftware
                                             NewValoreDalmeno = Double.Parse(ValorePrima)
                                         End If
                                         If ValoreDopo.Length > 0 Then
-                                            If NewValoreDalmeno >= 0 Then
+                                            If Not ValorePrima.StartsWith("-") Then
                                                 NewValoreDalmeno += (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
                                             Else
                                                 NewValoreDalmeno -= (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
@@ -1904,6 +1904,7 @@ Public Class ConfigurazioniSoftware
                     End While
 
                     ActiveForm.Controls.Remove(Isx)
+                    Isx.Dispose()
 
                 End If
 
