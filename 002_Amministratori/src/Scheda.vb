@@ -575,16 +575,21 @@ Public Class Scheda
                     ' Any other key marks the record as changed once the active field's text
                     ' differs from its OldValue. The test ignores case and surrounding spaces, so
                     ' "abc " against "ABC" counts as unchanged.
-                    If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                        bModifica = True
-                    End If
+                    ' The comparison is queued so that it runs once the key has been applied to the field.
+                    Me.BeginInvoke(New MethodInvoker(Sub()
+                                                         If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
+                                                             bModifica = True
+                                                         End If
+                                                     End Sub))
                 End If
             End If
         Else
             If bModifica = False Then
-                If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                    bModifica = True
-                End If
+                Me.BeginInvoke(New MethodInvoker(Sub()
+                                                     If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
+                                                         bModifica = True
+                                                     End If
+                                                 End Sub))
             End If
         End If
 

@@ -20,12 +20,15 @@ Partial Public Class Gestione
 
         ' Once bModifica is true it stays true. The comparison ignores case and surrounding
         ' spaces, so typing "abc" over "ABC " does not count as a change.
+        ' The comparison is queued so that it runs once the key has been applied to the field.
         If Not bModifica Then
             '---> Non sono ancora in modifica: controllo se ho modificato un controllo
-            If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                '---> se il dalmeno modificato è un dalmeno cercato, allora mi metto in modifica, altrimenti è stata eseguita un'operazione nella griglia
-                bModifica = True
-            End If
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
+                                                     '---> se il dalmeno modificato è un dalmeno cercato, allora mi metto in modifica, altrimenti è stata eseguita un'operazione nella griglia
+                                                     bModifica = True
+                                                 End If
+                                             End Sub))
         End If
 
     End Sub

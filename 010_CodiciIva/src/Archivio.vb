@@ -290,9 +290,12 @@ Public Class Archivio
         If bModifica = False Then
             ' The record counts as modified as soon as the active control's trimmed text differs
             ' from its old value, ignoring case. A change of case alone is not counted.
-            If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                bModifica = True
-            End If
+            ' The comparison is queued so that it runs once the key has been applied to the field.
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
+                                                     bModifica = True
+                                                 End If
+                                             End Sub))
         End If
     End Sub
 

@@ -531,8 +531,13 @@ Public Class Scheda
         ' must insert a new line.
         If Not Object.ReferenceEquals(Me.ActiveControl, txtNote) AndAlso Not Object.ReferenceEquals(Me.ActiveControl, txtPagamentoDescrizione) AndAlso e.KeyChar = ControlChars.Cr Then
             SendKeys.Send(vbTab)
-        ElseIf Not bModifica AndAlso objActiveControl.Oggetto.Text.Trim.ToUpper <> objActiveControl.OldValue.Trim.ToUpper Then
-            bModifica = True
+        ElseIf Not bModifica Then
+            ' The comparison is queued so that it runs once the key has been applied to the field.
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 If objActiveControl.Oggetto.Text.Trim.ToUpper <> objActiveControl.OldValue.Trim.ToUpper Then
+                                                     bModifica = True
+                                                 End If
+                                             End Sub))
         End If
     End Sub
     Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
