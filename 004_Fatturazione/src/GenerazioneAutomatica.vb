@@ -1795,6 +1795,8 @@ Public Class GenerazioneAutomatica
     ''' checking one of them is enough.
     ''' </summary>
     Private Sub GetSituazionePagamenti()
+        PagamentiScadutiList.Clear()
+        PagamentiSituazioneList.Clear()
 
         Dim AnniDefiniti As List(Of Integer) = Me.ConfigurazioniSoftware.GetAnniDefiniti()
         If AnniDefiniti.Count > 0 Then
