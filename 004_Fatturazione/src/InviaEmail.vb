@@ -997,6 +997,7 @@ Public Class InviaEmail
                .GridToExport = Me.gridFatture
                'Showing
                .ShowDialog()
+               .Dispose()
             End With
             Me.Visible = True
 

@@ -1089,12 +1089,14 @@ Public Class RicercaAvanzata
                     ' visibility.
                     .GridToExport = gridFatture
                     .ShowDialog()
+                    .Dispose()
                     Me.Visible = True
                 End With
             Case "OPZIONI"
                 Dim RicercaAvanzata_Opzioni_Form As New Fatturazione.RicercaAvanzata_Opzioni
                 RicercaAvanzata_Opzioni_Form.ConfigurazioniSoftware = ConfigurazioniSoftware
                 RicercaAvanzata_Opzioni_Form.ShowDialog()
+                RicercaAvanzata_Opzioni_Form.Dispose()
 
                 ' Reapplied after the options dialog because RicercaAvanzata_RiferimentoShow may
                 ' have changed. The column still needs a referenced document from an earlier

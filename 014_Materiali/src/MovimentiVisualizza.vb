@@ -551,6 +551,14 @@ Public Class MovimentiVisualizza
             Exit Sub
         End If
 
+        ' Both year boxes are limited to 2000-9999 by Definisci_Limiti, but either can be left
+        ' empty. An empty year shows the invalid-range warning and nothing is loaded.
+        Dim IntAnnoDal As Integer
+        Dim IntAnnoAl As Integer
+        If Not Integer.TryParse(panelLimiti_txtAnnoDal.Text, IntAnnoDal) OrElse Not Integer.TryParse(panelLimiti_txtAnnoAl.Text, IntAnnoAl) Then
+            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(200), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -583,9 +591,6 @@ Public Class MovimentiVisualizza
         ' month lists' ID values must be Integer.
         Dim IntMeseDal As Integer = DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer)
         Dim IntMeseAl As Integer = DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer)
-        ' Both year boxes are limited to 2000-9999 by Definisci_Limiti.
-        Dim IntAnnoDal As Integer = Integer.Parse(panelLimiti_txtAnnoDal.Text)
-        Dim IntAnnoAl As Integer = Integer.Parse(panelLimiti_txtAnnoAl.Text)
 
         Dim MovimentiColl As List(Of MaterialeMovimentoClass)
 
@@ -735,6 +740,7 @@ Public Class MovimentiVisualizza
                 EsportaExcel.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
                 EsportaExcel.GridToExport = gridVisualizza
                 EsportaExcel.ShowDialog()
+                EsportaExcel.Dispose()
                 Me.Visible = True
         End Select
 

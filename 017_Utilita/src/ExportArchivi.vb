@@ -588,6 +588,7 @@ Public Class ExportArchivi
             ' filtered and laid out.
             .HasImmediateRun = True
             .ShowDialog()
+            .Dispose()
         End With
 
         ' The filter is cleared after the dialog returns, so all rows, checked or not, show again
