@@ -1074,12 +1074,12 @@ Public Class Gestione : Inherits MyForm
         End If
     End Sub
     Private Sub AggiornaGrid()
-        Dim AnnoDa As Integer = Integer.Parse(panelLimiti_cmbAnnoDa.Text), AnnoA As Integer = Integer.Parse(panelLimiti_cmbAnnoA.Text)
+        Dim AnnoDa As Integer, AnnoA As Integer
         ' Months are compared by SelectedIndex, not by value, so GlobalMesi and GlobalMesi2 must
         ' list the months in the same order. A start after the end, in the same year or across
-        ' years, only shows a warning and leaves the grid as it was. Integer.Parse throws on empty
-        ' or non-numeric year text.
-        If (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDa = AnnoA) OrElse _
+        ' years, only shows a warning and leaves the grid as it was. An empty or non-numeric year
+        ' text gets the same warning.
+        If Not Integer.TryParse(panelLimiti_cmbAnnoDa.Text, AnnoDa) OrElse Not Integer.TryParse(panelLimiti_cmbAnnoA.Text, AnnoA) OrElse (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDa = AnnoA) OrElse _
             AnnoDa > AnnoA Then
             System.Windows.Forms.MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(200), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
         Else

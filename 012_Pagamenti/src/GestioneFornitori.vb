@@ -732,12 +732,12 @@ Public Class GestioneFornitori
     End Sub
 
     Private Sub AggiornaGrid()
-        Dim AnnoDa As Integer = Integer.Parse(panelLimiti_txtAnnoDa.Text)
-        Dim AnnoA As Integer = Integer.Parse(panelLimiti_txtAnnoA.Text)
+        Dim AnnoDa As Integer
+        Dim AnnoA As Integer
         ' Months are compared by combo position, so both month lists must be in calendar order.
         ' For example, from month 3 to month 1 of the same year is rejected, while month 12 of one
-        ' year to month 1 of the next is accepted.
-        If (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDa = AnnoA) OrElse AnnoDa > AnnoA Then
+        ' year to month 1 of the next is accepted. An empty year box gets the same warning.
+        If Not Integer.TryParse(panelLimiti_txtAnnoDa.Text, AnnoDa) OrElse Not Integer.TryParse(panelLimiti_txtAnnoA.Text, AnnoA) OrElse (panelLimiti_cmbMeseDal.SelectedIndex > panelLimiti_cmbMeseAl.SelectedIndex AndAlso AnnoDa = AnnoA) OrElse AnnoDa > AnnoA Then
             MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(200),
                           ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione),
                           MessageBoxButtons.OK, MessageBoxIcon.Warning)
