@@ -550,9 +550,10 @@ Public Class Opzioni
     End Sub
 
     Private Sub Form_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        ' Enter moves focus forward by sending a Tab.
+        ' Enter moves focus forward by sending a Tab, except in the multiline footer box, where
+        ' it is left to the box.
         If e.KeyChar = ChrW(Keys.Return) Then
-            SendKeys.Send(vbTab)
+            If ActiveControl IsNot txtPiedePreventivo Then SendKeys.Send(vbTab)
         End If
     End Sub
 #End Region
@@ -647,6 +648,7 @@ Public Class Opzioni
                         ' Image.FromFile throws for a file GDI+ cannot read, so a non-image ends
                         ' in the warning and nothing is copied or added.
                         Dim FileImagine As Image = Image.FromFile(.FileName)
+                        FileImagine.Dispose()
                         Dim NomeFile As String = IO.Path.GetFileName(.FileName)
                         ' An existing file with the same name in the logos folder is kept, not
                         ' overwritten. The combo then points at that existing file.
@@ -719,6 +721,7 @@ Public Class Opzioni
                         ' warning, and a same-named file already in the logos folder is not
                         ' overwritten.
                         Dim FileImagine As Image = Image.FromFile(.FileName)
+                        FileImagine.Dispose()
                         Dim NomeFile As String = IO.Path.GetFileName(.FileName)
                         If FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesLoghi & NomeFile) = False Then
                             IO.File.Copy(.FileName, ConfigurazioniSoftware.PercorsoFilesLoghi & NomeFile)
@@ -857,6 +860,7 @@ Public Class Opzioni
                 If .FileName <> String.Empty Then
                     Try
                         Dim FileImagine As Image = Image.FromFile(.FileName)
+                        FileImagine.Dispose()
                         Dim NomeFile As String = IO.Path.GetFileName(.FileName)
                         If FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesLoghi & NomeFile) = False Then
                             IO.File.Copy(.FileName, ConfigurazioniSoftware.PercorsoFilesLoghi & NomeFile)
