@@ -266,7 +266,7 @@ Public Class RicalcolaIva
         ' Rates are walked newest first, so the first row whose month is not after the invoice
         ' month is the rate in force. With the prefilled rows, an invoice of 2012-03-10 skips
         ' 2013-10 and stops at 2011-09, which is rate 21.
-        Dim dvRicalcolo As New DataView(dtRicalcolo, String.Empty, "DataDa DESC", DataViewRowState.CurrentRows)
+        Dim dvRicalcolo As New DataView(dtRicalcolo, "DataDa IS NOT NULL", "DataDa DESC", DataViewRowState.CurrentRows)
 
         Dim BaseFatture As New Configurazioni.Fatture
         BaseFatture.ConfigurazioniSoftware = ConfigurazioniSoftware
