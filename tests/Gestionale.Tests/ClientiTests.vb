@@ -477,6 +477,8 @@ Public Class ClientiTests
                                         Cella(Griglia, C(Of C1DataColumn)(f, "gridGiorniVisita_colPeriodicitaMesiOpen"), 0)
                                         Cella(Griglia, C(Of C1DataColumn)(f, "gridGiorniVisita_colDipendentiBtn"), 0)
                                         Mostrati.Add(C(Of C1DataColumn)(f, "gridGiorniVisita_colPeriodicitaMesiDescrizione").Text & "|" & C(Of C1DataColumn)(f, "gridGiorniVisita_colDipendenti").Text)
+                                        ' Una riga aggiunta senza periodicità non si salva.
+                                        C(Of DataTable)(f, "dtGiorniVisita").Rows.Add(Nothing, DBNull.Value, "", "", "09:00", "", DBNull.Value, DBNull.Value, "", "", DBNull.Value)
                                         Clic(f, "btnOK")
                                     End Sub)
                   ElseIf TypeOf f Is Clienti.Visite_Advanced_Mesi Then
@@ -520,6 +522,9 @@ Public Class ClientiTests
         Toolbar(g, "SALVA")
         g.Close()
         Dim cs2 = Riavvia()
+        ' Le date IP TV e VoIP lasciate vuote restano vuote.
+        Dim Salvato = New Configurazioni.AntenneImpianti With {.ConfigurazioniSoftware = cs2}.GetAntennaImpianto_ByParameter(0, 1)
+        Assert.Equal({Date.MinValue, Date.MinValue, Date.MinValue}, {Salvato.IpTvDataAttivazione, Salvato.IpTvDataScadenza, Salvato.VoipDataAttivazione})
         Dim Letto As String = Nothing
         Dim g2 = Apri(cs2, 1)
         Guida(Dialogo(Of Clienti.GestioneAntennaImpianto)(Sub(f)

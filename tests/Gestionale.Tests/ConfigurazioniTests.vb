@@ -69,7 +69,8 @@ Public Class ConfigurazioniTests
         ' Archivio del vecchio formato: importi in colonne piatte, con la virgola decimale.
         Dim Vecchio = cs.PercorsoFilesDB & "vecchio.xml"
         File.WriteAllText(Vecchio, ("<NewDataSet>|<Table1>|<ID>1</ID>|<Data>2019-03-04T12:00:00</Data>|<Numero>5</Numero>|<Imponibile>100,05</Imponibile>|<AliquotaIVA>22</AliquotaIVA>|<AliquotaRitenuta>20</AliquotaRitenuta>|</Table1>|" &
-                                    "<Table1>|<ID>2</ID>|<Data>2019-03-05T12:00:00</Data>|<Numero>6</Numero>|<Imponibile>1000</Imponibile>|<ImportoIVA>210</ImportoIVA>|</Table1>|</NewDataSet>").Replace("|", vbCrLf))
+                                    "<Table1>|<ID>2</ID>|<Data>2019-03-05T12:00:00</Data>|<Numero>6</Numero>|<Imponibile>1000</Imponibile>|<ImportoIVA>210</ImportoIVA>|</Table1>|" &
+                                    "<Table1>|<ID>3</ID>|<Data>2019-03-06T12:00:00</Data>|<Numero>7</Numero>|<Imponibile>-100,05</Imponibile>|<AliquotaIVA>22</AliquotaIVA>|</Table1>|</NewDataSet>").Replace("|", vbCrLf))
         Dim f As New Fatture With {.ConfigurazioniSoftware = cs}
         Dim dt = f.AllineaArchivioToRel_9_7_Open(New DataTable, Vecchio)
         Dim i1 = CType(dt.Rows(0)("Importi"), List(Of DocumentoImportoClass)).Single
@@ -78,6 +79,8 @@ Public Class ConfigurazioniTests
         Assert.Equal({100.05, 22.02, 20.01, 102.06}, {i1.Imponibile, i1.ImportoIVA, i1.ImportoRitenuta, CDbl(dt.Rows(0)("Totale"))}.Select(Function(x) Math.Round(x, 2)))
         ' L'IVA memorizzata vale più di quella calcolata; l'aliquota mancante viene dalle opzioni.
         Assert.Equal({22.0, 210, 0, 1210}, {i2.AliquotaIVA, i2.ImportoIVA, i2.ImportoRitenuta, CDbl(dt.Rows(1)("Totale"))})
+        ' In un importo negativo la parte decimale si sottrae: -100,05 resta -100,05.
+        Assert.Equal(-100.05, Math.Round(CType(dt.Rows(2)("Importi"), List(Of DocumentoImportoClass)).Single.Imponibile, 2))
 
         ' Nuova aliquota IVA (ricalcolo): importi e totale seguono il 10%.
         f.AllineamentoImporti(dt, 0, 0, Nothing, 10, 0)

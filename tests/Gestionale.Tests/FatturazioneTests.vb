@@ -413,4 +413,24 @@ Public Class FatturazioneTests
         Chiudi(g)
     End Sub
 
+    <Fact>
+    Public Sub RateCheSommanoIlTotaleSalvateSenzaAvviso()
+        Dim cs = Prepara()
+        Dim Pagamento As New PagamentoConfiguraClass With {.Descrizione = "10-20-70", .PagamentoTipo = "BONIFICO"}
+        For Each Quota In {10, 20, 70}
+            Pagamento.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = Quota, .Giorni = Quota})
+        Next
+        With New Configurazioni.PagamentiConfigura With {.ConfigurazioniSoftware = cs}
+            .LoadTable()
+            .Save(Pagamento)
+        End With
+        Dim g = Apri(cs)
+        ' Totale 1,22: le rate 0,122 + 0,244 + 0,854 lo danno a meno dell'errore di arrotondamento.
+        Compila(g, Marzo, "1", "Prova|1|1|1")
+        C(Of ComboBox)(g, "cmbPagamentoConfigura").SelectedValue = 2
+        C(Of Button)(g, "btnPagamentiGenera").PerformClick()
+        Assert.Equal({cs.DescrizioniInLingua(169) & " 1"}, Salva(g).Select(Function(t) t.Split(ChrW(10))(0)))
+        Chiudi(g)
+    End Sub
+
 End Class

@@ -315,4 +315,15 @@ Public Class PagamentiTests
         Assert.Equal({"2024-04-09 300", "2024-05-31 700"}, pc.GetScadenzeConfigura(1, New Date(2024, 3, 10), 1000).Select(Function(r) Testo(r.DataScadenza) & " " & Testo(r.Importo)))
     End Sub
 
+    <Fact>
+    Public Sub RateNuoveInMesiDiversiConIdDistintiNelMese()
+        Dim cs = Avvia()
+        Dim p As New Configurazioni.Pagamenti With {.ConfigurazioniSoftware = cs}
+        Dim Rata = Function(Mese As Integer) New PagamentoClass With {.DataFattura = New Date(2024, 3, 10), .DocumentoID = 1, .DataScadenza = New Date(2024, Mese, 10), .Importo = 100}
+        p.Save(New List(Of PagamentoClass) From {Rata(4), Rata(4), Rata(4)})
+        ' Una rata di giugno tra due di aprile: ogni rata di aprile prende l'ID libero di aprile.
+        p.Save(New List(Of PagamentoClass) From {Rata(4), Rata(6), Rata(4)})
+        Assert.Equal({1, 2, 3, 4, 5}, p.Load(4, 2024, 4, 2024, True).Select(Function(x) x.ID).OrderBy(Function(i) i))
+    End Sub
+
 End Class

@@ -131,10 +131,17 @@ Public Class ReportsTests
         Assert.Equal(1, Lunga.ReportPages)
         ' La fattura lunga è ristampata per intero dopo le altre: prima e ultima riga nelle pagine finali.
         Dim Pagine = TestoPdf(FilePdf).Split(ChrW(12))
+        ' Le pagine della fattura lunga sono tolte dal lotto, che comincia con quella breve.
+        Assert.Contains("Studio Bianchi", Pagine(0))
         Assert.Equal(1, Pagine.Count(Function(p) p.Contains("Studio Bianchi")))
         Dim Ristampa = String.Join("", Pagine.SkipWhile(Function(p) Not p.Contains("Studio Bianchi")).Skip(1))
         Assert.Contains("Manutenzione impianto 1 ", Ristampa)
         Assert.Contains("Manutenzione impianto 80", Ristampa)
+        ' Con la fattura lunga dopo quella breve, la breve resta nel lotto.
+        ConRisposta(DialogResult.OK, Sub() StampaFatture(cs, ReportConfig_New.valTipoDiStampa.Pdf, FilePdf, Breve, Lunga))
+        Pagine = TestoPdf(FilePdf).Split(ChrW(12))
+        Assert.Contains("Studio Bianchi", Pagine(0))
+        Assert.Equal(1, Pagine.Count(Function(p) p.Contains("Studio Bianchi")))
     End Sub
 
     <Fact>

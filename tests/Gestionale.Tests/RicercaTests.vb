@@ -204,6 +204,13 @@ Public Class RicercaTests
         Assert.True(f.bSeleziona)
         Assert.Equal(2, f.RowPreventivo("ID"))
         Assert.Equal("RagioneSociale", Opzioni(cs).RicercaPreventivoSort)
+        ' Ordinati per data, il testo cercato si confronta con la data scritta.
+        Dim d As New Ricerca.Preventivi With {.ConfigurazioniSoftware = cs, .GestionePreventivi = New Configurazioni.Preventivi With {.ConfigurazioniSoftware = cs}}
+        d.Show()
+        Controlli(Of MyComboBox)(d).First(Function(c) c.ValueMember = "Key").SelectedValue = "Data"
+        Digita(d, "2024")
+        Assert.Equal(2, Griglia(d).RowCount)
+        d.Close()
     End Sub
 
     <Fact>
