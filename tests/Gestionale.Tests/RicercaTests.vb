@@ -62,7 +62,7 @@ Public Class RicercaTests
         For Each Nome As String In {"Rossi Mario", "Bianchi Srl", "Verdi Spa", "Rossetti Anna"}
             Archivio.Save(New ClienteClass With {.RagioneSociale = Nome, .Citta = "Roma"})
         Next
-        ' Come 004 GestioneManuale.8 TrovaCodiceCliente.
+        ' Come 004 GestioneManuale.Calcoli TrovaCodiceCliente.
         Dim Nuova = Function() New Ricerca.Clienti With {.ConfigurazioniSoftware = cs, .ShowIfNotAttivo = False, .GestioneClienti = New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}, .VisualizzaToolBar = False}
         Dim f As Ricerca.Clienti = Nuova()
         f.Show()
