@@ -62,7 +62,7 @@ Public Class RicercaTests
         For Each Nome As String In {"Rossi Mario", "Bianchi Srl", "Verdi Spa", "Rossetti Anna"}
             Archivio.Save(New ClienteClass With {.RagioneSociale = Nome, .Citta = "Roma"})
         Next
-        ' Come 004 GestioneManuale.Calcoli TrovaCodiceCliente.
+        ' Come Fatturazione GestioneManuale.Calcoli TrovaCodiceCliente.
         Dim Nuova = Function() New Ricerca.Clienti With {.ConfigurazioniSoftware = cs, .ShowIfNotAttivo = False, .GestioneClienti = New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}, .VisualizzaToolBar = False}
         Dim f As Ricerca.Clienti = Nuova()
         f.Show()
@@ -100,7 +100,7 @@ Public Class RicercaTests
         Riga(Archivio.dtArchivio, "Codice", 2, "RagioneSociale", "Beta Gestioni")
         Riga(Archivio.dtArchivio, "Codice", 3, "RagioneSociale", "Gamma Srl")
         Archivio.SaveTable()
-        ' Come 002 Scheda.vb RicercaCodice.
+        ' Come Amministratori Scheda.vb RicercaCodice.
         Dim f As New Ricerca.Amministratori With {.ConfigurazioniSoftware = cs, .GestioneAmministratori = New Configurazioni.Amministratori With {.ConfigurazioniSoftware = cs}, .CodiceEvidenziato = 2}
         f.Show()
         Assert.Equal(3, Griglia(f).RowCount)
@@ -116,7 +116,7 @@ Public Class RicercaTests
         Evento(f, "OnKeyDown", New KeyEventArgs(cs.Constants.Key.Nuovo))
         Assert.True(f.bSeleziona)
         Assert.Null(f.RowRicerca)
-        ' Come 004 RicercaAvanzata: senza "nuovo" il tasto non chiude la ricerca senza riga.
+        ' Come Fatturazione RicercaAvanzata: senza "nuovo" il tasto non chiude la ricerca senza riga.
         f = New Ricerca.Amministratori With {.ConfigurazioniSoftware = cs, .GestioneAmministratori = Archivio, .ShowNewButton = False}
         f.Show()
         Evento(f, "OnKeyDown", New KeyEventArgs(cs.Constants.Key.Nuovo))
@@ -138,7 +138,7 @@ Public Class RicercaTests
         For Each Nome As String In {"Edilizia Nord", "Ferramenta Sud", "Idraulica Est"}
             Archivio.Save(New FornitoreClass With {.RagioneSociale = Nome})
         Next
-        ' Come 013 Scheda.vb RicercaFornitore.
+        ' Come Fornitori Scheda.vb RicercaFornitore.
         Dim Gestione As New Configurazioni.Fornitori With {.ConfigurazioniSoftware = cs}
         Gestione.LoadTable()
         Dim f As New Ricerca.Fornitori With {.ConfigurazioniSoftware = cs, .dtFornitori = Gestione.dtArchivio, .FornitoreEvidenziato = 1}
@@ -194,7 +194,7 @@ Public Class RicercaTests
         Riga(Archivio.dtArchivio, "ID", 1, "Data", #3/1/2024#, "RagioneSociale", "Condominio Aurora", "Citta", "Roma")
         Riga(Archivio.dtArchivio, "ID", 2, "Data", #3/2/2024#, "RagioneSociale", "Condominio Sole", "Citta", "Milano")
         Archivio.SaveTable()
-        ' Come 016 Gestione.vb RicercaPreventivo.
+        ' Come Preventivi Gestione.vb RicercaPreventivo.
         Dim f As New Ricerca.Preventivi With {.ConfigurazioniSoftware = cs, .GestionePreventivi = New Configurazioni.Preventivi With {.ConfigurazioniSoftware = cs}, .PreventivoEvidenziato = 1}
         f.Show()
         Assert.Equal(2, Griglia(f).RowCount)
@@ -222,7 +222,7 @@ Public Class RicercaTests
         Riga(Archivio.dtArchivio, "Codice", 2, "Descrizione", "Esente art. 10")
         Riga(Archivio.dtArchivio, "Codice", 3, "Descrizione", "Ridotta")
         Archivio.SaveTable()
-        ' Come 010 Archivio.vb RicercaCodice.
+        ' Come CodiciIva Archivio.vb RicercaCodice.
         Dim Gestione As New Configurazioni.CodiciIva With {.ConfigurazioniSoftware = cs}
         Gestione.LoadTable()
         Dim f As New Ricerca.CodiciIva With {.ConfigurazioniSoftware = cs, .dtCodiciIva = Gestione.dtArchivio}
@@ -243,7 +243,7 @@ Public Class RicercaTests
         Riga(Tabella, "ID", 2, "Data", #3/6/2024#, "Numero", 2, "CodiceCliente", 2, "RagioneSociale", "Verdi Spa", "IsDdt", False, "NotaAccredito", False, "IsProForma", False)
         Riga(Tabella, "ID", 3, "Data", #3/7/2024#, "Numero", 1, "CodiceCliente", 3, "RagioneSociale", "Bianchi Srl", "IsDdt", True)
         Archivio.SaveTable(Tabella, 3, 2024)
-        ' Come 004 ParametriRicerca.vb btnOK_Click.
+        ' Come Fatturazione ParametriRicerca.vb btnOK_Click.
         Dim f As New Ricerca.Fatture With {.ConfigurazioniSoftware = cs, .dtFatture = New Configurazioni.Fatture With {.ConfigurazioniSoftware = cs}.LoadTable(3, 2024), .IsDdt = False}
         f.Show()
         Assert.Equal(2, Griglia(f).RowCount)
@@ -260,7 +260,7 @@ Public Class RicercaTests
         Archivio.Save(New List(Of FatturaFornitoreClass) From {
             New FatturaFornitoreClass With {.IDFornitore = 4, .ID = 1, .DataFattura = #1/10/2024#, .NumeroFattura = "A1", .Descrizione = "Cemento", .TotaleFattura = 100},
             New FatturaFornitoreClass With {.IDFornitore = 4, .ID = 2, .DataFattura = #2/10/2024#, .NumeroFattura = "A2", .Descrizione = "Mattoni", .TotaleFattura = 50}})
-        ' Come 012 ParametriRicercaFornitore.vb btnOK_Click.
+        ' Come Pagamenti ParametriRicercaFornitore.vb btnOK_Click.
         Dim Tabella As New DataTable
         With Tabella.Columns
             .Add("ID", GetType(Integer)) : .Add("Data", GetType(Date)) : .Add("Numero") : .Add("FornitoreID", GetType(Integer)) : .Add("Descrizione") : .Add("Importo", GetType(Double))
@@ -287,7 +287,7 @@ Public Class RicercaTests
         Materiali.SaveTable()
         Dim Gestione As New Configurazioni.Materiali With {.ConfigurazioniSoftware = cs}
         Gestione.LoadTable()
-        ' Come 014 Archivio.vb RicercaMateriale.
+        ' Come Materiali Archivio.vb RicercaMateriale.
         Dim m As New Ricerca.Materiali With {.ConfigurazioniSoftware = cs, .dtMateriali = Gestione.dtArchivio}
         m.Show()
         Digita(m, "PR")
@@ -301,7 +301,7 @@ Public Class RicercaTests
         Next
         Dim Configura As New Configurazioni.PagamentiConfigura With {.ConfigurazioniSoftware = cs}
         Configura.LoadTable()
-        ' Come 012 Configura.vb RicercaPagamentoConfigura.
+        ' Come Pagamenti Configura.vb RicercaPagamentoConfigura.
         Dim p As New Ricerca.PagamentiConfigura With {.ConfigurazioniSoftware = cs, .dtPagamentiConfigura = Configura.dtArchivio}
         p.Show()
         Digita(p, "RI")
