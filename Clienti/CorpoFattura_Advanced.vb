@@ -35,7 +35,7 @@ Public Class CorpoFattura_Advanced
     ''' </summary>
     Public bSeleziona As Boolean = False
 
-    'Collezione che compone il Dalmeno Speciale
+    'Collezione che compone il Campo Speciale
     Private GlobalParametriCorpoFattura As New List(Of GenericListClass)
 
     Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

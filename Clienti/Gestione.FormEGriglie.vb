@@ -12,7 +12,7 @@ Partial Public Class Gestione
             ' invoice body fields, where Enter must still insert a new line. Returning here also
             ' skips the change check below for that key.
             If e.KeyChar = Chr(13) Then
-                '---> per evitare che il tasto invio scateni il controllo per singola colonna, perdendo di vista l'effettivo dalmeno modifico e salvando o meno il record!
+                '---> per evitare che il tasto invio scateni il controllo per singola colonna, perdendo di vista l'effettivo campo modifico e salvando o meno il record!
                 SendKeys.Send(Chr(9))
                 Return
             End If
@@ -25,7 +25,7 @@ Partial Public Class Gestione
             '---> Non sono ancora in modifica: controllo se ho modificato un controllo
             Me.BeginInvoke(New MethodInvoker(Sub()
                                                  If Configurazioni.MyObjDefinition.objActiveControl.Oggetto.Text.Trim.ToUpper <> Configurazioni.MyObjDefinition.objActiveControl.OldValue.Trim.ToUpper Then
-                                                     '---> se il dalmeno modificato è un dalmeno cercato, allora mi metto in modifica, altrimenti è stata eseguita un'operazione nella griglia
+                                                     '---> se il campo modificato è un campo cercato, allora mi metto in modifica, altrimenti è stata eseguita un'operazione nella griglia
                                                      bModifica = True
                                                  End If
                                              End Sub))

@@ -763,7 +763,7 @@ Partial Public Class Gestione
         End With
         TabItemFatturazione.Controls.Add(panelImporti)
 
-        'Dalmeno configura
+        'Campo configura
         With lblImportoConfigura
             .IndiceDescrizione = 1308
             .PosizioneRiga = 1

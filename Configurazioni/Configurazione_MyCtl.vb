@@ -454,7 +454,7 @@ Public Class MyLink_NoData
     Private Sub MyLink_NoData_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles Me.LinkClicked
         '--- Annulla il valore nella text box data ...
         txtControlData.Text = String.Empty
-        '--- Cambio il formato del txtControl per visualizzare come dalmeno vuoto ...
+        '--- Cambio il formato del txtControl per visualizzare come campo vuoto ...
         txtControlData.Format = DateTimePickerFormat.Custom
         ' NoDataValue contains no date specifiers, so the picker shows it literally in place of
         ' the date.
@@ -859,7 +859,7 @@ Public Class MyDataGrid
             ' the range test below, which sets _AccettaChar False, so KeyPress drops the "-".
             If e.KeyCode = Keys.Subtract OrElse e.KeyCode = Keys.OemMinus Then
                 If cc.Minimum < 0 Then
-                    '--- se il dalmeno è vuoto od è al momento dell'inserimento in append ad una riga metto zero altrimenti trattato in testo da zero non toglieva il meno ...
+                    '--- se il campo è vuoto od è al momento dell'inserimento in append ad una riga metto zero altrimenti trattato in testo da zero non toglieva il meno ...
                     If DirectCast(sender, MyDataGrid).AddNewMode = AddNewModeEnum.AddNewCurrent OrElse cc.Value.ToString.Trim = "" Then
                         cc.Value = 0
                     Else

@@ -692,10 +692,10 @@ Public Class ConfigurazioniSoftware
         ' ignoring case. Rows already in the tables are kept. Field elements fill only columns
         ' that already exist in that row's table, converted by the column's DataType. A file
         ' that is not well-formed adds no rows at all.
-        Dim NomeDalmeno As String
+        Dim NomeCampo As String
         Dim drCurrentRow As DataRow
         Dim TableIndex As Integer
-        Dim ValoreDalmeno As String
+        Dim ValoreCampo As String
         Dim NomeTableClass As String
 
         TableIndex = 1
@@ -718,7 +718,7 @@ Public Class ConfigurazioniSoftware
         ' Allineamento Classi Vecchie CommonObj.vb o Configurazioni.vb
         AllineaClassi(XmlFileName)
 
-        ValoreDalmeno = String.Empty
+        ValoreCampo = String.Empty
 
         ' verifico se il file Xml è corretto
         Dim XmlFileCorrect As Boolean = True
@@ -794,17 +794,17 @@ Public Class ConfigurazioniSoftware
                                 ' that appear before any row has been created are ignored.
                                 If drCurrentRow.Table.TableName.ToLower = NomeTableClass Then
                                     ' imposto il valore nella coda della riga che esce quando reader.Depth riparte da 1
-                                    NomeDalmeno = reader.Name
-                                    ' assegno il valore al dalmeno
-                                    If drCurrentRow.Table.Columns.Contains(NomeDalmeno) Then
+                                    NomeCampo = reader.Name
+                                    ' assegno il valore al campo
+                                    If drCurrentRow.Table.Columns.Contains(NomeCampo) Then
                                         ' CONTROLLI PER LA TRASFORMAZIONE DATI PER COMPATIBILITA' CON VECCHIE VERSIONI DEI SOFTWARE
-                                        Select Case drCurrentRow.Table.Columns(NomeDalmeno).DataType
+                                        Select Case drCurrentRow.Table.Columns(NomeCampo).DataType
                                             Case GetType(System.String)
                                                 ' ReadElementContentAsString consumes the whole
                                                 ' field element, end tag included. The reader is
                                                 ' therefore already past it when the loop calls Read
                                                 ' again.
-                                                drCurrentRow.Item(NomeDalmeno) = reader.ReadElementContentAsString()
+                                                drCurrentRow.Item(NomeCampo) = reader.ReadElementContentAsString()
 
                                             Case GetType(List(Of String))
                                                 ' cerco la prima stringa dell string list
@@ -827,13 +827,13 @@ Public Class ConfigurazioniSoftware
                                                     NewListString.Add(tmp.Substring(tmp.IndexOf("<string>") + 8).Trim)
                                                     strListStrings = strListStrings.Substring(strListStrings.IndexOf("</string>") + 9).Trim
                                                 Loop
-                                                drCurrentRow.Item(NomeDalmeno) = NewListString
+                                                drCurrentRow.Item(NomeCampo) = NewListString
 
                                             Case GetType(System.Int32), GetType(System.Int64)
                                                 ' ReadElementContentAsInt reads an Int32 even for
                                                 ' Int64 columns, so a value outside the Int32 range
                                                 ' throws.
-                                                drCurrentRow.Item(NomeDalmeno) = reader.ReadElementContentAsInt
+                                                drCurrentRow.Item(NomeCampo) = reader.ReadElementContentAsInt
 
                                             Case GetType(List(Of Integer))
                                                 ' cerco la prima stringa dell string list
@@ -849,11 +849,11 @@ Public Class ConfigurazioniSoftware
                                                     NewListInt.Add(Integer.Parse(tmp.Substring(tmp.IndexOf("<int>") + 5).Trim))
                                                     strListInt = strListInt.Substring(strListInt.IndexOf("</int>") + 6).Trim
                                                 Loop
-                                                drCurrentRow.Item(NomeDalmeno) = NewListInt
+                                                drCurrentRow.Item(NomeCampo) = NewListInt
 
                                             Case GetType(System.DateTime), GetType(Date)
                                                 ' CDate parses the text with the current culture.
-                                                drCurrentRow.Item(NomeDalmeno) = CDate(reader.ReadElementContentAsString)
+                                                drCurrentRow.Item(NomeCampo) = CDate(reader.ReadElementContentAsString)
 
                                             Case GetType(System.Double), GetType(System.Single)
                                                 ' The integer and decimal parts are split on a comma
@@ -864,9 +864,9 @@ Public Class ConfigurazioniSoftware
                                                 ' Any failure in this block is swallowed, and the
                                                 ' column keeps its previous value.
                                                 Try
-                                                    ValoreDouble = reader.ReadElementString(NomeDalmeno)
+                                                    ValoreDouble = reader.ReadElementString(NomeCampo)
                                                     If ValoreDouble.Trim.Length = 0 Then
-                                                        drCurrentRow.Item(NomeDalmeno) = 0 ' imposto il valore a 0 se non impostato 
+                                                        drCurrentRow.Item(NomeCampo) = 0 ' imposto il valore a 0 se non impostato 
                                                     Else
                                                         Dim ValorePrima As String = String.Empty
                                                         Dim ValoreDopo As String = String.Empty
@@ -880,15 +880,15 @@ Public Class ConfigurazioniSoftware
                                                             ValorePrima = ValoreDouble
                                                         End If
                                                         If ValorePrima.Length > 0 Then
-                                                            drCurrentRow.Item(NomeDalmeno) = Double.Parse(ValorePrima)
+                                                            drCurrentRow.Item(NomeCampo) = Double.Parse(ValorePrima)
                                                         Else
-                                                            drCurrentRow.Item(NomeDalmeno) = 0
+                                                            drCurrentRow.Item(NomeCampo) = 0
                                                         End If
                                                         If ValoreDopo.Length > 0 Then
                                                             If ValorePrima.StartsWith("-") Then
-                                                                drCurrentRow.Item(NomeDalmeno) = CDbl(drCurrentRow.Item(NomeDalmeno)) - (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                                drCurrentRow.Item(NomeCampo) = CDbl(drCurrentRow.Item(NomeCampo)) - (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
                                                             Else
-                                                                drCurrentRow.Item(NomeDalmeno) = CDbl(drCurrentRow.Item(NomeDalmeno)) + (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                                drCurrentRow.Item(NomeCampo) = CDbl(drCurrentRow.Item(NomeCampo)) + (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
                                                             End If
                                                         End If
                                                     End If
@@ -899,7 +899,7 @@ Public Class ConfigurazioniSoftware
                                             Case GetType(System.Boolean)
                                                 ' CBool accepts the text True or False, or numeric
                                                 ' text where zero means False.
-                                                drCurrentRow.Item(NomeDalmeno) = CBool(reader.ReadElementContentAsString)
+                                                drCurrentRow.Item(NomeCampo) = CBool(reader.ReadElementContentAsString)
 
                                             ' Columns of any other type are treated as
                                             ' serialized object lists and handed to
@@ -907,11 +907,11 @@ Public Class ConfigurazioniSoftware
                                             ' unchanged.
                                             Case Else
                                                 ' legge le classi configurate in precedenza (solo il primo livello della classe)
-                                                ValoreDalmeno = reader.ReadInnerXml
-                                                ' aggiungo l'eventuale valore del dalmeno della classe
-                                                If ValoreDalmeno.Length > 0 Then
+                                                ValoreCampo = reader.ReadInnerXml
+                                                ' aggiungo l'eventuale valore del campo della classe
+                                                If ValoreCampo.Length > 0 Then
                                                     ' effettuo la conversione delle classi
-                                                    GetClassValues(drCurrentRow, NomeDalmeno, ValoreDalmeno)
+                                                    GetClassValues(drCurrentRow, NomeCampo, ValoreCampo)
                                                 End If
                                         End Select
                                     End If
@@ -998,42 +998,42 @@ Public Class ConfigurazioniSoftware
                         Dim IndexLowProp As Integer = strValuesCurr.ToLower.IndexOf("<" & prop.Name.ToString.ToLower & ">")
                         Dim IndexHighProp As Integer = strValuesCurr.ToLower.IndexOf("</" & prop.Name.ToString.ToLower & ">")
                         If IndexLowProp > -1 Then
-                            Dim valoreDalmeno As String = strValuesCurr.Substring(IndexLowProp + prop.Name.Length + 2, IndexHighProp - IndexLowProp - prop.Name.Length - 2).Trim
-                            ' controllo sia un dalmeno diverso dell'oggetto
+                            Dim valoreCampo As String = strValuesCurr.Substring(IndexLowProp + prop.Name.Length + 2, IndexHighProp - IndexLowProp - prop.Name.Length - 2).Trim
+                            ' controllo sia un campo diverso dell'oggetto
                             If prop.PropertyType Is GetType(System.Double) OrElse prop.PropertyType Is GetType(System.Single) Then
                                 ' Same comma-or-dot split as in FastOpenXml, and a leading minus
                                 ' subtracts the fraction: "-3,25" gives -3 - 0.25 = -3.25 and
                                 ' "-0,5" gives -0.5. Errors are swallowed, and the property keeps
                                 ' its default.
                                 Try
-                                    If valoreDalmeno.Trim.Length = 0 Then
+                                    If valoreCampo.Trim.Length = 0 Then
                                         prop.SetValue(NuovoOggettoDaAggiungere, 0, Nothing) ' imposto il valore a 0 se non impostato
                                     Else
                                         Dim ValorePrima As String = String.Empty
                                         Dim ValoreDopo As String = String.Empty
-                                        If valoreDalmeno.Contains(",") Then
-                                            ValorePrima = valoreDalmeno.Split(","c)(0).Trim
-                                            ValoreDopo = valoreDalmeno.Split(","c)(1).Trim
-                                        ElseIf valoreDalmeno.Contains(".") Then
-                                            ValorePrima = valoreDalmeno.Split("."c)(0)
-                                            ValoreDopo = valoreDalmeno.Split("."c)(1)
+                                        If valoreCampo.Contains(",") Then
+                                            ValorePrima = valoreCampo.Split(","c)(0).Trim
+                                            ValoreDopo = valoreCampo.Split(","c)(1).Trim
+                                        ElseIf valoreCampo.Contains(".") Then
+                                            ValorePrima = valoreCampo.Split("."c)(0)
+                                            ValoreDopo = valoreCampo.Split("."c)(1)
                                         Else
-                                            If valoreDalmeno.Length > 0 Then
-                                                ValorePrima = valoreDalmeno
+                                            If valoreCampo.Length > 0 Then
+                                                ValorePrima = valoreCampo
                                             End If
                                         End If
-                                        Dim NewValoreDalmeno As Double = 0
+                                        Dim NewValoreCampo As Double = 0
                                         If ValorePrima.Length > 0 Then
-                                            NewValoreDalmeno = Double.Parse(ValorePrima)
+                                            NewValoreCampo = Double.Parse(ValorePrima)
                                         End If
                                         If ValoreDopo.Length > 0 Then
                                             If Not ValorePrima.StartsWith("-") Then
-                                                NewValoreDalmeno += (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                NewValoreCampo += (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
                                             Else
-                                                NewValoreDalmeno -= (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
+                                                NewValoreCampo -= (Double.Parse(ValoreDopo) / System.Math.Pow(10, ValoreDopo.Length))
                                             End If
                                         End If
-                                        prop.SetValue(NuovoOggettoDaAggiungere, NewValoreDalmeno, Nothing)
+                                        prop.SetValue(NuovoOggettoDaAggiungere, NewValoreCampo, Nothing)
                                     End If
                                 Catch ex As Exception
                                     ' NON EFFETTUO ALCUNA AZIONE
@@ -1043,11 +1043,11 @@ Public Class ConfigurazioniSoftware
                                 ' text as ASCII bytes. Convert.ChangeType returns the array as
                                 ' it is when the property is Byte(), and throws for any other
                                 ' type.
-                                prop.SetValue(NuovoOggettoDaAggiungere, Convert.ChangeType(System.Text.Encoding.ASCII.GetBytes(valoreDalmeno), prop.PropertyType), Nothing)
+                                prop.SetValue(NuovoOggettoDaAggiungere, Convert.ChangeType(System.Text.Encoding.ASCII.GetBytes(valoreCampo), prop.PropertyType), Nothing)
                             Else
                                 ' Convert.ChangeType uses the current culture. A value it
                                 ' cannot convert throws, and that ends the whole load.
-                                prop.SetValue(NuovoOggettoDaAggiungere, Convert.ChangeType(valoreDalmeno, prop.PropertyType), Nothing)
+                                prop.SetValue(NuovoOggettoDaAggiungere, Convert.ChangeType(valoreCampo, prop.PropertyType), Nothing)
                             End If
                         End If
                     Next
@@ -1749,7 +1749,7 @@ Public Class ConfigurazioniSoftware
     ''' </summary>
     ''' <param name="ActiveForm"></param>
     ''' <param name="objControl"></param>
-    ''' <param name="RigaDB">Parametro forzante richiesto per gestire il DatFiled del dalmeno
+    ''' <param name="RigaDB">Parametro forzante richiesto per gestire il DatFiled del campo
     ''' </param>
     ''' <remarks>Tramite questo si vuole evitare codice Ripetitivo e vuoto nei Form
     ''' </remarks>
@@ -1926,7 +1926,7 @@ Public Class ConfigurazioniSoftware
                     End If
                 End If
 
-                ' Se il dalmeno ha il multiline attivato lo associa alla barra di scroll
+                ' Se il campo ha il multiline attivato lo associa alla barra di scroll
                 If .Multiline Then
                     .ScrollBars = ScrollBars.Vertical
                 End If

@@ -46,9 +46,9 @@ Public Class MyTextEditor
 
 #Region "Proprietà"
     ''' <summary>
-    ''' Datafield: usato solo per identificare nome del dalmeno mappato nel DB.
+    ''' Datafield: usato solo per identificare nome del campo mappato nel DB.
     ''' </summary>
-    ''' <value>Nome del dalmeno mappato nel DB</value>
+    ''' <value>Nome del campo mappato nel DB</value>
     ''' <remarks>Il DataField viene comparato con la collection Parameters dei Comandi
     ''' per riportare i valori effettivamente presenti.</remarks>
     Public Property DataField() As String

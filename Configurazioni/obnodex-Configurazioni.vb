@@ -325,25 +325,25 @@ Public Class AntenneImpianti
     End Function
 
     ''' <summary>
-    ''' Returns each distinct non-blank value of the column Dalmeno once, in sort order; e.g. "Roma",
+    ''' Returns each distinct non-blank value of the column Campo once, in sort order; e.g. "Roma",
     ''' "roma " and "ROMA" yield only "Roma", the first spelling met.
     ''' </summary>
-    Public Function GetValoriPresenti(Dalmeno As String) As Specialized.StringCollection
+    Public Function GetValoriPresenti(Campo As String) As Specialized.StringCollection
         If dtArchivio Is Nothing OrElse dtArchivio.Rows.Count = 0 Then LoadTable()
 
         Dim ValoriPresenti As System.Collections.Specialized.StringCollection = New System.Collections.Specialized.StringCollection
-        ' Sorting on Dalmeno puts equal values next to each other, so comparing each value with the
+        ' Sorting on Campo puts equal values next to each other, so comparing each value with the
         ' one before is enough to drop repeats.
-        Dim dv As DataView = New DataView(dtArchivio, String.Empty, Dalmeno, DataViewRowState.CurrentRows)
+        Dim dv As DataView = New DataView(dtArchivio, String.Empty, Campo, DataViewRowState.CurrentRows)
         Dim ValorePrecedente As String = String.Empty
         For Each riga As DataRowView In dv
             ' Null and all-blank values are skipped and do not reset the previous value.
-            If riga(Dalmeno) IsNot DBNull.Value AndAlso riga(Dalmeno).ToString.Trim.Length > 0 Then
+            If riga(Campo) IsNot DBNull.Value AndAlso riga(Campo).ToString.Trim.Length > 0 Then
                 ' The comparison ignores case and trailing spaces; leading spaces still count.
-                If riga(Dalmeno).ToString.TrimEnd.ToLower <> ValorePrecedente Then
-                    ValoriPresenti.Add(riga(Dalmeno).ToString.TrimEnd)
+                If riga(Campo).ToString.TrimEnd.ToLower <> ValorePrecedente Then
+                    ValoriPresenti.Add(riga(Campo).ToString.TrimEnd)
                 End If
-                ValorePrecedente = riga(Dalmeno).ToString.TrimEnd.ToLower
+                ValorePrecedente = riga(Campo).ToString.TrimEnd.ToLower
             End If
         Next
         Return ValoriPresenti

@@ -363,7 +363,7 @@ Partial Public Class Fatture_New
         '##### CORPO DOCUMENTO - INIZIO
         txtCorpoDocumento.Text = txtCorpoDocumento.Text.Trim
         txtCorpoDocumentoOLD.Text = txtCorpoDocumentoOLD.Text.Trim
-        'se si tratta di un preventivo allora utilizzo il dalmeno memo
+        'se si tratta di un preventivo allora utilizzo il campo memo
         If chkIsPreventivo.Checked Then
             ' A quote renders its body text as HTML.
             txtCorpoDocumento.Html = txtCorpoDocumento.Text

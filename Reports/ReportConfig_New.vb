@@ -33,7 +33,7 @@ Public Class ReportConfig_New
 
     Private _ReportName As String
     Private _FileName As String
-    Private _CampiReport As New List(Of clsDalmenoReport)
+    Private _CampiReport As New List(Of clsCampoReport)
     Private _PathImages As String = String.Empty
     ''' <summary>
     ''' This public field has no initialiser, so when left unset it is Video, the first enum member.
@@ -72,11 +72,11 @@ Public Class ReportConfig_New
             _FileName = value
         End Set
     End Property
-    Public Property CampiReport() As List(Of clsDalmenoReport)
+    Public Property CampiReport() As List(Of clsCampoReport)
         Get
             Return _CampiReport
         End Get
-        Set(ByVal value As List(Of clsDalmenoReport))
+        Set(ByVal value As List(Of clsCampoReport))
             _CampiReport = value
         End Set
     End Property

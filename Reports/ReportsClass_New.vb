@@ -2,10 +2,10 @@
 ''' Describes one report field. A new instance binds no data field, uses label 0 and the Standard
 ''' type, and is not suppressed.
 ''' </summary>
-Public Class clsDalmenoReport
+Public Class clsCampoReport
     Private _DataField As String = String.Empty
     Private _LabelIndex As Integer = 0
-    Private _Tipo As TipoDalmenoReport = TipoDalmenoReport.Standard
+    Private _Tipo As TipoCampoReport = TipoCampoReport.Standard
     Private _SuppressIfNoValue As Boolean = False
 
     Public Property DataField() As String
@@ -26,11 +26,11 @@ Public Class clsDalmenoReport
         End Set
     End Property
 
-    Public Property Tipo() As TipoDalmenoReport
+    Public Property Tipo() As TipoCampoReport
         Get
             Return _Tipo
         End Get
-        Set(ByVal value As TipoDalmenoReport)
+        Set(ByVal value As TipoCampoReport)
             _Tipo = value
         End Set
     End Property

@@ -9,7 +9,7 @@ Public Class rptStandard
     End Enum
     Private _ConfigurazioniSoftware As Configurazioni.ConfigurazioniSoftware
     Private ReadOnly FunzioniFiles As New FunzioniComuni.GestioneFiles
-    Private _CampiReport As New List(Of clsDalmenoReport)
+    Private _CampiReport As New List(Of clsCampoReport)
 
     Public TipoDiStampa As valTipoDiStampa
     Private _dtDetails As New DataTable
@@ -21,11 +21,11 @@ Public Class rptStandard
             _ConfigurazioniSoftware = Value
         End Set
     End Property
-    Public Property CampiReport() As List(Of clsDalmenoReport)
+    Public Property CampiReport() As List(Of clsCampoReport)
         Get
             Return _CampiReport
         End Get
-        Set(ByVal Value As List(Of clsDalmenoReport))
+        Set(ByVal Value As List(Of clsCampoReport))
             _CampiReport = Value
         End Set
     End Property
@@ -125,7 +125,7 @@ Public Class rptStandard
                 Select Case cr.Tipo
                 ' The title entry goes to the header, not the detail. The header grows to the
                 ' title bottom plus two row heights.
-                Case TipoDalmenoReport.RptTitle
+                Case TipoCampoReport.RptTitle
                     lblTReport.Text = ConfigurazioniSoftware.DescrizioniInLingua(cr.LabelIndex)
                     lblTReport.Height = PageStd.MeasureText(lblTReport.Text).Height
                     Me.PageHeader1.Height = lblTReport.Top + lblTReport.Height + Hrighe * 2
@@ -146,7 +146,7 @@ Public Class rptStandard
 
             If cr.DataField.Length > 0 Then
                 Select Case cr.Tipo
-                    Case TipoDalmenoReport.Image
+                    Case TipoCampoReport.Image
                         HasImage = True
                         With txtImage
                             .DataField = cr.DataField

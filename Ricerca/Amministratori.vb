@@ -63,10 +63,10 @@ Public Class Amministratori
     ''' <remarks></remarks>
     Private WithEvents dvRicerca As Data.DataView
     ''' <summary>
-    ''' Dalmeno su cui effettuare la ricerca
+    ''' Campo su cui effettuare la ricerca
     ''' </summary>
     ''' <remarks></remarks>
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
 
     ''' <summary>
     ''' Indica se il carattere digitato deve essere considerato nella ricerca
@@ -100,7 +100,7 @@ Public Class Amministratori
     Private ReadOnly panelRicerca As New Configurazioni.MyPanel
 
     ''' <summary>
-    ''' Descrizione dalmeno ricerca
+    ''' Descrizione campo ricerca
     ''' </summary>
     ''' <remarks></remarks>
     Private ReadOnly lblRicerca As New Configurazioni.MyLabel
@@ -569,7 +569,7 @@ Public Class Amministratori
 
     ''' <summary>
     ''' Eventi della griglia delle risorse
-    ''' Definizione del dalmeno di ricerca
+    ''' Definizione del campo di ricerca
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
@@ -617,7 +617,7 @@ Public Class Amministratori
 
                 dvRicerca.RowFilter = [String].Empty
 
-                DalmenoRicerca = strEsitoSort
+                CampoRicerca = strEsitoSort
 
                 txtRicerca.Text = [String].Empty
                 strRicerca = [String].Empty
@@ -658,7 +658,7 @@ Public Class Amministratori
             ' changes. It holds the text the box will have after this key, ready for the KeyPress
             ' search.
             bAccettaChar = True
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
                 ' When the sort is by code or phone, typing is ignored: KeyPress discards the
                 ' character and no search runs.
                 Case "CODICE", "TELEFONO"
@@ -733,7 +733,7 @@ Public Class Amministratori
                 Case RicercaTipoEnum.RT_TUTTO
                     ' Single quotes are doubled to escape them in the filter expression. For
                     ' example, L'Aquila becomes 'L''Aquila'.
-                    dvRicerca.RowFilter = DalmenoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
             End Select
         End If
     End Sub

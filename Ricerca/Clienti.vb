@@ -16,7 +16,7 @@ Public Class Clienti
 
 	Private ReadOnly dtRicerca As New DataTable
 	Private WithEvents dvRicerca As DataView
-	Private DalmenoRicerca As String
+	Private CampoRicerca As String
 	Private bAccettaChar As Boolean
 	Private bRicerca As Boolean
 	Private ReadOnly gridRicerca As New Configurazioni.MyDataGrid
@@ -818,44 +818,44 @@ Public Class Clienti
 		' skips calls made before the grid is bound or while no sort is set.
 		If gridRicerca.DataSource Is Nothing OrElse dvRicerca.Sort.Length = 0 Then Return
 
-		Dim dalmeno As String = String.Empty
+		Dim campo As String = String.Empty
 		Dim tipoorder As String = String.Empty
 
-		' Splits the sort into field and direction. For example "RagioneSociale DESC" gives dalmeno
-		' "RagioneSociale" and tipoorder "DESC", while "Citta" gives dalmeno "Citta" and an empty
+		' Splits the sort into field and direction. For example "RagioneSociale DESC" gives campo
+		' "RagioneSociale" and tipoorder "DESC", while "Citta" gives campo "Citta" and an empty
 		' direction. The length check keeps a sort shorter than " DESC" out of the suffix test.
 		If dvRicerca.Sort.Length > 5 AndAlso FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-			dalmeno = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+			campo = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
 			tipoorder = "DESC"
 		Else
-			dalmeno = dvRicerca.Sort.ToString
+			campo = dvRicerca.Sort.ToString
 		End If
 
 		' A bracketed name is unwrapped, so "[Citta]" becomes "Citta", matching the DataField keys
 		' and the column names used in filters.
-		If dalmeno.Substring(0, 1) = "[" Then
-			dalmeno = dalmeno.Substring(1, dalmeno.Length - 2)
+		If campo.Substring(0, 1) = "[" Then
+			campo = campo.Substring(1, campo.Length - 2)
 		End If
 
-		If LastSortingField <> dalmeno OrElse LastSortingDirection <> tipoorder Then
+		If LastSortingField <> campo OrElse LastSortingDirection <> tipoorder Then
 			' LastSortingField and LastSortingDirection must be updated before RowFilter is
 			' cleared below. Clearing it raises ListChanged again, and the stored values are what
 			' make that nested call do nothing.
-			LastSortingField = dalmeno
+			LastSortingField = campo
 			LastSortingDirection = tipoorder
 			' Only the field name is stored, not the direction, so the next opening sorts
 			' ascending on that field.
-			ConfigurazioniSoftware.CurrentOptions.RicercaClienteSort = dalmeno
+			ConfigurazioniSoftware.CurrentOptions.RicercaClienteSort = campo
 			ConfigurazioniSoftware.CurrentOptions.Save()
 			' A new sort field restarts the search. The typed text and row filter are cleared, and
 			' the hidden combo displays the new field so FindString matches against it. The first
 			' row is selected.
 			dvRicerca.RowFilter = String.Empty
-			DalmenoRicerca = dalmeno
+			CampoRicerca = campo
 			txtRicerca.Text = String.Empty
 			strRicerca = String.Empty
 			With cmbRicerca
-				.DisplayMember = dalmeno
+				.DisplayMember = campo
 				If .Items.Count > 0 Then .SelectedIndex = 0
 			End With
 			gridRicerca.AllowColSelect = False
@@ -892,11 +892,11 @@ Public Class Clienti
 
 			bAccettaChar = True
 
-			Dim Dalmeno As String = DalmenoRicerca.ToUpper
+			Dim Campo As String = CampoRicerca.ToUpper
 
 			' While the sort field is one of these columns, typing is swallowed and no search
 			' runs.
-			Select Case Dalmeno
+			Select Case Campo
 				Case "CODICE", _
 					 "TELEFONO", _
 					 "SITUAZIONEPAGAMENTI", _
@@ -977,7 +977,7 @@ Public Class Clienti
 
 					Dim strFilter As String = dvRicerca.RowFilter
 					If strFilter.Length > 0 Then strFilter += " AND "
-					strFilter += DalmenoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+					strFilter += CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
 
 					dvRicerca.RowFilter = strFilter
 

@@ -13,10 +13,10 @@ Inherits Configurazioni.MyForm
     ' Classe contenente le funzioni per formattare le stringhe
     Private ReadOnly FunzioniStringhe As New FunzioniComuni.FormattaStringhe
 
-    ' In questa variabile è memorizzata la stringa di ricerca nel dalmeno selezionato
-    ' Intestazione del dalmeno nel quale vengono ricercate gli articoli
+    ' In questa variabile è memorizzata la stringa di ricerca nel campo selezionato
+    ' Intestazione del campo nel quale vengono ricercate gli articoli
     Private strRicerca As String = String.Empty
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
 
     ' Tabella contaenente tutti gli articoli
     Public dtCodiciIva As New DataTable
@@ -228,7 +228,7 @@ Inherits Configurazioni.MyForm
 
         Me.CenterToScreen()
 
-        ' Associo al datagrid la tabella da mostrare e il dalmeno ordinamento delle righe
+        ' Associo al datagrid la tabella da mostrare e il campo ordinamento delle righe
         gridRicerca.SetDataBinding(dvRicerca, String.Empty, True)
         dvRicerca.Sort = "Descrizione"
         dvRicerca_ListChanged(Nothing, Nothing)
@@ -351,25 +351,25 @@ Inherits Configurazioni.MyForm
 
     Private Sub dvRicerca_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles dvRicerca.ListChanged
         If Me.gridRicerca.DataSource IsNot Nothing Then
-            Dim strDalmenoRicerca As String
+            Dim strCampoRicerca As String
 
             ' Strips the direction and brackets from the sort expression. For example,
             ' "[Descrizione] DESC" becomes "[Descrizione]" and then "Descrizione".
             If FunzioniStringhe.Stringa_Destra(Me.dvRicerca.Sort, 5).ToUpper = " DESC" Then
-                strDalmenoRicerca = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+                strCampoRicerca = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
             Else
-                strDalmenoRicerca = dvRicerca.Sort.ToString
+                strCampoRicerca = dvRicerca.Sort.ToString
             End If
 
-            If strDalmenoRicerca.Substring(0, 1) = "[" Then
-                strDalmenoRicerca = strDalmenoRicerca.Substring(1, strDalmenoRicerca.Length - 2)
+            If strCampoRicerca.Substring(0, 1) = "[" Then
+                strCampoRicerca = strCampoRicerca.Substring(1, strCampoRicerca.Length - 2)
             End If
 
-            DalmenoRicerca = strDalmenoRicerca
+            CampoRicerca = strCampoRicerca
 
             ' The key must exist in collIntestazioni, which only holds "Descrizione". Any other
             ' sort column throws here.
-            lblRicerca.Text = collIntestazioni(DalmenoRicerca)
+            lblRicerca.Text = collIntestazioni(CampoRicerca)
             With txtRicerca
                 .Visible = False
                 .Text = String.Empty
@@ -383,7 +383,7 @@ Inherits Configurazioni.MyForm
             txtRicerca.Left = lblRicerca.Left + lblRicerca.Width + 10 * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
 
             With cmbRicerca
-                .DisplayMember = strDalmenoRicerca
+                .DisplayMember = strCampoRicerca
                 ' Each re-sort clears the search and goes back to the first row.
                 If .Items.Count > 0 Then
                     .SelectedIndex = 0
@@ -421,7 +421,7 @@ Inherits Configurazioni.MyForm
         Else
             Me.bAccettaChar = True
 
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
                 ' With no search field, every other key is swallowed and no search runs.
                 Case ""
                     Me.bAccettaChar = False

@@ -24,7 +24,7 @@ Public Class Dipendenti
 
     Private strRicerca As String = String.Empty
     Private WithEvents dvRicerca As DataView
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
 
     Private bAccettaChar As Boolean
     Private bRicerca As Boolean
@@ -440,7 +440,7 @@ Public Class Dipendenti
                 ConfigurazioniSoftware.CurrentOptions.Save()
 
                 dvRicerca.RowFilter = String.Empty
-                DalmenoRicerca = SortingField
+                CampoRicerca = SortingField
                 txtRicerca.Text = String.Empty
                 strRicerca = String.Empty
                 With cmbRicerca
@@ -482,7 +482,7 @@ Public Class Dipendenti
             End If
         Else
             bAccettaChar = True
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
                 ' When sorted by code or phone, typed keys are swallowed and no search runs.
                 Case "CODICE", "TELEFONO"
                     bAccettaChar = False
@@ -555,7 +555,7 @@ Public Class Dipendenti
                 ' doubled: "D'Amico" becomes 'D''Amico' inside the LIKE pattern.
                 Case Configurazioni.RicercaTipoEnum.Immediata
                     'ricerca immediata
-                    dvRicerca.RowFilter = DalmenoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
             End Select
         End If
     End Sub

@@ -16,7 +16,7 @@ Public Class Fatture
     Public dtFatture As New DataTable
 
     Private WithEvents dvRicerca As DataView
-    Dim DalmenoRicerca As String
+    Dim CampoRicerca As String
     Dim bAccettaChar As Boolean
     Dim bRicerca As Boolean
 
@@ -406,22 +406,22 @@ Public Class Fatture
     End Sub
 
     Private Sub dvRicerca_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles dvRicerca.ListChanged
-        Dim DalmenoOrdinamento As String
+        Dim CampoOrdinamento As String
 
         If Me.gridRicerca.DataSource IsNot Nothing Then
             ' Derives the sort field, which drives the search. For example, "RagioneSociale
             ' DESC" becomes "RagioneSociale", and "[Citta]" becomes "Citta". This requires a
             ' non-empty sort naming a DataField registered in collIntestazioni.
             If Me.FunzioniStringhe.Stringa_Destra(Me.dvRicerca.Sort, 5).ToUpper = " DESC" Then
-                DalmenoOrdinamento = Me.dvRicerca.Sort.ToString.Substring(0, Me.dvRicerca.Sort.ToString.Length - 5)
+                CampoOrdinamento = Me.dvRicerca.Sort.ToString.Substring(0, Me.dvRicerca.Sort.ToString.Length - 5)
             Else
-                DalmenoOrdinamento = Me.dvRicerca.Sort.ToString
+                CampoOrdinamento = Me.dvRicerca.Sort.ToString
             End If
-            If DalmenoOrdinamento.Substring(0, 1) = "[" Then DalmenoOrdinamento = DalmenoOrdinamento.Substring(1, DalmenoOrdinamento.Length - 2)
-            Me.DalmenoRicerca = DalmenoOrdinamento
+            If CampoOrdinamento.Substring(0, 1) = "[" Then CampoOrdinamento = CampoOrdinamento.Substring(1, CampoOrdinamento.Length - 2)
+            Me.CampoRicerca = CampoOrdinamento
 
             With Me.lblRicerca
-                .Text = Me.collIntestazioni(Me.DalmenoRicerca)
+                .Text = Me.collIntestazioni(Me.CampoRicerca)
             End With
 
             With Me.txtRicerca
@@ -439,7 +439,7 @@ Public Class Fatture
             ' FindString matches against DisplayMember, so typed text searches the column the
             ' list is sorted by. Each sort change restarts at the first row.
             With Me.cmbRicerca
-                .DisplayMember = DalmenoOrdinamento
+                .DisplayMember = CampoOrdinamento
                 If .Items.Count > 0 Then .SelectedIndex = 0
             End With
 
@@ -475,7 +475,7 @@ Public Class Fatture
             Me.bAccettaChar = True
             ' The Data and Numero columns cannot be searched by typing, so every character is
             ' rejected there.
-            Select Case Me.DalmenoRicerca.ToUpper
+            Select Case Me.CampoRicerca.ToUpper
                 Case "DATA", "NUMERO"
                     Me.bAccettaChar = False
                     Me.bRicerca = False

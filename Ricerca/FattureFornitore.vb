@@ -19,7 +19,7 @@ Public Class FattureFornitore
     Public dtFatture As New DataTable
 
     Private WithEvents dvRicerca As DataView
-    Dim DalmenoRicerca As String
+    Dim CampoRicerca As String
     Dim bAccettaChar, bRicerca As Boolean
     Private WithEvents gridRicerca As New Configurazioni.MyDataGrid
     ReadOnly gridRicerca_colData As New Configurazioni.MyDataGridTextColumn
@@ -169,7 +169,7 @@ Public Class FattureFornitore
         ' Sort is set only after binding, so the handler's guard on DataSource lets it run and
         ' Sort is never empty there.
         dvRicerca.Sort = "Data DESC"
-        ' The handler is called explicitly so the label, DalmenoRicerca and the combo's
+        ' The handler is called explicitly so the label, CampoRicerca and the combo's
         ' DisplayMember are initialised for the starting sort.
         dvRicerca_ListChanged(Nothing, Nothing)
         Visible = True
@@ -311,11 +311,11 @@ Public Class FattureFornitore
                 strSort = strSort.Substring(1, strSort.Length - 2)
             End If
 
-            DalmenoRicerca = strSort
+            CampoRicerca = strSort
 
             ' The sort column must be one of the four keys added in DefinizioneGrid, or this
             ' lookup throws.
-            lblRicerca.Text = collIntestazioni(DalmenoRicerca)
+            lblRicerca.Text = collIntestazioni(CampoRicerca)
             With txtRicerca
                 .Visible = False
                 .Text = String.Empty
@@ -362,7 +362,7 @@ Public Class FattureFornitore
             bAccettaChar = True
             ' Typing only searches when sorted by Descrizione. For Data, Numero and Importo,
             ' keystrokes are swallowed and no search is made.
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
                 Case "DATA", "NUMERO", "IMPORTO"
                     bAccettaChar = False
                     bRicerca = False

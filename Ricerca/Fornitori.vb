@@ -26,7 +26,7 @@ Public Class Fornitori
     Private strRicerca As String = String.Empty
     Private _dtFornitori As New DataTable
     Private WithEvents dvRicerca As DataView
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
     Private bAccettaChar As Boolean
     Private bRicerca As Boolean
 
@@ -536,7 +536,7 @@ Public Class Fornitori
                 ' ListChanged and re-enters this handler. With the values already set, that nested
                 ' call sees no change and does nothing.
                 dvRicerca.RowFilter = String.Empty
-                DalmenoRicerca = CurrentSortingField
+                CampoRicerca = CurrentSortingField
                 txtRicerca.Text = String.Empty
                 strRicerca = String.Empty
                 With cmbRicerca
@@ -585,7 +585,7 @@ Public Class Fornitori
 
             bAccettaChar = True
 
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
 
                 ' When Codice or Telefono is the sort field, typing neither changes the text nor
                 ' searches. Only Escape, Enter and the arrow keys act.
@@ -674,7 +674,7 @@ Public Class Fornitori
                     ' Quotes are doubled so they stay inside the filter literal. For example,
                     ' typing D'A with RagioneSociale as the sort field gives RagioneSociale LIKE
                     ' '%D''A%', which matches anywhere in the field.
-                    dvRicerca.RowFilter = DalmenoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
 
             End Select
 

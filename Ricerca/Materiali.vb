@@ -22,7 +22,7 @@ Public Class Materiali
     ''' </summary>
     Private WithEvents dvRicerca As DataView
 
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
 
     Private bAccettaChar As Boolean
     Private bRicerca As Boolean
@@ -256,24 +256,24 @@ Public Class Materiali
     ''' column, the typed text is cleared and the first row is selected.
     ''' </summary>
     Private Sub dvRicerca_ListChanged(sender As Object, e As ListChangedEventArgs) Handles dvRicerca.ListChanged
-        Dim strDalmeno As String
+        Dim strCampo As String
 
         If Me.gridRicerca.DataSource Is Nothing Then Exit Sub
 
         ' The field is taken from the sort string, e.g. "[ImportoUnitario] DESC" loses " DESC" (5
         ' chars) and then the brackets, leaving "ImportoUnitario".
         If FunzioniStringhe.Stringa_Destra(Me.dvRicerca.Sort, 5).ToUpper = " DESC" Then
-            strDalmeno = Me.dvRicerca.Sort.ToString.Substring(0, Me.dvRicerca.Sort.ToString.Length - 5)
+            strCampo = Me.dvRicerca.Sort.ToString.Substring(0, Me.dvRicerca.Sort.ToString.Length - 5)
         Else
-            strDalmeno = Me.dvRicerca.Sort.ToString
+            strCampo = Me.dvRicerca.Sort.ToString
         End If
 
-        If strDalmeno.Substring(0, 1) = "[" Then
-            strDalmeno = strDalmeno.Substring(1, strDalmeno.Length - 2)
+        If strCampo.Substring(0, 1) = "[" Then
+            strCampo = strCampo.Substring(1, strCampo.Length - 2)
         End If
-        Me.DalmenoRicerca = strDalmeno
+        Me.CampoRicerca = strCampo
 
-        Me.lblRicerca.Text = Me.collIntestazioni(DalmenoRicerca)
+        Me.lblRicerca.Text = Me.collIntestazioni(CampoRicerca)
 
         Me.txtRicerca.Visible = False
         Me.txtRicerca.Text = String.Empty
@@ -283,7 +283,7 @@ Public Class Materiali
         ' scaled gap between them.
         Me.lblRicerca.Left = (Me.gridRicerca.Width + Me.gridRicerca.Left - Me.lblRicerca.Width - Me.txtRicerca.Width - (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)) / 2
         Me.txtRicerca.Left = Me.lblRicerca.Left + Me.lblRicerca.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
-        Me.cmbRicerca.DisplayMember = strDalmeno
+        Me.cmbRicerca.DisplayMember = strCampo
 
         If Me.cmbRicerca.Items.Count > 0 Then
             Me.cmbRicerca.SelectedIndex = 0
@@ -293,7 +293,7 @@ Public Class Materiali
     End Sub
 
     Private Sub txtRicerca_KeyDown(sender As Object, e As KeyEventArgs) Handles txtRicerca.KeyDown
-        Dim strDalmeno As String
+        Dim strCampo As String
 
         ' The flags set here are read by txtRicerca_KeyPress, which follows KeyDown for character
         ' keys.
@@ -317,9 +317,9 @@ Public Class Materiali
         Else
             bAccettaChar = True 'accetto il carattere
 
-            strDalmeno = DalmenoRicerca.ToUpper
+            strCampo = CampoRicerca.ToUpper
 
-            Select Case strDalmeno
+            Select Case strCampo
                 ' The price column cannot be searched by typing, so the character is rejected and
                 ' no search runs.
                 Case "IMPORTOUNITARIO"

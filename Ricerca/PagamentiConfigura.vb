@@ -16,7 +16,7 @@ Public Class PagamentiConfigura
     Private strRicerca As String = String.Empty
     Public dtPagamentiConfigura As New DataTable
     Private WithEvents dvRicerca As DataView
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
     Private bAccettaChar As Boolean
     Private bRicerca As Boolean
 
@@ -219,24 +219,24 @@ Public Class PagamentiConfigura
         ' ListChanged also fires while the view is being set up. It is ignored until the grid is
         ' bound, and is run by hand once at the end of Load.
         If gridRicerca.DataSource Is Nothing Then Exit Sub
-        'Aggiungo la ricerca da tastiera sul nuovo dalmeno
-        Dim strDalmenoDv As String
+        'Aggiungo la ricerca da tastiera sul nuovo campo
+        Dim strCampoDv As String
 
         ' The sort string may carry " DESC" or brackets. "[Descrizione] DESC" becomes
         ' "Descrizione". The result must be a key of collIntestazioni.
         If FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-            strDalmenoDv = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+            strCampoDv = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
         Else
-            strDalmenoDv = dvRicerca.Sort.ToString
+            strCampoDv = dvRicerca.Sort.ToString
         End If
 
-        If strDalmenoDv.Substring(0, 1) = "[" Then
-            strDalmenoDv = strDalmenoDv.Substring(1, strDalmenoDv.Length - 2)
+        If strCampoDv.Substring(0, 1) = "[" Then
+            strCampoDv = strCampoDv.Substring(1, strCampoDv.Length - 2)
         End If
 
-        DalmenoRicerca = strDalmenoDv
+        CampoRicerca = strCampoDv
 
-        lblRicerca.Text = collIntestazioni.Item(DalmenoRicerca)
+        lblRicerca.Text = collIntestazioni.Item(CampoRicerca)
         With txtRicerca
             .Visible = False
             .Text = String.Empty
@@ -249,7 +249,7 @@ Public Class PagamentiConfigura
         txtRicerca.Left = CInt(lblRicerca.Left + lblRicerca.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
 
         With cmbRicerca
-            .DisplayMember = strDalmenoDv
+            .DisplayMember = strCampoDv
             ' Every sort change puts the selection back on the first row of the newly ordered
             ' view.
             If .Items.Count > 0 Then .SelectedIndex = 0

@@ -17,7 +17,7 @@ Public Class Preventivi
     ''' Column the search works on. It always equals the current sort column without brackets or
     ''' direction.
     ''' </summary>
-    Private DalmenoRicerca As String
+    Private CampoRicerca As String
     ''' <summary>
     ''' Tells txtRicerca_KeyPress whether the key just pressed may be typed.
     ''' </summary>
@@ -277,7 +277,7 @@ Public Class Preventivi
             .SelectedValue = dvRicerca.Sort
         End With
         ' LastSortingField is still empty, so this call always runs the reset. It sets
-        ' DalmenoRicerca and cmbRicerca.DisplayMember for the first search.
+        ' CampoRicerca and cmbRicerca.DisplayMember for the first search.
         dvRicerca_ListChanged(Nothing, Nothing)
 
         ' Finds the highlighted quote by its position in the sorted view. Setting
@@ -461,7 +461,7 @@ Public Class Preventivi
             ConfigurazioniSoftware.CurrentOptions.Save()
 
             dvRicerca.RowFilter = String.Empty
-            DalmenoRicerca = strSort
+            CampoRicerca = strSort
 
             txtRicerca.Text = String.Empty
             strRicerca = String.Empty
@@ -503,7 +503,7 @@ Public Class Preventivi
         Else
             bAccettaChar = True
             ' For these sort columns, typing neither adds characters nor searches.
-            Select Case DalmenoRicerca.ToUpper
+            Select Case CampoRicerca.ToUpper
                 Case "CODICE", "TELEFONO"
                     bAccettaChar = False
                     bRicerca = False
@@ -567,7 +567,7 @@ Public Class Preventivi
                     ' Quotes are doubled for the filter syntax. Example: "D'A" gives
                     ' "CONVERT(RagioneSociale, 'System.String') LIKE '%D''A%'". The filter stays
                     ' until the sort or the search type changes.
-                    dvRicerca.RowFilter = "CONVERT(" & DalmenoRicerca.ToString & ", 'System.String') LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = "CONVERT(" & CampoRicerca.ToString & ", 'System.String') LIKE '%" & strRicerca.Replace("'", "''") & "%'"
             End Select
         End If
     End Sub

@@ -207,7 +207,7 @@ Partial Public Class Utilita
         End With
         panelVisite.Controls.Add(lblVisiteAnno)
 
-        'DALMENO VISITE ANNO
+        'CAMPO VISITE ANNO
         With txtVisiteAnno
             .PosizioneRiga = lblVisiteAnno.PosizioneRiga
             .Definisci_Limiti(9999, 2000, 0)
@@ -225,7 +225,7 @@ Partial Public Class Utilita
         End With
         panelVisite.Controls.Add(lblVisiteMese)
 
-        'DALMENO VISITE MESE
+        'CAMPO VISITE MESE
         With cmbVisiteMese
             .PosizioneRiga = lblVisiteMese.PosizioneRiga
             .DropDownStyle = ComboBoxStyle.DropDownList
@@ -294,7 +294,7 @@ Partial Public Class Utilita
         End With
         panelDocumenti.Controls.Add(lblDocumentiDataDa)
 
-        'DALMENO DOCUMENTI DATA DA
+        'CAMPO DOCUMENTI DATA DA
         txtDocumentiDataDa.PosizioneRiga = lblDocumentiDataDa.PosizioneRiga
         panelDocumenti.Controls.Add(txtDocumentiDataDa)
 
@@ -306,7 +306,7 @@ Partial Public Class Utilita
         End With
         panelDocumenti.Controls.Add(lblDocumentiDataA)
 
-        'DALMENO DOCUMENTI DATA A
+        'CAMPO DOCUMENTI DATA A
         txtDocumentiDataA.PosizioneRiga = lblDocumentiDataA.PosizioneRiga
         panelDocumenti.Controls.Add(txtDocumentiDataA)
 
@@ -393,7 +393,7 @@ Partial Public Class Utilita
             End With
             panelPagamenti.Controls.Add(lblPagamentiAnno)
 
-            'DALMENO PAGAMENTI ANNO
+            'CAMPO PAGAMENTI ANNO
             With txtPagamentiAnno
                 .PosizioneRiga = lblPagamentiAnno.PosizioneRiga
                 .Definisci_Limiti(9999, 2000, 0)
@@ -409,7 +409,7 @@ Partial Public Class Utilita
             End With
             panelPagamenti.Controls.Add(lblPagamentiMese)
 
-            'DALMENO PAGAMENTI MESE
+            'CAMPO PAGAMENTI MESE
             With cmbPagamentiMese
                 .PosizioneRiga = lblPagamentiMese.PosizioneRiga
                 .DropDownStyle = ComboBoxStyle.DropDownList
@@ -610,9 +610,9 @@ Partial Public Class Utilita
         lblVisite.Top = CInt(chkVisite.Top + ((chkVisite.Height - lblVisite.Height) / 2))
         lblVisite.Left = CInt(chkVisite.Left + chkVisite.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
 
-        'DALMENO VISITE ANNO
+        'CAMPO VISITE ANNO
         txtVisiteAnno.Left = CInt(lblVisiteAnno.Left + lblVisiteAnno.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
-        'DALMENO VISITE MESE
+        'CAMPO VISITE MESE
         cmbVisiteMese.Left = CInt(lblVisiteMese.Left + lblVisiteMese.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
 
         'LABEL VISITE TUTTE
@@ -634,9 +634,9 @@ Partial Public Class Utilita
         'LABEL DOCUMENTI
         lblFatture.Top = CInt(chkDocumenti.Top + ((chkDocumenti.Height - lblFatture.Height) / 2))
         lblFatture.Left = CInt(chkDocumenti.Left + chkDocumenti.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
-        'DALMENO DOCUMENTI DATA DA
+        'CAMPO DOCUMENTI DATA DA
         txtDocumentiDataDa.Left = CInt(lblDocumentiDataDa.Left + lblDocumentiDataDa.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
-        'DALMENO DOCUMENTI DATA A
+        'CAMPO DOCUMENTI DATA A
         txtDocumentiDataA.Left = CInt(lblDocumentiDataA.Left + lblDocumentiDataA.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
         'LABEL DOCUMENTI TUTTE
         lblFattureAll.Left = CInt(chkFatture.Left + chkFatture.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
@@ -663,9 +663,9 @@ Partial Public Class Utilita
             'LABEL PAGAMENTI
             lblPagamenti.Top = CInt(chkPagamenti.Top + ((chkPagamenti.Height - lblPagamenti.Height) / 2))
             lblPagamenti.Left = CInt(chkPagamenti.Left + chkPagamenti.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
-            'DALMENO PAGAMENTI ANNO
+            'CAMPO PAGAMENTI ANNO
             txtPagamentiAnno.Left = CInt(lblPagamentiAnno.Left + lblPagamentiAnno.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
-            'DALMENO PAGAMENTI MESE
+            'CAMPO PAGAMENTI MESE
             cmbPagamentiMese.Left = CInt(lblPagamentiMese.Left + lblPagamentiMese.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
             'LABEL PAGAMENTI TUTTE
             lblPagamentiAll.Left = CInt(chkPagamentiAll.Left + chkPagamentiAll.Width + (10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
@@ -744,7 +744,7 @@ Partial Public Class Utilita
     ''' handler runs at that point and reacts only while chkVisite is ticked.
     ''' </summary>
     Private Sub chkVisite_CheckStateChanged(sender As Object, e As EventArgs)
-        'Dalmeno Anno
+        'Campo Anno
         If chkVisite.Checked Then
             txtVisiteAnno.Text = Now.Date.Year.ToString
             chkVisiteAll.Checked = False
@@ -793,7 +793,7 @@ Partial Public Class Utilita
     ''' This is the same logic as chkVisite_CheckStateChanged, applied to the payments controls.
     ''' </summary>
     Private Sub chkPagamenti_CheckStateChanged(sender As Object, e As EventArgs)
-        'Dalmeno Anno
+        'Campo Anno
         If chkPagamenti.Checked Then
             txtPagamentiAnno.Text = Now.Date.Year.ToString
             chkPagamentiAll.Checked = False

@@ -193,8 +193,8 @@ Public Class ReportsTests
                                                      Dim Lista As New Dipendenti With {.ConfigurazioniSoftware = cs}
                                                      Lista.Load()
                                                      r.dtDetails = Lista.dtArchivio
-                                                     r.CampiReport = New List(Of clsDalmenoReport) From {New clsDalmenoReport With {.LabelIndex = 892, .Tipo = TipoDalmenoReport.RptTitle},
-                                                         New clsDalmenoReport With {.DataField = "Cognome", .LabelIndex = 860}, New clsDalmenoReport With {.DataField = "DataAssunzione", .LabelIndex = 926}}
+                                                     r.CampiReport = New List(Of clsCampoReport) From {New clsCampoReport With {.LabelIndex = 892, .Tipo = TipoCampoReport.RptTitle},
+                                                         New clsCampoReport With {.DataField = "Cognome", .LabelIndex = 860}, New clsCampoReport With {.DataField = "DataAssunzione", .LabelIndex = 926}}
                                                  End Sub)
         For Each Atteso In {cs.DescrizioniInLingua(892), "Verdi", New Date(2020, 2, 1).ToShortDateString}
             Assert.Contains(Atteso, Testo)

@@ -5,7 +5,7 @@ Imports Configurazioni.Configurazione
 Imports ActiveReports
 Imports System.Drawing
 
-Public Enum TipoDalmenoReport
+Public Enum TipoCampoReport
 
     ''' <summary>
     ''' First member, value zero, so an unassigned field defaults to Standard.
