@@ -51,20 +51,20 @@ Public Class Appunti
     End Function
 
     Public Sub Save(ByVal AppuntiLista As List(Of AppuntoClass))
-        Dim listZip As New Specialized.StringCollection
-        Dim Daviewss As New Dictionary(Of String, DataSet)
+        Dim ListaAnniMesiCaricati As New Specialized.StringCollection
+        Dim AppuntiDataSets As New Dictionary(Of String, DataSet)
         Dim AppuntiDataTables As New Dictionary(Of String, DataTable)
 
         Dim CrrAppuntidt As DataTable
         Dim CrrOldAppuntidt As DataTable
 
-        Dim CrrAppuntiDaview As DataSet
-        Dim CrrOldAppuntiDaview As DataSet
+        Dim CrrAppuntiDs As DataSet
+        Dim CrrOldAppuntiDs As DataSet
 
         Dim CrrFileName As String = String.Empty
         Dim CrrOldFileName As String = String.Empty
-        Dim CrrFiccKey As String
-        Dim CrrOldFiccKey As String
+        Dim CrrChiaveMese As String
+        Dim CrrOldChiaveMese As String
 
         Dim Add As Boolean = True
         Dim NewID As Integer = 1
@@ -74,30 +74,30 @@ Public Class Appunti
             CrrFileName = ConfigurazioniSoftware.PercorsoFilesDB & CrrAppunto.DataSegnalazione.Year.ToString & "\" & "GestioneAppunti " & FunzioniStringhe.Stringa_Destra("0" & CrrAppunto.DataSegnalazione.Month.ToString, 2) & ".xml"
             CrrOldFileName = ConfigurazioniSoftware.PercorsoFilesDB & CrrAppunto.DataSegnalazioneOld.Year.ToString & "\" & "GestioneAppunti " & FunzioniStringhe.Stringa_Destra("0" & CrrAppunto.DataSegnalazioneOld.Month.ToString, 2) & ".xml"
 
-            CrrFiccKey = CrrAppunto.DataSegnalazione.Year.ToString & "_" & CrrAppunto.DataSegnalazione.Month.ToString
-            CrrOldFiccKey = CrrAppunto.DataSegnalazioneOld.Year.ToString & "_" & CrrAppunto.DataSegnalazioneOld.Month.ToString
+            CrrChiaveMese = CrrAppunto.DataSegnalazione.Year.ToString & "_" & CrrAppunto.DataSegnalazione.Month.ToString
+            CrrOldChiaveMese = CrrAppunto.DataSegnalazioneOld.Year.ToString & "_" & CrrAppunto.DataSegnalazioneOld.Month.ToString
 
             CrrAppuntidt = New DataTable
             CrrOldAppuntidt = New DataTable
 
-            CrrAppuntiDaview = New DataSet
-            CrrOldAppuntiDaview = New DataSet
+            CrrAppuntiDs = New DataSet
+            CrrOldAppuntiDs = New DataSet
 
-            If Not AppuntiDataTables.ContainsKey(CrrFiccKey) Then
+            If Not AppuntiDataTables.ContainsKey(CrrChiaveMese) Then
                 'se la chiave non esiste nella collection allora aggiungo la chiave altrimenti recupero il dataset associato con quella chiave
-                listZip.Add(CrrFiccKey)
+                ListaAnniMesiCaricati.Add(CrrChiaveMese)
 
                 'recupero il dataset del file corrente
                 If FunzioniFiles.File.TestaEsistenza(CrrFileName) Then
-                    With CrrAppuntiDaview
+                    With CrrAppuntiDs
                         .ReadXml(CrrFileName)
                         CrrAppuntidt = .Tables(0)
                     End With
 
                     'recupero il maggiore id per poter gestire gli id dei nuovi record
                     If CrrAppuntidt.Rows.Count > 0 Then
-                        Dim AppuntiDaview As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                        NewID = CInt(AppuntiDaview(0).Row("ID")) + 1
+                        Dim dvAppunti As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                        NewID = CInt(dvAppunti(0).Row("ID")) + 1
                     Else
                         NewID = 1
                     End If
@@ -110,40 +110,40 @@ Public Class Appunti
                         .Add("DaSegnalare", GetType(Boolean))
                     End With
 
-                    CrrAppuntiDaview.Tables.Add(CrrAppuntidt)
+                    CrrAppuntiDs.Tables.Add(CrrAppuntidt)
 
                     NewID = 1
                 End If
 
                 'associo la chiave al nome del file
-                AppuntiDataTables.Add(CrrFiccKey, CrrAppuntidt)
-                'associo la chiave al corrente DsDaDt
-                Daviewss.Add(CrrFiccKey, CrrAppuntiDaview)
+                AppuntiDataTables.Add(CrrChiaveMese, CrrAppuntidt)
+                'associo la chiave al DataSet corrente
+                AppuntiDataSets.Add(CrrChiaveMese, CrrAppuntiDs)
             Else
                 'recupero il dataset associato alla chiave
-                CrrAppuntiDaview = Daviewss.Item(CrrFiccKey)
+                CrrAppuntiDs = AppuntiDataSets.Item(CrrChiaveMese)
                 'recupero il datatable associato alla chiave
-                CrrAppuntidt = AppuntiDataTables.Item(CrrFiccKey)
+                CrrAppuntidt = AppuntiDataTables.Item(CrrChiaveMese)
 
                 'recupero il maggiore id per poter gestire gli id dei nuovi record
                 If CrrAppuntidt.Rows.Count > 0 Then
-                    Dim AppuntiDaview As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                    NewID = CInt(AppuntiDaview(0).Row("ID")) + 1
+                    Dim dvAppunti As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                    NewID = CInt(dvAppunti(0).Row("ID")) + 1
                 Else
                     NewID = 1
                 End If
             End If
 
             'se voglio elimare un appunto oppure se ho modificato la data di segnalazione 
-            If CrrAppunto.Elimina OrElse (CrrAppunto.DataSegnalazioneOld <> Date.MinValue AndAlso CrrOldFiccKey <> CrrFiccKey) Then
+            If CrrAppunto.Elimina OrElse (CrrAppunto.DataSegnalazioneOld <> Date.MinValue AndAlso CrrOldChiaveMese <> CrrChiaveMese) Then
 
                 'recupero il dataTable al quale era originariamente associato 
-                If Not AppuntiDataTables.ContainsKey(CrrOldFiccKey) Then
-                    listZip.Add(CrrOldFiccKey)
+                If Not AppuntiDataTables.ContainsKey(CrrOldChiaveMese) Then
+                    ListaAnniMesiCaricati.Add(CrrOldChiaveMese)
 
                     'recupero il dataset del file corrente
                     If FunzioniFiles.File.TestaEsistenza(CrrOldFileName) Then
-                        With CrrOldAppuntiDaview
+                        With CrrOldAppuntiDs
                             .ReadXml(CrrOldFileName)
                             CrrOldAppuntidt = .Tables(0)
                         End With
@@ -155,18 +155,18 @@ Public Class Appunti
                             .Add("Nota", GetType(String))
                             .Add("DaSegnalare", GetType(Boolean))
                         End With
-                        CrrOldAppuntiDaview.Tables.Add(CrrOldAppuntidt)
+                        CrrOldAppuntiDs.Tables.Add(CrrOldAppuntidt)
                     End If
 
                     'associo la chiave al nome del file
-                    AppuntiDataTables.Add(CrrOldFiccKey, CrrOldAppuntidt)
-                    'associo la chiave al corrente DsDaDt
-                    Daviewss.Add(CrrOldFiccKey, CrrOldAppuntiDaview)
+                    AppuntiDataTables.Add(CrrOldChiaveMese, CrrOldAppuntidt)
+                    'associo la chiave al DataSet corrente
+                    AppuntiDataSets.Add(CrrOldChiaveMese, CrrOldAppuntiDs)
                 Else
                     'recupero il dataset associato alla chiave
-                    CrrOldAppuntiDaview = Daviewss.Item(CrrOldFiccKey)
+                    CrrOldAppuntiDs = AppuntiDataSets.Item(CrrOldChiaveMese)
                     'recupero il datatable associato alla chiave
-                    CrrOldAppuntidt = AppuntiDataTables.Item(CrrOldFiccKey)
+                    CrrOldAppuntidt = AppuntiDataTables.Item(CrrOldChiaveMese)
                 End If
 
                 'cancello la riga vecchia del record che ho modificato
@@ -222,13 +222,13 @@ Public Class Appunti
             End If
         Next
 
-        For Each Appuntifick As String In listZip
+        For Each ChiaveMese As String In ListaAnniMesiCaricati
             'recupero il dataset associato al file 
-            CrrAppuntiDaview = Daviewss.Item(Appuntifick)
+            CrrAppuntiDs = AppuntiDataSets.Item(ChiaveMese)
 
-            CrrFileName = ConfigurazioniSoftware.PercorsoFilesDB & Appuntifick.Split("_"c)(0).ToString & "\" & "GestioneAppunti " & FunzioniStringhe.Stringa_Destra("0" & Appuntifick.Split("_"c)(1).ToString, 2) & ".xml"
-            FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB & Appuntifick.Split("_"c)(0).ToString)
-            CrrAppuntiDaview.WriteXml(CrrFileName, XmlWriteMode.WriteSchema)
+            CrrFileName = ConfigurazioniSoftware.PercorsoFilesDB & ChiaveMese.Split("_"c)(0).ToString & "\" & "GestioneAppunti " & FunzioniStringhe.Stringa_Destra("0" & ChiaveMese.Split("_"c)(1).ToString, 2) & ".xml"
+            FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB & ChiaveMese.Split("_"c)(0).ToString)
+            CrrAppuntiDs.WriteXml(CrrFileName, XmlWriteMode.WriteSchema)
         Next
     End Sub
 End Class

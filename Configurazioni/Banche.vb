@@ -93,8 +93,8 @@ Public Class Banche
 
     Public Function GetFreeNumber() As Integer
         If dtArchivio.Rows.Count > 0 Then
-            Dim ArchivioDaview As New DataView(dtArchivio, String.Empty, "Codice DESC", DataViewRowState.CurrentRows)
-            Return DirectCast(ArchivioDaview(0).Row("Codice"), Integer) + 1
+            Dim dvArchivio As New DataView(dtArchivio, String.Empty, "Codice DESC", DataViewRowState.CurrentRows)
+            Return DirectCast(dvArchivio(0).Row("Codice"), Integer) + 1
         Else
             Return 1
         End If

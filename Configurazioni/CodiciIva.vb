@@ -50,10 +50,10 @@ Public Class CodiciIva
             End If
         End With
         If FunzioniFiles.File.TestaEsistenza(FileArchivio) = True Then
-            Dim New_DatiAvvisi _
+            Dim ListaTabelle _
                 As New List(Of System.Data.DataTable)
-            New_DatiAvvisi.Add(dtArchivio)
-            Me.ConfigurazioniSoftware.FastOpenXml(New_DatiAvvisi, _
+            ListaTabelle.Add(dtArchivio)
+            Me.ConfigurazioniSoftware.FastOpenXml(ListaTabelle, _
                                                   FileArchivio)
         End If
         ' Set even when the file does not exist, so an empty table counts as loaded and is not

@@ -1773,13 +1773,13 @@ Public Class ConfigurazioniSoftware
 
                 ' A temporary auto-sized Label with the same font and text is added to the
                 ' form to measure the text. It is removed again at the end of this branch.
-                Dim Isx As New Label ' new
-                Isx.Width = 0
-                Isx.Height = 0
-                Isx.Font = objControl.Font
-                Isx.AutoSize = True
-                Isx.Text = objControl.Text.Trim
-                ActiveForm.Controls.Add(Isx)
+                Dim lblMisura As New Label ' new
+                lblMisura.Width = 0
+                lblMisura.Height = 0
+                lblMisura.Font = objControl.Font
+                lblMisura.AutoSize = True
+                lblMisura.Text = objControl.Text.Trim
+                ActiveForm.Controls.Add(lblMisura)
                 Dim MaxWidth As Integer
                 If .BackgroundStyle.Border <> eStyleBorderType.None Then
                     .BackgroundStyle.BorderColor = Color.Black
@@ -1792,12 +1792,12 @@ Public Class ConfigurazioniSoftware
                     MaxWidth = CInt(My.Computer.Screen.Bounds.Width * 0.5)
                 End If
                 ' Wrapping applies only to auto-sized labels that are wider than the limit.
-                If .AutoSize AndAlso Isx.Width > MaxWidth Then
+                If .AutoSize AndAlso lblMisura.Width > MaxWidth Then
                     ' (riformatta automaticamente in 2 righe)
                     Dim i As Integer = 0
-                    Isx.Text = String.Empty
-                    Isx.Width = MaxWidth
-                    Isx.Height = 0
+                    lblMisura.Text = String.Empty
+                    lblMisura.Width = MaxWidth
+                    lblMisura.Height = 0
                     Dim strMyObjMyLabel As String
                     strMyObjMyLabel = .Text.Trim
                     .Text = String.Empty
@@ -1806,17 +1806,17 @@ Public Class ConfigurazioniSoftware
                         ' Characters are added until the probe reaches the limit, then up to
                         ' the next space, so words are never split. A line can therefore run
                         ' past the limit by one word.
-                        While (i < strMyObjMyLabel.Length AndAlso Isx.Width < MaxWidth)
-                            Isx.Text &= strMyObjMyLabel(i)
+                        While (i < strMyObjMyLabel.Length AndAlso lblMisura.Width < MaxWidth)
+                            lblMisura.Text &= strMyObjMyLabel(i)
                             i = i + 1
                         End While
 
                         Do While i < strMyObjMyLabel.Length AndAlso strMyObjMyLabel(i) <> " "
-                            Isx.Text &= strMyObjMyLabel(i)
+                            lblMisura.Text &= strMyObjMyLabel(i)
                             i = i + 1
                         Loop
 
-                        .Text &= Isx.Text
+                        .Text &= lblMisura.Text
                         ' The space at each break is dropped, and each extra line adds 10 to
                         ' the top padding.
                         If i < strMyObjMyLabel.Length Then
@@ -1825,12 +1825,12 @@ Public Class ConfigurazioniSoftware
                             i = i + 1
                         End If
 
-                        Isx.Text = String.Empty
+                        lblMisura.Text = String.Empty
 
                     End While
                     ' The probe receives the wrapped text so that its size covers all the
                     ' lines.
-                    Isx.Text = .Text
+                    lblMisura.Text = .Text
                 End If
                 ' assegno il primo valore
                 .BackgroundStyle.PaddingTop += 5
@@ -1838,8 +1838,8 @@ Public Class ConfigurazioniSoftware
                 ' Auto-sized labels take the probe's size, and every label then grows by its
                 ' whole top padding. For example, a two-line label adds 10 + 5 = 15 pixels.
                 If .AutoSize Then
-                    .Width = Isx.Width
-                    .Height = Isx.Height
+                    .Width = lblMisura.Width
+                    .Height = lblMisura.Height
                 End If
                 .Height = .Height + .BackgroundStyle.PaddingTop
 
@@ -1847,8 +1847,8 @@ Public Class ConfigurazioniSoftware
                 If .BackgroundStyle.TextAlignment = eStyleTextAlignment.Far Then
                     .BackgroundStyle.PaddingRight = 5
                 End If
-                ActiveForm.Controls.Remove(Isx)
-                Isx.Dispose()
+                ActiveForm.Controls.Remove(lblMisura)
+                lblMisura.Dispose()
 
             End With
 
@@ -1871,30 +1871,30 @@ Public Class ConfigurazioniSoftware
                 ' but add no extra padding.
                 If .AutoSize AndAlso .Width > 150 * Constants.Screen.Width_FattoreMoltiplicativo Then
 
-                    Dim Isx As New ReflectionLabel
+                    Dim lblMisura As New ReflectionLabel
                     Dim i As Integer = 0
-                    Isx.Font = .Font
-                    Isx.BackgroundStyle.TextAlignment = .TextAlign
-                    Isx.Text = String.Empty
-                    Isx.Width = 0
+                    lblMisura.Font = .Font
+                    lblMisura.BackgroundStyle.TextAlignment = .TextAlign
+                    lblMisura.Text = String.Empty
+                    lblMisura.Width = 0
                     Dim strMyObjMyLinkLabel As String
                     strMyObjMyLinkLabel = .Text.Trim
                     .Text = String.Empty
-                    ActiveForm.Controls.Add(Isx)
+                    ActiveForm.Controls.Add(lblMisura)
                     While i < strMyObjMyLinkLabel.Length
 
-                        While (i < strMyObjMyLinkLabel.Length AndAlso Isx.Width < 150 * Constants.Screen.Width_FattoreMoltiplicativo)
-                            Isx.Text &= strMyObjMyLinkLabel(i)
+                        While (i < strMyObjMyLinkLabel.Length AndAlso lblMisura.Width < 150 * Constants.Screen.Width_FattoreMoltiplicativo)
+                            lblMisura.Text &= strMyObjMyLinkLabel(i)
                             i = i + 1
                         End While
 
                         Do While i < strMyObjMyLinkLabel.Length AndAlso strMyObjMyLinkLabel(i) <> " "
-                            Isx.Text &= strMyObjMyLinkLabel(i)
+                            lblMisura.Text &= strMyObjMyLinkLabel(i)
                             i = i + 1
                         Loop
 
-                        .Text &= Isx.Text
-                        Isx.Text = String.Empty
+                        .Text &= lblMisura.Text
+                        lblMisura.Text = String.Empty
 
                         If i < strMyObjMyLinkLabel.Length Then
                             .Text &= Environment.NewLine
@@ -1903,8 +1903,8 @@ Public Class ConfigurazioniSoftware
 
                     End While
 
-                    ActiveForm.Controls.Remove(Isx)
-                    Isx.Dispose()
+                    ActiveForm.Controls.Remove(lblMisura)
+                    lblMisura.Dispose()
 
                 End If
 
