@@ -3,7 +3,7 @@ Imports Configurazioni
 Namespace Global.StampeAggiuntive
 
     ''' <summary>
-    ''' Atto di notorietà per i clienti o gli amministratori scelti (FAT-10): chiede il periodo
+    ''' Atto di notorietà per i clienti o gli amministratori scelti (allegato dell'invio fatture via e-mail): chiede il periodo
     ''' delle fatture e le date da dichiarare, poi lo fa scrivere da WordExport.ExportData
     ''' (AttoNotorietaRun) in SavingPathFixed. Dopo ShowDialog, IDsClienti ha per chiave (cliente
     ''' o amministratore, come TipoSelezione) i file scritti, separati da ", ".

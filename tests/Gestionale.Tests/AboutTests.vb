@@ -1,7 +1,7 @@
 Imports Xunit
 Imports Gestionale.Tests.ModuliGuida
 
-''' <summary>ABO-1: la finestra informazioni, con i due loghi, senza rete.</summary>
+''' <summary>La finestra informazioni, con i due loghi, senza rete.</summary>
 Public Class AboutTests
 
     <Fact>

@@ -2,7 +2,7 @@ Imports Xunit
 Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
-''' <summary>AMM-1: la scheda amministratori come la apre il menu (barra completa).</summary>
+''' <summary>La scheda amministratori come la apre il menu (barra completa).</summary>
 Public Class AmministratoriTests
 
     Private Shared Function Apri(ByVal cs As ConfigurazioniSoftware) As Amministratori.Scheda

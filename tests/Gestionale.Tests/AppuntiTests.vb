@@ -2,7 +2,7 @@ Imports Xunit
 Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
-''' <summary>APP-1 gestione appunti dal menu; APP-2 segnalazione degli appunti scaduti all'avvio.</summary>
+''' <summary>Gestione appunti dal menu; segnalazione degli appunti scaduti all'avvio.</summary>
 Public Class AppuntiTests
 
     Private Shared Function Letti(ByVal cs As ConfigurazioniSoftware, ByVal Giorno As Date) As List(Of AppuntoClass)

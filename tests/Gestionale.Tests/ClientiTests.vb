@@ -5,7 +5,7 @@ Imports Configurazioni
 Imports C1.Win.C1TrueDBGrid
 
 ''' <summary>
-''' Clienti (CLI-1…9): la scheda come la aprono il menu e la fatturazione, guidata dai suoi
+''' Clienti: la scheda come la aprono il menu e la fatturazione, guidata dai suoi
 ''' controlli e dialoghi; quanto scrive in Dati\ è riletto dopo un riavvio.
 ''' </summary>
 Public Class ClientiTests
@@ -140,7 +140,7 @@ Public Class ClientiTests
                                                 Toolbar(g, "SALVA")
                                                 g.Close()
                                             End Sub), Sub() Voce.PerformClick())
-        ' Poi la ricerca clienti (RIC-2) viene prima: OK apre il cliente scelto, Annulla chiude.
+        ' Poi la ricerca clienti (Ricerca.Clienti) viene prima: OK apre il cliente scelto, Annulla chiude.
         For Each Scritta In {"OK", "Annulla"}
             Guida(Function(f)
                       If TypeOf f Is Ricerca.Clienti Then
@@ -217,7 +217,7 @@ Public Class ClientiTests
         Guida(Dialogo(Of Ricerca.Amministratori)(Sub(f) Pulsante(f, "OK")), Sub() Clic(g, "btnRiferimento"))
         Assert.Equal("1", Testo(g, "txtRiferimentoID"))
         Assert.Contains("Studio Neri", Testo(g, "txtRiferimento"))
-        ' PAG-8: il modello salvato in Configura si sceglie subito nella scheda.
+        ' Il modello salvato in Pagamenti.Configura si sceglie subito nella scheda.
         Guida(Dialogo(Of Pagamenti.Configura)(Sub(f)
                                                    Dim t As New PagamentoConfiguraClass With {.Descrizione = "Rimessa 30 gg", .PagamentoTipo = "MP05"}
                                                    t.Dettaglio.Add(New PagamentoConfiguraDettaglioClass With {.Percentuale = 100, .Giorni = 30})

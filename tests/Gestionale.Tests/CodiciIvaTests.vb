@@ -2,7 +2,7 @@ Imports Xunit
 Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
-''' <summary>IVA-1: l'archivio dei codici IVA come lo apre il menu.</summary>
+''' <summary>L'archivio dei codici IVA come lo apre il menu.</summary>
 Public Class CodiciIvaTests
 
     Private Shared Sub Scrivi(ByVal f As CodiciIva.Archivio, ByVal Descrizione As String, ByVal Sigla As String)

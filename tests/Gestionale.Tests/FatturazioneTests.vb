@@ -6,7 +6,7 @@ Imports C1.Win.C1TrueDBGrid
 Imports Gestionale.Tests.ModuliGuida
 
 ''' <summary>
-''' Fatturazione (FAT-1…14): il menu e le form come le apre il programma, guidate dai loro
+''' Fatturazione: il menu e le form come le apre il programma, guidate dai loro
 ''' controlli; quanto scrivono in Dati\ e in Pdf\ è riletto, anche dopo un riavvio.
 ''' </summary>
 Public Class FatturazioneTests
@@ -158,7 +158,7 @@ Public Class FatturazioneTests
         Dim Rate = New Configurazioni.Pagamenti With {.ConfigurazioniSoftware = cs}.LoadForFattura(d.Data, d.ID, d.PagamentiRiferimenti)
         Assert.Equal({"2024-04-09 645", "2024-05-09 645"}, Rate.Select(Function(p) p.DataScadenza.ToString("yyyy-MM-dd") & " " & p.Importo))
 
-        ' PDF del documento (REP-2), con le cifre salvate.
+        ' PDF del documento, con le cifre salvate.
         Assert.Contains(cs.PercorsoFilesPdf & "2024-1.pdf", Messaggi(DialogResult.OK, Sub() Premi(g, "PDF")).Single)
         Dim Pdf = TestoPdf(cs.PercorsoFilesPdf & "2024-1.pdf")
         For Each Atteso In {"Condominio Le Rose", "Manutenzione impianto", "1,000.00", "220.00", "110.00", "40.00", "645.00", "1,290.00"}
@@ -171,7 +171,7 @@ Public Class FatturazioneTests
         Assert.Equal("2", Testo(g, "txtNumero"))
         Chiudi(g)
 
-        ' Dopo un riavvio: FAT-11 (mese e anno, poi RIC-5) riapre la fattura 1.
+        ' Dopo un riavvio: ParametriRicerca (mese e anno, poi Ricerca.Fatture) riapre la fattura 1.
         cs = Riavvia()
         g = Apri(cs)
         ConFinestra(Of Form)(Sub(f)
@@ -186,7 +186,7 @@ Public Class FatturazioneTests
         Assert.Equal({"1", "Condominio Le Rose", "1,290.00"}, {Testo(g, "txtNumero"), Testo(g, "txtRagioneSociale"), Testo(g, "txtTotaleFattura")})
         Chiudi(g)
 
-        ' FAT-7: le due fatture di marzo, con i totali; la riga si apre nella scheda (FAT-2).
+        ' RicercaAvanzata: le due fatture di marzo, con i totali; la riga si apre nella scheda (GestioneManuale).
         Dim r As New Fatturazione.RicercaAvanzata With {.ConfigurazioniSoftware = cs, .VisualizzaPagamenti = True}
         r.Show()
         C(Of DateTimePicker)(r, "panelLimiti_txtDataDa").Value = New Date(2024, 3, 1)
@@ -207,7 +207,7 @@ Public Class FatturazioneTests
                                                      End Sub, Sub() ClicCella(Griglia, C(Of Object)(r, "gridFatture_colOpen"), 0))
         Assert.Equal("11", Numero)
 
-        ' FAT-14: le opzioni della ricerca, salvate.
+        ' RicercaAvanzata_Opzioni: le opzioni della ricerca, salvate.
         ConFinestra(Of Fatturazione.RicercaAvanzata_Opzioni)(Sub(o)
                                                                  C(Of CheckBox)(o, "chkRiferimentoVisualizza").Checked = True
                                                                  Pulsante(o, "OK")
@@ -260,7 +260,7 @@ Public Class FatturazioneTests
         Toolbar(g, "NUOVO")
         Compila(g, Marzo, "1", "Verifica|1|200|1")
         Salva(g)
-        ' FAT-11 dalla stessa scheda: il mese proposto, poi la prima fattura (RIC-5).
+        ' La ricerca dalla stessa scheda: il mese proposto, poi la prima fattura (Ricerca.Fatture).
         ConFinestra(Of Form)(Sub(f)
                                  If TypeOf f Is Ricerca.Fatture Then C(Of MyDataGrid)(f, "gridRicerca").Row = 0 : Clic(f, "gridRicerca")
                                  Pulsante(f, "OK")
@@ -337,7 +337,7 @@ Public Class FatturazioneTests
         r.Show()
         C(Of DateTimePicker)(r, "txtDataDa").Value = New Date(2024, 3, 1)
         C(Of DateTimePicker)(r, "txtDataA").Value = New Date(2024, 3, 31)
-        ' Raggruppamento per codice cliente (FAT-12): un file per cliente nella cartella scelta.
+        ' Raggruppamento per codice cliente (ParametriStampaPdf): un file per cliente nella cartella scelta.
         ConFinestra(Of Fatturazione.ParametriStampaPdf)(Sub(p)
                                                             C(Of ComboBox)(p, "cmbRaggruppamento").SelectedValue = 2
                                                             Pulsante(p, "OK")
@@ -393,7 +393,7 @@ Public Class FatturazioneTests
         Chiudi(g)
     End Sub
 
-    ' FAT-13 dalla scheda: il piede fattura si vede tutto nella sua scheda e va nel PDF.
+    ' Opzioni dalla scheda: il piede fattura si vede tutto nella sua scheda e va nel PDF.
     <Fact>
     Public Sub OpzioniDallaSchedaPiedeFatturaNelPdf()
         Dim cs = Prepara()

@@ -4,7 +4,7 @@ Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
 ''' <summary>
-''' FAT-4 (fatture periodiche) e FAT-5 (fatture da DDT) aperte dal menu della fatturazione e
+''' Fatture periodiche (GenerazioneAutomatica) e fatture da DDT (GenerazioneDaDdt) aperte dal menu della fatturazione e
 ''' guidate dai loro controlli; si rileggono i documenti, i file del mese e i PDF.
 ''' </summary>
 Public Class FattureGenerateTests
@@ -182,7 +182,7 @@ Public Class FattureGenerateTests
         Assert.Contains("<ClientiFatture>2,1,</ClientiFatture>", IO.File.ReadAllText(cs.PercorsoFilesDB & "2024\DocumentiGenerati 03.xml"))
         Assert.Equal(3, CInt(cs.CurrentOptions.OrdineFattureAutomatiche))
 
-        ' Un PDF per codice cliente (FAT-12), con le righe e i totali.
+        ' Un PDF per codice cliente, con le righe e i totali.
         Dim Pdf = TestoPdf(cs.PercorsoFilesPdf & "1.pdf")
         For Each Atteso In {"Rossi Impianti Srl", "Canone manutenzione Marzo", "100.00", "22.00", "122.00", "61.00"}
             Assert.Contains(Atteso, Pdf)
@@ -260,7 +260,7 @@ Public Class FattureGenerateTests
         Assert.Equal(New Date(2024, 6, 30), Documenti(cs).Last.Data.Date)
     End Sub
 
-    ' Raggruppamenti dei PDF (ID 0-4 di FAT-12) e ordine di numerazione (opzione 0-3), un mese per caso.
+    ' Raggruppamenti dei PDF (ID 0-4 di ParametriStampaPdf) e ordine di numerazione (opzione 0-3), un mese per caso.
     <Fact>
     Public Sub RaggruppamentiEOrdine()
         Dim cs = Prepara()

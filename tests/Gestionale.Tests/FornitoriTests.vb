@@ -73,7 +73,7 @@ Public Class FornitoriTests
         Return s
     End Function
 
-    ' Anagrafica dopo un riavvio: la ricerca (RIC-7) sceglie il primo fornitore.
+    ' Anagrafica dopo un riavvio: la ricerca (Ricerca.Fornitori) sceglie il primo fornitore.
     Private Shared Function RiapriScheda(ByVal cs As ConfigurazioniSoftware) As Fornitori.Scheda
         Dim s As Fornitori.Scheda = Nothing
         ConFinestra(Of Ricerca.Fornitori)(Sub(r) C(Of Button)(r, "btnOK").PerformClick(), Sub() s = ApriScheda(cs))
@@ -220,7 +220,7 @@ Public Class FornitoriTests
         Materiali.SaveTable()
         Dim s = NuovoFornitore(cs, "txtRagioneSociale", "Idraulica Bianchi")
         C(Of CheckBox)(s, "chkRitenuta").Checked = True
-        ' Il modello di pagamento si crea dalla scheda (PAG-8) e si sceglie subito.
+        ' Il modello di pagamento si crea dalla scheda (Pagamenti.Configura) e si sceglie subito.
         ConFinestra(Of Pagamenti.Configura)(Sub(p)
                                                 Dim g = C(Of MyDataGrid)(p, "gridPagamenti")
                                                 C(Of Control)(p, "txtDescrizione").Text = "A 30 giorni"
@@ -394,7 +394,7 @@ Public Class FornitoriTests
     Public Sub RicercaAvanzataEsportaInExcel()
         Dim cs = Avvia()
         Dim r = ApriRicerca(cs)
-        ' EXCEL (XLS-1): il file scelto nella finestra di salvataggio.
+        ' EXCEL: il file scelto nella finestra di salvataggio.
         Dim Xlsx = Path.Combine(cs.MainDirectory, "fatture.xlsx")
         ConFinestra(Of Form)(Sub(f) ScegliFile(f, Xlsx), Sub() Premi(r, "EXCEL"))
         Application.OpenForms.OfType(Of SpreadsheetGear.Windows.Forms.WorkbookDesigner).ToList.ForEach(Sub(w) w.Close())

@@ -8,8 +8,8 @@ Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
 ''' <summary>
-''' Fatture per e-mail (FAT-9, FAT-10) a un server SMTP su 127.0.0.1 scritto qui, e XML della
-''' fattura elettronica (FAT-8), con le form aperte come le apre il menu della fatturazione.
+''' Fatture per e-mail (InviaEmail, con gli allegati di InviaEmail_Allegati) a un server SMTP su 127.0.0.1 scritto qui, e XML della
+''' fattura elettronica (FattureElettroniche), con le form aperte come le apre il menu della fatturazione.
 ''' </summary>
 Public Class InvioFattureTests
 
@@ -141,7 +141,7 @@ Public Class InvioFattureTests
         Menu.Close()
 
         Using Server As New ServerSmtp
-            ' Per codice cliente (ID 2): una riga e un PDF per cliente (REP-2).
+            ' Per codice cliente (ID 2): una riga e un PDF per cliente.
             Dim f = Invio(cs, 2)
             Assert.Equal({"Rossi Impianti Srl|1, 2|rossi@example.com", "Bianchi Srl|3|"}, Righe(f))
             Assert.True(File.Exists(cs.PercorsoFilesPdf & "1.pdf"))
@@ -149,7 +149,7 @@ Public Class InvioFattureTests
                                      "panelMessage_txtSubject|Fatture di marzo", "panelMessage_txtBody|Vi inviamo le fatture <<Fattura-NumeroData>> per <<Fattura-Importo>> euro."}
                 Campo(Of Control)(f, Campo_Testo.Split("|"c)(0)).Text = Campo_Testo.Split("|"c)(1)
             Next
-            ' FAT-10: un allegato in più per tutte le righe.
+            ' InviaEmail_Allegati: un allegato in più per tutte le righe.
             Dim Listino = Path.Combine(cs.MainDirectory, "listino.txt")
             File.WriteAllText(Listino, "listino 2024")
             ConFinestra(Of Fatturazione.InviaEmail_Allegati)(Sub(a)
@@ -250,7 +250,7 @@ Public Class InvioFattureTests
         Cliente(cs, "Bianchi Srl", "bianchi@example.com", 0, 300)
         Dim f = Invio(cs, 2)
 
-        ' Scelta multipla (RIC-11) del solo Bianchi, poi l'atto di notorietà di marzo in PDF.
+        ' Scelta multipla (Ricerca.SelezioniMultiple) del solo Bianchi, poi l'atto di notorietà di marzo in PDF.
         Dim Scelta = Sub(Testi As List(Of String))
                          Testi.AddRange(ConFinestra(Of Form)(Sub(d)
                                                                  If TypeOf d Is Fatturazione.InviaEmail_Allegati Then

@@ -35,7 +35,7 @@ Public Class MaterialiTests
         Return Sub() Esegui(Finestra, Finestra.GetType, "tlbStandard_ButtonClick", Nothing, New ToolBarButtonClickEventArgs(Campo(Of ToolBarButton)(Finestra, Bottone)))
     End Function
 
-    ''' <summary>EXCEL (XLS-1) with a file chosen in Mono's save window; returns the sheet's used cells, row by row.</summary>
+    ''' <summary>EXCEL with a file chosen in Mono's save window; returns the sheet's used cells, row by row.</summary>
     Private Shared Function Esporta(ByVal Finestra As Form, ByVal cs As ConfigurazioniSoftware) As String()
         Dim Percorso As String = cs.PercorsoFilesDoc & "export.xlsx"
         ConFinestre(Sub(w)
@@ -77,7 +77,7 @@ Public Class MaterialiTests
         Return cs
     End Function
 
-    ''' <summary>Records a movement through MAT-3 as the menu opens it.</summary>
+    ''' <summary>Records a movement through Materiali.Movimenti as the menu opens it.</summary>
     Private Shared Function Registra(ByVal cs As ConfigurazioniSoftware, ByVal Tipo As Integer, ByVal Quantita As String, Optional ByVal Dipendente As Boolean = False) As List(Of String)
         Dim Gm As New Configurazioni.Materiali With {.ConfigurazioniSoftware = cs}
         Gm.LoadTable()
@@ -101,7 +101,7 @@ Public Class MaterialiTests
     End Function
 
     <Fact>
-    Public Sub Mat1_MenuDalMenuPrincipaleApreOgniForma()
+    Public Sub MenuDalMenuPrincipaleApreOgniForma()
         Dim cs As ConfigurazioniSoftware = Avvia()
         Dim Principale As Avvio.MenuPrincipale = DirectCast(cs.frmAvvio, Avvio.MenuPrincipale)
         Principale.Show()
@@ -123,7 +123,7 @@ Public Class MaterialiTests
     End Sub
 
     <Fact>
-    Public Sub Mat2_ArchivioSalvaCercaAssegnaEdElimina()
+    Public Sub ArchivioSalvaCercaAssegnaEdElimina()
         Dim cs As ConfigurazioniSoftware = Avvia()
         Dim Clienti As New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}
         Clienti.LoadTable()
@@ -136,7 +136,7 @@ Public Class MaterialiTests
         Gm.LoadTable()
         Dim f As New Materiali.Archivio With {.ConfigurazioniSoftware = cs, .GestioneMateriali = Gm}
         f.Show()
-        ' IVA-1 from the VAT button: a code saved there shows up in the combo afterwards.
+        ' CodiciIva.Archivio from the VAT button: a code saved there shows up in the combo afterwards.
         ConFinestre(Sub(w)
                         If TypeOf w Is CodiciIva.Archivio Then NuovaIva(cs, "IVA 10%")
                         w.Close()
@@ -164,7 +164,7 @@ Public Class MaterialiTests
         Assert.Equal({"Raccordo"}, Riletti.Load(8).Select(Function(m) m.Descrizione))
         Assert.Equal(12.0, Riletti.GetMateriale("Tubo rame").ImportoUnitario)
         Assert.Equal(1, Riletti.GetMateriale("Tubo rame").CodiceIva)
-        ' RIC-8: pick "Tubo rame" (second in description order), then delete it and its movements.
+        ' Ricerca.Materiali: pick "Tubo rame" (second in description order), then delete it and its movements.
         Call New MaterialiMovimenti With {.ConfigurazioniSoftware = cs}.Save(New List(Of MaterialeMovimentoClass) From {New MaterialeMovimentoClass With {.MovimentoTipo = 1, .MaterialeCodice = 1, .Quantita = 5, .MovimentoData = Now}})
         ConFinestre(Sub(w)
                         Campo(Of MyComboBox)(w, "cmbRicerca").SelectedIndex = 1
@@ -180,7 +180,7 @@ Public Class MaterialiTests
     End Sub
 
     <Fact>
-    Public Sub Mat3_MovimentoScritoInMagazzinoEQuantitaMancanteSegnalata()
+    Public Sub MovimentoScrittoInMagazzinoEQuantitaMancanteSegnalata()
         Dim cs As ConfigurazioniSoftware = Installazione()
         Assert.Empty(Registra(cs, 1, "10"))
         Assert.Empty(Registra(cs, 3, "4", Dipendente:=True))
@@ -194,7 +194,7 @@ Public Class MaterialiTests
     End Sub
 
     <Fact>
-    Public Sub Mat4_MovimentiConProgressivoModificaEliminaEdExcel()
+    Public Sub MovimentiConProgressivoModificaEliminaEdExcel()
         Dim cs As ConfigurazioniSoftware = Installazione()
         Registra(cs, 1, "10")
         Registra(cs, 3, "3", Dipendente:=True)
@@ -204,7 +204,7 @@ Public Class MaterialiTests
         Assert.Equal({"Acquisto", "Scarico", "Carico"}, Colonna(Grid, "Tipo"))
         Assert.Equal({10.0, 7.0, 9.0}, Colonna(Grid, "Progressivo"))
         Assert.Equal("Bianchi Luca", Colonna(Grid, "Dipendente")(1))
-        ' Edit the unload to 4 in MAT-3.
+        ' Edit the unload to 4 in Materiali.Movimenti.
         ConFinestre(Sub(w)
                         Campo(Of MyNumericBox)(w, "txtMovimentoQuantita").Text = "4"
                         Campo(Of MyButton)(w, "btnEsegui").PerformClick()
@@ -225,7 +225,7 @@ Public Class MaterialiTests
     End Sub
 
     <Fact>
-    Public Sub Mat5_GiacenzeDopoIlRiavvioEdExcel()
+    Public Sub GiacenzeDopoIlRiavvioEdExcel()
         Dim cs As ConfigurazioniSoftware = Installazione()
         Registra(cs, 1, "10")
         Registra(cs, 3, "3")
@@ -252,7 +252,7 @@ Public Class MaterialiTests
                            Gestione.Save(New List(Of MaterialeMovimentoClass) From {New MaterialeMovimentoClass With {.MovimentoTipo = Tipo, .MaterialeCodice = 1, .Quantita = Quantita, .MovimentoData = Data}})
                            Return New MaterialiMovimenti With {.ConfigurazioniSoftware = cs}.GetMaterialeQuantitaAMagazzino(1)
                        End Function
-        ' Same date and time, as movements recorded in one MAT-3 session.
+        ' Same date and time, as movements recorded in one Materiali.Movimenti session.
         Assert.Equal(10.0, Giacenza(Materiali.EnumMovimentoTipo.Acquisto, 10, Quando))
         Assert.Equal(7.0, Giacenza(Materiali.EnumMovimentoTipo.Scarico, 3, Quando))
         Assert.Equal(9.0, Giacenza(Materiali.EnumMovimentoTipo.Carico, 2, Quando))

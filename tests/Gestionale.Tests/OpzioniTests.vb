@@ -2,7 +2,7 @@ Imports Xunit
 Imports Configurazioni
 Imports Gestionale.Tests.ModuliGuida
 
-''' <summary>OPT-1 opzioni generali e banche, OPT-2 opzioni avanzate, come li apre il menu.</summary>
+''' <summary>Opzioni generali e banche (Parametri), opzioni avanzate (Parametri_Advanced), come li apre il menu.</summary>
 Public Class OpzioniTests
 
     Private Shared Function Apri(ByVal cs As ConfigurazioniSoftware) As Opzioni.Parametri

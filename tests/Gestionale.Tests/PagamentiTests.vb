@@ -217,7 +217,7 @@ Public Class PagamentiTests
         Visualizza()
         Campo(Of MyButton)(g, "_btnPagamentoNew").PerformClick()
         Dim Grid = Campo(Of MyDataGrid)(g, "_gridPagamenti")
-        ' Fattura scelta con la ricerca: fornitore (PAG-6), poi la fattura nella lista (RIC-6).
+        ' Fattura scelta con la ricerca: fornitore (ParametriRicercaFornitore), poi la fattura nella lista (Ricerca.FattureFornitore).
         ConFinestra(Of Form)(Sub(f)
                                  If TypeOf f Is Pagamenti.ParametriRicercaFornitore Then Campo(Of MyComboBox)(f, "cmbFornitore").SelectedValue = Forn.Codice
                                  OK(f)
@@ -304,7 +304,7 @@ Public Class PagamentiTests
         Toolbar(f, "SUCCESSIVO")
         Assert.Equal("Rimessa diretta", Campo(Of MyTextBox)(f, "txtDescrizione").Text)
         ConRisposta(DialogResult.Yes, Sub() Toolbar(f, "ELIMINA"))
-        ' Ricerca (RIC-9): il modello scelto torna nella scheda.
+        ' Ricerca (Ricerca.PagamentiConfigura): il modello scelto torna nella scheda.
         Toolbar(f, "NUOVO")
         ConFinestra(Of Ricerca.PagamentiConfigura)(AddressOf OK, Sub() Toolbar(f, "TROVA"))
         Assert.Equal("30/60", Campo(Of MyTextBox)(f, "txtDescrizione").Text)

@@ -6,7 +6,7 @@ Imports WordExport
 Imports W = DocumentFormat.OpenXml.Wordprocessing
 
 ''' <summary>
-''' Preventivi (PRE-1…4) come li apre il menu, e i documenti Word di ExportData (WRD-1…7) scritti
+''' Preventivi come li apre il menu, e i documenti Word di ExportData scritti
 ''' dai modelli in Doc\ con dati fatti dal programma, riletti dal file.
 ''' </summary>
 Public Class PreventiviTests

@@ -4,7 +4,7 @@ Imports Configurazioni
 Imports Xunit
 
 ''' <summary>
-''' Utilità (UTI-1…10): la finestra come la apre il menu principale, guidata dai suoi controlli.
+''' Utilità: la finestra come la apre il menu principale, guidata dai suoi controlli.
 ''' </summary>
 Public Class UtilitaTests
 
