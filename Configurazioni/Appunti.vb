@@ -93,14 +93,6 @@ Public Class Appunti
                         .ReadXml(CrrFileName)
                         CrrAppuntidt = .Tables(0)
                     End With
-
-                    'recupero il maggiore id per poter gestire gli id dei nuovi record
-                    If CrrAppuntidt.Rows.Count > 0 Then
-                        Dim dvAppunti As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                        NewID = CInt(dvAppunti(0).Row("ID")) + 1
-                    Else
-                        NewID = 1
-                    End If
                 Else
                     'se non esiste creo il nuovo dataset
                     With CrrAppuntidt.Columns
@@ -111,8 +103,6 @@ Public Class Appunti
                     End With
 
                     CrrAppuntiDs.Tables.Add(CrrAppuntidt)
-
-                    NewID = 1
                 End If
 
                 'associo la chiave al nome del file
@@ -124,14 +114,14 @@ Public Class Appunti
                 CrrAppuntiDs = AppuntiDataSets.Item(CrrChiaveMese)
                 'recupero il datatable associato alla chiave
                 CrrAppuntidt = AppuntiDataTables.Item(CrrChiaveMese)
+            End If
 
-                'recupero il maggiore id per poter gestire gli id dei nuovi record
-                If CrrAppuntidt.Rows.Count > 0 Then
-                    Dim dvAppunti As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-                    NewID = CInt(dvAppunti(0).Row("ID")) + 1
-                Else
-                    NewID = 1
-                End If
+            'recupero il maggiore id per poter gestire gli id dei nuovi record
+            If CrrAppuntidt.Rows.Count > 0 Then
+                Dim dvAppunti As New DataView(CrrAppuntidt, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
+                NewID = CInt(dvAppunti(0).Row("ID")) + 1
+            Else
+                NewID = 1
             End If
 
             'se voglio elimare un appunto oppure se ho modificato la data di segnalazione 
