@@ -522,6 +522,9 @@ Public Class Archivio
                     .HasRitenuta = chkHasRitenuta.Checked
                 End With
                 GestioneCodiciIva.Save(GestioneCodiciIvaClass)
+                ' A new code takes the key that Save gave to the row it added last, so the next
+                ' SALVA updates it and navigation starts from it.
+                If txtCodice.TextLength = 0 Then txtCodice.Text = GestioneCodiciIva.dtArchivio.Rows(GestioneCodiciIva.dtArchivio.Rows.Count - 1)("Codice").ToString
                 If cmbMuovi.DataSource Is Nothing Then
                     With cmbMuovi
                         .DisplayMember = "Codice"
@@ -573,6 +576,9 @@ Public Class Archivio
                 AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then
                     Exit Sub
                 End If
+                ' Reset before the search too: the user has agreed to drop the edits, and
+                ' cancelling the search closes the form without asking again.
+                bModifica = False
                 Call RicercaCodice()
                 bModifica = False
         End Select

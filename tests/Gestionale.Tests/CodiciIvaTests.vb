@@ -23,6 +23,8 @@ Public Class CodiciIvaTests
         Application.DoEvents() ' la ricerca d'apertura, con l'archivio vuoto, non si apre
         Scrivi(f, "Ordinaria", "22")
         Toolbar(f, "SALVA")
+        ' Salvato di nuovo: è lo stesso codice, non una descrizione doppia.
+        Assert.Empty(Messaggi(DialogResult.OK, Sub() Toolbar(f, "SALVA")))
         Toolbar(f, "NUOVO")
         Scrivi(f, "Ridotta", "10")
         Toolbar(f, "SALVA")
@@ -58,7 +60,10 @@ Public Class CodiciIvaTests
         Toolbar(f, "NUOVO")
         Scrivi(f, "Ordinaria", "22")
         Assert.Contains(cs.DescrizioniInLingua(190), Messaggi(DialogResult.OK, Sub() Toolbar(f, "SALVA")).Single)
-        Messaggi(DialogResult.Yes, Sub() f.Close())
+        ' Lasciata la modifica per la ricerca, annullarla chiude l'archivio senza chiedere di nuovo.
+        Campo(Of RadioButton)(f, "optIvaPersonalizzata").Checked = True
+        Assert.Single(ConFinestra(Of Ricerca.CodiciIva)(Sub(r) Campo(Of Button)(r, "btnAnnulla").PerformClick(), Sub() Toolbar(f, "TROVA")))
+        Assert.True(f.IsDisposed)
         Assert.Equal({"Ordinaria"}, Riletti(cs).Select(Function(c) c.Descrizione))
 
         ' Aperto come dal menu e annullata la ricerca, l'archivio si chiude da solo e ShowDialog ritorna.
