@@ -968,6 +968,11 @@ Public Class Scheda
                     ' hidden combo on this record, which PRECEDENTE and SUCCESSIVO start from.
                     cmbMuovi.DataSource = GestioneAmministratori.Load(False, False)
                     cmbMuovi.Text = txtCodice.Text
+                ElseIf Row IsNot RowArchivio Then
+                    ' The row added above for a new record is taken out again and the code
+                    ' cleared, so a retry starts from a fresh row.
+                    GestioneAmministratori.dtArchivio.Rows.Remove(Row)
+                    txtCodice.Text = String.Empty
                 End If
                 ' This is set whether or not SalvataggioDati returned True, so Form_Disposed will
                 ' call SaveTable.
@@ -976,7 +981,7 @@ Public Class Scheda
             Case "ABBANDONA"
                 Me.Cursor = Windows.Forms.Cursors.WaitCursor
                 ' A record with a code is reloaded from RowArchivio and its customer grid
-                ' refreshed. A record without one is just cleared.
+                ' refreshed. A record without one is cleared, its attachments too.
                 If txtCodice.Text.Length > 0 Then
                     Call ConfigurazioniSoftware.AzzeraForm(Me)
                     Call ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -984,6 +989,7 @@ Public Class Scheda
                 Else
                     Call ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
+                    AggiornaVisualizzazione()
                 End If
                 bModifica = False
                 Me.Cursor = Windows.Forms.Cursors.Default
@@ -1017,6 +1023,7 @@ Public Class Scheda
                 cmbMuovi.DataSource = GestioneAmministratori.Load(False, False)
                 Call ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
+                AggiornaVisualizzazione()
                 bModifica = False
                 bSalvataggioArchivio = True
                 Me.Cursor = Windows.Forms.Cursors.Default
@@ -1104,10 +1111,11 @@ Public Class Scheda
                         Exit Sub
                     End If
                 End If
-                ' bModifica is reset because the user has already agreed to drop the edits,
-                ' whatever the search returns.
-                Call RicercaAmministratore()
+                ' bModifica is reset before the search because the user has already agreed to
+                ' drop the edits, whatever the search returns: cancelling it closes the form
+                ' without asking again.
                 bModifica = False
+                Call RicercaAmministratore()
             Case "ALLEGATI"
                 Dim frmAllegato As New Allegati
                 With frmAllegato

@@ -47,7 +47,20 @@ Public Class AmministratoriTests
             Campo(Of Control)(f, "txtRagioneSociale").Text = Nome
             Toolbar(f, "SALVA")
         Next
+        ' Un allegato lasciato sull'ultimo, poi eliminato: la scheda vuota non lo tiene per il prossimo.
+        ConFinestra(Of Scanner.Allegati)(Sub(a)
+                                             Campo(Of DataTable)(a, "dtAllegatiGrid").Rows.Add("Contratto", "contratto.pdf")
+                                             Campo(Of Button)(a, "btnOK").PerformClick()
+                                         End Sub, Sub() Toolbar(f, "ALLEGATI"))
         Messaggi(DialogResult.Yes, Sub() Toolbar(f, "ELIMINA"))
+        Assert.Empty(Campo(Of List(Of AllegatoClass))(f, "AllegatiList"))
+        ' Lo stesso per un nuovo amministratore abbandonato.
+        ConFinestra(Of Scanner.Allegati)(Sub(a)
+                                             Campo(Of DataTable)(a, "dtAllegatiGrid").Rows.Add("Contratto", "contratto.pdf")
+                                             Campo(Of Button)(a, "btnOK").PerformClick()
+                                         End Sub, Sub() Toolbar(f, "ALLEGATI"))
+        Toolbar(f, "ABBANDONA")
+        Assert.Empty(Campo(Of List(Of AllegatoClass))(f, "AllegatiList"))
         Toolbar(f, "ULTIMO")
         Assert.Equal("Studio Verdi", Campo(Of Control)(f, "txtRagioneSociale").Text)
         f.Close()
@@ -73,7 +86,10 @@ Public Class AmministratoriTests
         Messaggi(DialogResult.Yes, Sub() ClicCella(Griglia, Campo(Of Object)(f, "gridClienti_colDeleteRow"), 0))
         Toolbar(f, "SALVA")
         Assert.Equal(1, Griglia.RowCount)
-        f.Close()
+        ' Una modifica lasciata per la ricerca, poi annullata: la scheda si chiude senza chiedere di nuovo.
+        Messaggi(DialogResult.No, Sub() ClicCella(Griglia, Campo(Of Object)(f, "gridClienti_colDeleteRow"), 0))
+        Assert.Single(ConFinestra(Of Ricerca.Amministratori)(Sub(r) Campo(Of Button)(r, "btnAnnulla").PerformClick(), Sub() Toolbar(f, "TROVA")))
+        Assert.True(f.IsDisposed)
         Dim Collegati = New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}.Load("RagioneSociale", False, False, False, 1, False)
         Assert.Equal({"Condominio B"}, Collegati.Select(Function(c) c.RagioneSociale))
     End Sub
