@@ -1146,14 +1146,19 @@ Public Class Scheda
                     ' supplier that has just been created.
                     cmbMuovi.DataSource = GestioneFornitori.Load("", False, False)
                     cmbMuovi.Text = txtCodice.Text
+                ElseIf FornitoreToSave IsNot RowFornitore Then
+                    ' The row added above for a new supplier is taken out again and the code
+                    ' cleared, so a retry starts from a fresh row.
+                    GestioneFornitori.dtArchivio.Rows.Remove(FornitoreToSave)
+                    txtCodice.Text = String.Empty
                 End If
                 ' Set after every save attempt, so Form_Disposed writes the table.
                 bSalvataggioArchivio = True
                 Me.Cursor = System.Windows.Forms.Cursors.Default
             Case "ABBANDONA"
                 Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
-                ' Discarding reloads the last saved state from RowFornitore, or clears the form
-                ' when the supplier was never saved.
+                ' Discarding reloads the last saved state from RowFornitore, or clears the form,
+                ' its invoices and attachments when the supplier was never saved.
                 If txtCodice.Text.Length Then
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     ConfigurazioniSoftware.RiempiForm(Me, RowFornitore)
@@ -1162,6 +1167,8 @@ Public Class Scheda
                 Else
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
+                    AggiornaGrid()
+                    AggiornaSpunteCheck()
                 End If
                 bModifica = False
                 Me.Cursor = System.Windows.Forms.Cursors.Default
@@ -1178,6 +1185,8 @@ Public Class Scheda
                         GestioneFattureFornitori.DeleteForFornitore(Integer.Parse(txtCodice.Text))
                         ConfigurazioniSoftware.AzzeraForm(Me)
                         txtCodice.Text = String.Empty
+                        AggiornaGrid()
+                        AggiornaSpunteCheck()
                         bModifica = False
                         bSalvataggioArchivio = True
                         Me.Cursor = System.Windows.Forms.Cursors.Default
@@ -1256,8 +1265,10 @@ Public Class Scheda
                 If bModifica = True AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(112) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(114), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                     Exit Sub
                 End If
-                RicercaFornitore()
+                ' Reset before the search: the user has agreed to drop the edits, and cancelling
+                ' the search closes the form without asking again.
                 bModifica = False
+                RicercaFornitore()
             Case "ALLEGATI"
                 Dim ElencoAllegati As Allegati
                 ElencoAllegati = New Allegati
@@ -1331,6 +1342,7 @@ Public Class Scheda
         Else
             optIvaStandard.Checked = True
         End If
+        AllegatiList = New List(Of Configurazioni.AllegatoFornitoreClass)
         If txtCodice.Text.Length > 0 Then
             AllegatiList = GestioneFornitori.LoadAllegati(Integer.Parse(txtCodice.Text))
         End If

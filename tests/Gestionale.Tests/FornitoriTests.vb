@@ -154,7 +154,10 @@ Public Class FornitoriTests
         Assert.Equal({"Idraulica Bianchi", "01234567890", "Via Roma 1", "Milano", "Rossi", "True"},
                      {"txtRagioneSociale", "txtPartitaIva", "txtIndirizzo", "txtCitta", "cmbRiferimento", "chkRitenuta"}.Select(Function(n) If(n = "chkRitenuta", C(Of CheckBox)(s, n).Checked.ToString, C(Of Control)(s, n).Text)))
         Assert.Equal({"Ferramenta Sud", "Idraulica Bianchi"}, New Configurazioni.Fornitori With {.ConfigurazioniSoftware = s.ConfigurazioniSoftware}.Load("RagioneSociale").Select(Function(x) x.RagioneSociale))
-        s.Close()
+        ' Lasciata una modifica per la ricerca, annullarla chiude la scheda senza chiedere di nuovo.
+        ConFinestra(Of Fornitori.Allegati)(Sub(a) C(Of Button)(a, "btnOK").PerformClick(), Sub() Premi(s, "ALLEGATI"))
+        Assert.Single(ConFinestra(Of Ricerca.Fornitori)(Sub(r) C(Of Button)(r, "btnAnnulla").PerformClick(), Sub() Premi(s, "TROVA")))
+        Assert.True(s.IsDisposed)
     End Sub
 
     <Fact>
@@ -264,7 +267,12 @@ Public Class FornitoriTests
                                               f.Close()
                                           End Sub, Sub() ClicCella(C(Of MyDataGrid)(s, "gridFatture"), C(Of C1DataColumn)(s, "gridFatture_colOpenRow"), 0))
         Assert.Equal({"Tubo rame 4 50", "2024-04-09 1071"}, Letti)
+        ' Eliminato il fornitore, uno nuovo scritto nella scheda vuota (di nuovo codice 1) non ne prende le fatture.
+        Messaggi(DialogResult.Yes, Sub() Premi(s, "ELIMINA"))
+        Compila(s, "txtRagioneSociale", "Ferramenta Sud")
+        Premi(s, "SALVA")
         s.Close()
+        Assert.Empty(New FattureFornitori With {.ConfigurazioniSoftware = cs}.GetFattureForFornitore(1))
     End Sub
 
     <Fact>
@@ -328,6 +336,10 @@ Public Class FornitoriTests
             Environment.SetEnvironmentVariable("PATH", PathOriginale)
         End Try
         Premi(s, "SALVA")
+        ' Un nuovo fornitore non prende gli allegati di quello mostrato.
+        Premi(s, "NUOVO")
+        Compila(s, "txtRagioneSociale", "Ferramenta Sud")
+        Premi(s, "SALVA")
         s.Close()
         Dim Files = Path.Combine(cs.MainDirectory, "Dati", "Files")
         Assert.Equal("%PDF-1.4", File.ReadAllText(Path.Combine(Files, "contratto.pdf")))
@@ -336,6 +348,7 @@ Public Class FornitoriTests
         Assert.Equal({&HFF, &HD8}, Jpeg.Take(2).Select(Function(x) CInt(x)))
         Dim Archivio As New Configurazioni.Fornitori With {.ConfigurazioniSoftware = Riavvia()}
         Assert.Equal({"Contratto=contratto.pdf", "Bolla=Idraulica Bianchi - Bolla.jpg"}, Archivio.LoadAllegati(1).Select(Function(a) a.Descrizione & "=" & a.FileName))
+        Assert.Empty(Archivio.LoadAllegati(2))
     End Sub
 
     <Fact>
