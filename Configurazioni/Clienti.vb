@@ -816,9 +816,10 @@ Public Class Clienti
                 For i As Integer = dtVisiteStandard.Rows.Count - 1 To 0 Step -1
                     Dim DT_Row As DataRow = dtVisiteStandard.Rows(i)
 
-                    ' A row whose ID is null counts as a match. The first null-ID or equal-ID row
-                    ' met from the end is removed, and only that one.
-                    If DT_Row("ID") Is DBNull.Value OrElse VisitaStandard.ID = CInt(DT_Row("ID")) Then
+                    ' A row whose ID is null (a visit from before IDs, loaded with ID 0) matches
+                    ' only a visit with ID 0 of this customer and day. The first matching row met
+                    ' from the end is removed, and only that one.
+                    If If(DT_Row("ID") Is DBNull.Value, VisitaStandard.ID = 0 AndAlso CInt(DT_Row("ClienteCodice")) = ClienteCodice AndAlso CInt(DT_Row("Giorno")) = VisitaStandard.Giorno, VisitaStandard.ID = CInt(DT_Row("ID"))) Then
                         dtVisiteStandard.Rows.Remove(DT_Row)
                         Exit For
                     End If
@@ -829,12 +830,15 @@ Public Class Clienti
                     ' The ID is reserved before Rows.Add so the new blank row does not take part
                     ' in the maximum.
                     VisitaStandard.ID = GetVisitaStandard_FreeID()
-                    DT_Row = dtVisiteStandard.Rows.Add
+                    ' A visit from before IDs takes its ID on its own row, the null-ID row of this
+                    ' customer and day, instead of being added a second time.
+                    Dim RigheSenzaID() As DataRow = dtVisiteStandard.Select("ID IS NULL AND ClienteCodice = " & ClienteCodice & " AND Giorno = " & VisitaStandard.Giorno)
+                    DT_Row = If(RigheSenzaID.Length > 0, RigheSenzaID(0), dtVisiteStandard.Rows.Add)
                 Else
                     For Each DT_Row1 As DataRow In dtVisiteStandard.Rows
-                        ' The first row in table order whose ID is null or equal to the visit's ID
-                        ' is the one overwritten.
-                        If DT_Row1.Item("ID") Is DBNull.Value OrElse VisitaStandard.ID = CInt(DT_Row1.Item("ID")) Then
+                        ' The first row in table order whose ID equals the visit's ID is the one
+                        ' overwritten.
+                        If DT_Row1.Item("ID") IsNot DBNull.Value AndAlso VisitaStandard.ID = CInt(DT_Row1.Item("ID")) Then
                             DT_Row = DT_Row1
                             Exit For
                         End If

@@ -507,6 +507,30 @@ Public Class ClientiTests
         Dim v = Archivio(Riavvia()).LoadVisiteStandard(1).Single
         ' La prima riga è il lunedì: Giorno 2, cioè DayOfWeek + 1 come lo legge GestioneVisite.
         Assert.Equal({"2", CStr(Periodicita.ID), "1, 6, ", "08:00", "10:00", "1, "}, {CStr(v.Giorno), CStr(v.Periodicita), v.PeriodicitaMesi, v.OraDa, v.OraA, v.DipendentiStandard})
+
+        ' Visite senza ID (archivio di prima del 2014): una di un altro cliente prima di quella del
+        ' cliente 1, una del cliente 1 dopo. Risalvare il cliente 1 non la duplica, e togliere la
+        ' sua prima visita non tocca le altre.
+        Dim FileVisite = Path.Combine("Dati", "ClientiVisiteStandard.xml")
+        Dim Visite As New DataSet
+        Visite.ReadXml(FileVisite)
+        For Each Posizione In {0, 2}
+            Dim r = Visite.Tables(0).NewRow
+            r("ClienteCodice") = If(Posizione = 0, 2, 1) : r("Giorno") = 3 : r("OraDa") = "08:00" : r("OraA") = "23:30"
+            Visite.Tables(0).Rows.InsertAt(r, Posizione)
+        Next
+        Visite.WriteXml(FileVisite, XmlWriteMode.WriteSchema)
+        Dim g2 = Apri(Riavvia(), 1)
+        Toolbar(g2, "SALVA")
+        Fatturazione(g2)
+        Guida(Dialogo(Of Clienti.Visite_Advanced)(Sub(f)
+                                                       Cella(C(Of MyDataGrid)(f, "gridGiorniVisita"), C(Of C1DataColumn)(f, "gridGiorniVisita_colDeleteRow"), 0)
+                                                       Clic(f, "btnOK")
+                                                   End Sub), Sub() Cella(C(Of MyDataGrid)(g2, "gridVisite"), C(Of C1DataColumn)(g2, "gridVisite_colAdvanced"), 0), DialogResult.Yes)
+        Toolbar(g2, "SALVA")
+        g2.Close()
+        Dim a = Archivio(Riavvia())
+        Assert.Equal({1, 1}, {a.LoadVisiteStandard(1).Count, a.LoadVisiteStandard(2).Count})
     End Sub
 
     <Fact>
