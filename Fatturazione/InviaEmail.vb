@@ -1547,8 +1547,8 @@ Public Class InviaEmail
                Else
                   EmailError = FunzioniMail.SendMailCertified(mySmtps, MyMail, Me.panelMessage_chkConfermaLettura.Checked)
                End If
-            Catch
-               'Funziona colns MyEmailError Vuotpo
+            Catch ex As Exception
+               EmailError = MyMail.ToAddress & ": " & ex.Message
             End Try
             ' An empty string from the mail routine means the row went out and is marked sent. Any
             ' other text is added, one per line, to the summary shown after the loop.
