@@ -355,12 +355,12 @@ Partial Public Class MaterialiStandard_Advanced
         Next
 
         ' When every month is checked, an empty string is stored, which the loader reads as "all
-        ' months". If no month is checked, Temp is also empty, so reopening the dialog shows all
-        ' months checked.
+        ' months". If no month is checked, "0, " is stored: 0 is no month, so no node is checked
+        ' on reopening and the material is billed for no month.
         If bTutti Then
             Me.MesiFatturazione = String.Empty
         Else
-            Me.MesiFatturazione = Temp
+            Me.MesiFatturazione = If(Temp.Length > 0, Temp, "0, ")
 
         End If
         ' Only trailing whitespace is removed. Leading spaces and line breaks typed by the user
