@@ -114,11 +114,13 @@ Public Class Opzioni
     ''' </summary>
     Private _PiedeProforma As String = "<<FATTURA>>"
     Private _PiedeDdt As String = "<<FATTURA>>"
+    Private _PiedeFatturaPdf As String = String.Empty
     Private _PiedePreventivo As String = "<<FATTURA>>"
     Private _PathFatture As String = String.Empty
     Private _PiedeFatturaFontName As String = "Arial"
     Private _PiedeProformaFontName As String = "Arial"
     Private _PiedeDdtFontName As String = "Arial"
+    Private _PiedeFatturaPdfFontName As String = "Arial"
     Private _PiedePreventivoFontName As String = "Arial"
     ''' <summary>
     ''' Font sizes are kept as text, so Load reads them without parsing and an invalid size is
@@ -127,12 +129,14 @@ Public Class Opzioni
     Private _PiedeFatturaFontSize As String = "11"
     Private _PiedeProformaFontSize As String = "11"
     Private _PiedeDdtFontSize As String = "11"
+    Private _PiedeFatturaPdfFontSize As String = "11"
     Private _PiedePreventivoFontSize As String = "11"
 
     Private _PiedeFatturaAllineamento As Integer = 0
     Private _PiedeProformaAllineamento As Integer = 0
     Private _PiedePreventivoAllineamento As Integer = 0
     Private _PiedeDdtAllineamento As Integer = 0
+    Private _PiedeFatturaPdfAllineamento As Integer = 0
 
     Private _DicituraIvaStandard As String = String.Empty
     Private _DicituraIvaStandardFontName As String = "Arial"
@@ -503,6 +507,8 @@ Public Class Opzioni
                         PiedeProforma = RWParam.Item("Valore").ToString
                     Case "PIEDE DDT"
                         PiedeDdt = RWParam.Item("Valore").ToString
+                    Case "PIEDE FATTURA PDF"
+                        PiedeFatturaPdf = RWParam.Item("Valore").ToString
                     Case "PIEDE PREVENTIVO"
                         PiedePreventivo = RWParam.Item("Valore").ToString
 
@@ -512,6 +518,8 @@ Public Class Opzioni
                         PiedeProformaFontName = RWParam.Item("Valore").ToString
                     Case "PIEDE DDT FONT NAME"
                         PiedeDdtFontName = RWParam.Item("Valore").ToString
+                    Case "PIEDE FATTURA PDF FONT NAME"
+                        PiedeFatturaPdfFontName = RWParam.Item("Valore").ToString
                     Case "PIEDE PREVENTIVO FONT NAME"
                         PiedePreventivoFontName = RWParam.Item("Valore").ToString
 
@@ -521,6 +529,8 @@ Public Class Opzioni
                         PiedeProformaFontSize = RWParam.Item("Valore").ToString
                     Case "PIEDE DDT FONT SIZE"
                         PiedeDdtFontSize = RWParam.Item("Valore").ToString
+                    Case "PIEDE FATTURA PDF FONT SIZE"
+                        PiedeFatturaPdfFontSize = RWParam.Item("Valore").ToString
                     Case "PIEDE PREVENTIVO FONT SIZE"
                         PiedePreventivoFontSize = RWParam.Item("Valore").ToString
 
@@ -530,6 +540,8 @@ Public Class Opzioni
                         PiedeProformaAllineamento = Integer.Parse(RWParam.Item("Valore"))
                     Case "PIEDE DDT ALLINEAMENTO"
                         PiedeDdtAllineamento = Integer.Parse(RWParam.Item("Valore"))
+                    Case "PIEDE FATTURA PDF ALLINEAMENTO"
+                        PiedeFatturaPdfAllineamento = Integer.Parse(RWParam.Item("Valore"))
                     Case "PIEDE PREVENTIVO ALLINEAMENTO"
                         PiedePreventivoAllineamento = Integer.Parse(RWParam.Item("Valore"))
 
@@ -938,21 +950,25 @@ Public Class Opzioni
         dtParametri.Rows.Add(New Object() {"PIEDE FATTURA", PiedeFattura})
         dtParametri.Rows.Add(New Object() {"PIEDE PROFORMA", PiedeProforma})
         dtParametri.Rows.Add(New Object() {"PIEDE DDT", PiedeDdt})
+        dtParametri.Rows.Add(New Object() {"PIEDE FATTURA PDF", PiedeFatturaPdf})
         dtParametri.Rows.Add(New Object() {"PIEDE PREVENTIVO", PiedePreventivo})
 
         dtParametri.Rows.Add(New Object() {"PIEDE FATTURA FONT NAME", PiedeFatturaFontName})
         dtParametri.Rows.Add(New Object() {"PIEDE PROFORMA FONT NAME", PiedeProformaFontName})
         dtParametri.Rows.Add(New Object() {"PIEDE DDT FONT NAME", PiedeDdtFontName})
+        dtParametri.Rows.Add(New Object() {"PIEDE FATTURA PDF FONT NAME", PiedeFatturaPdfFontName})
         dtParametri.Rows.Add(New Object() {"PIEDE PREVENTIVO FONT NAME", PiedePreventivoFontName})
 
         dtParametri.Rows.Add(New Object() {"PIEDE FATTURA FONT SIZE", PiedeFatturaFontSize})
         dtParametri.Rows.Add(New Object() {"PIEDE PROFORMA FONT SIZE", PiedeProformaFontSize})
         dtParametri.Rows.Add(New Object() {"PIEDE DDT FONT SIZE", PiedeDdtFontSize})
+        dtParametri.Rows.Add(New Object() {"PIEDE FATTURA PDF FONT SIZE", PiedeFatturaPdfFontSize})
         dtParametri.Rows.Add(New Object() {"PIEDE PREVENTIVO FONT SIZE", PiedePreventivoFontSize})
 
         dtParametri.Rows.Add(New Object() {"PIEDE FATTURA ALLINEAMENTO", PiedeFatturaAllineamento})
         dtParametri.Rows.Add(New Object() {"PIEDE PROFORMA ALLINEAMENTO", PiedeProformaAllineamento})
         dtParametri.Rows.Add(New Object() {"PIEDE DDT ALLINEAMENTO", PiedeDdtAllineamento})
+        dtParametri.Rows.Add(New Object() {"PIEDE FATTURA PDF ALLINEAMENTO", PiedeFatturaPdfAllineamento})
         dtParametri.Rows.Add(New Object() {"PIEDE PREVENTIVO ALLINEAMENTO", PiedePreventivoAllineamento})
 
         dtParametri.Rows.Add(New Object() {"DICITURA IVA STANDARD", DicituraIvaStandard})
@@ -1455,6 +1471,15 @@ Public Class Opzioni
         End Set
     End Property
 
+    Property PiedeFatturaPdf As String
+        Get
+            Return _PiedeFatturaPdf
+        End Get
+        Set(value As String)
+            _PiedeFatturaPdf = value
+        End Set
+    End Property
+
     Property PiedePreventivo As String
         Get
             Return _PiedePreventivo
@@ -1506,6 +1531,17 @@ Public Class Opzioni
         End Set
     End Property
 
+    Property PiedeFatturaPdfFontName As String
+        Get
+            Return _PiedeFatturaPdfFontName
+        End Get
+        Set(value As String)
+            If value <> _PiedeFatturaPdfFontName Then
+                _PiedeFatturaPdfFontName = value
+            End If
+        End Set
+    End Property
+
     Property PiedePreventivoFontName As String
         Get
             Return _PiedePreventivoFontName
@@ -1546,6 +1582,17 @@ Public Class Opzioni
         Set(value As String)
             If value <> _PiedeDdtFontSize Then
                 _PiedeDdtFontSize = value
+            End If
+        End Set
+    End Property
+
+    Property PiedeFatturaPdfFontSize As String
+        Get
+            Return _PiedeFatturaPdfFontSize
+        End Get
+        Set(value As String)
+            If value <> _PiedeFatturaPdfFontSize Then
+                _PiedeFatturaPdfFontSize = value
             End If
         End Set
     End Property
@@ -1594,6 +1641,15 @@ Public Class Opzioni
         End Get
         Set(value As Integer)
             _PiedeDdtAllineamento = value
+        End Set
+    End Property
+
+    Property PiedeFatturaPdfAllineamento As Integer
+        Get
+            Return _PiedeFatturaPdfAllineamento
+        End Get
+        Set(value As Integer)
+            _PiedeFatturaPdfAllineamento = value
         End Set
     End Property
 

@@ -1365,6 +1365,9 @@ Partial Public Class Opzioni
                 .Add(ConfigurazioniSoftware.DescrizioniInLingua(1320)) '1320 Centro
                 .Add(ConfigurazioniSoftware.DescrizioniInLingua(1321)) '1321 Destra
             End With
+
+            ' Same index rule as the invoice alignment: only 0 to 2 are accepted.
+            .SelectedIndex = Me.ConfigurazioniSoftware.CurrentOptions.PiedeFatturaPdfAllineamento
         End With
 
         'PANNELLO PIEDE FATTURA Pdf FONT
@@ -1386,6 +1389,7 @@ Partial Public Class Opzioni
             For Each singleFamily As FontFamily In Famiglie
                 Me.cmbPiedeFatturaPdfFontNames.Items.Add(singleFamily.Name)
             Next
+            Me.cmbPiedeFatturaPdfFontNames.Text = Me.ConfigurazioniSoftware.CurrentOptions.PiedeFatturaPdfFontName
         End With
 
         With Me.cmbPiedeFatturaPdfFontSizes
@@ -1410,6 +1414,7 @@ Partial Public Class Opzioni
                 .Add("48")
                 .Add("72")
             End With
+            Me.cmbPiedeFatturaPdfFontSizes.Text = Me.ConfigurazioniSoftware.CurrentOptions.PiedeFatturaPdfFontSize
         End With
 
 
@@ -1683,6 +1688,7 @@ Partial Public Class Opzioni
             Me.txtPiedeFattura.Text = .PiedeFattura
             Me.txtPiedeProforma.Text = .PiedeProforma
             Me.txtPiedeDdt.Text = .PiedeDdt
+            Me.txtPiedeFatturaPdf.Text = .PiedeFatturaPdf
 
         End With
 
@@ -2398,6 +2404,20 @@ Partial Public Class Opzioni
                 .PiedeDdtAllineamento = Me.cmbPiedeDdtAllineamento.SelectedIndex
             Else
                 .DdtPiedeImmagine = ConfigurazioniSoftware.PercorsoFilesLoghi & Me.cmbPiedeDdtImmagine.Text
+            End If
+
+            ' For the PDF footer the marker goes into the image path, where Form_Load reads it.
+            ' An empty text with no image also leaves the invoice footer in the PDF.
+            If Me.cmbPiedeFatturaPdfTipo.SelectedIndex = 2 Then  ' uguale alla fattura
+                .FatturaPiedeImmaginePdf = "<<FATTURA>>"
+            ElseIf Me.cmbPiedeFatturaPdfTipo.SelectedIndex = 0 OrElse Me.cmbPiedeFatturaPdfImmagine.Text.Trim = String.Empty Then
+                .FatturaPiedeImmaginePdf = String.Empty
+                .PiedeFatturaPdf = Me.txtPiedeFatturaPdf.Text
+                .PiedeFatturaPdfFontName = Me.cmbPiedeFatturaPdfFontNames.Text
+                .PiedeFatturaPdfFontSize = Me.cmbPiedeFatturaPdfFontSizes.Text
+                .PiedeFatturaPdfAllineamento = Me.cmbPiedeFatturaPdfAllineamento.SelectedIndex
+            Else
+                .FatturaPiedeImmaginePdf = ConfigurazioniSoftware.PercorsoFilesLoghi & Me.cmbPiedeFatturaPdfImmagine.Text
             End If
 
             ' Save runs once, after every option has been written. A parse exception above leaves

@@ -74,16 +74,27 @@ Partial Public Class Fatture_New
                         lblPiede.Alignment = TextAlignment.Right
                 End Select
             End If
+        ElseIf TipoDiStampa = ReportConfig_New.valTipoDiStampa.Pdf AndAlso confOpzioni.FatturaPiedeImmaginePdf <> "<<FATTURA>>" AndAlso (confOpzioni.FatturaPiedeImmaginePdf.Length > 0 OrElse confOpzioni.PiedeFatturaPdf.Length > 0) Then
+            ' The PDF footer replaces the invoice one only for PDF output and only when an image or
+            ' a text is set; "<<FATTURA>>" in the image path keeps the invoice footer.
+            If confOpzioni.FatturaPiedeImmaginePdf.Length > 0 Then
+                sPath = confOpzioni.FatturaPiedeImmaginePdf
+            Else
+                sPath = String.Empty
+                PiedeTesto = confOpzioni.PiedeFatturaPdf
+                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedeFatturaPdfFontName, CSng(confOpzioni.PiedeFatturaPdfFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
+                Select Case ConfigurazioniSoftware.CurrentOptions.PiedeFatturaPdfAllineamento
+                    Case 0
+                        lblPiede.Alignment = TextAlignment.Left
+                    Case 1
+                        lblPiede.Alignment = TextAlignment.Center
+                    Case 2
+                        lblPiede.Alignment = TextAlignment.Right
+                End Select
+            End If
         Else
-            ' Either image enables this branch. Outside PDF output with only the PDF image set,
-            ' sPath stays empty and PiedeTesto is empty too, so no footer is shown.
-            If confOpzioni.FatturaPiedeImmagine.Length > 0 OrElse confOpzioni.FatturaPiedeImmaginePdf.Length > 0 Then
+            If confOpzioni.FatturaPiedeImmagine.Length > 0 Then
                 sPath = confOpzioni.FatturaPiedeImmagine
-                ' The PDF image replaces the normal one only for PDF output and only when it is
-                ' set.
-                If TipoDiStampa = ReportConfig_New.valTipoDiStampa.Pdf AndAlso confOpzioni.FatturaPiedeImmaginePdf.Length > 0 Then
-                    sPath = confOpzioni.FatturaPiedeImmaginePdf
-                End If
             Else
                 sPath = String.Empty
                 PiedeTesto = confOpzioni.PiedeFattura

@@ -432,14 +432,17 @@ Public Class ClientiTests
                                         Cella(Griglia, C(Of C1DataColumn)(f, "gridMateriali_colDescrizione"), 0, "Manutenzione caldaia")
                                         Cella(Griglia, C(Of C1DataColumn)(f, "gridMateriali_colQuantita"), 0, "2")
                                         Cella(Griglia, C(Of C1DataColumn)(f, "gridMateriali_colMesiFatturazioneOpen"), 0)
+                                        ' Una seconda riga senza alcun mese.
+                                        Cella(Griglia, C(Of C1DataColumn)(f, "gridMateriali_colDescrizione"), 1, "Manutenzione caldaia")
+                                        Cella(Griglia, C(Of C1DataColumn)(f, "gridMateriali_colMesiFatturazioneOpen"), 1)
                                         Clic(f, "btnOK")
                                     End Sub)
                   ElseIf TypeOf f Is Clienti.MaterialiStandard_Advanced Then
-                      ' Solo marzo e settembre.
+                      ' Solo marzo e settembre; la seconda volta nessun mese.
                       Esegui(f, Sub()
                                         Dim Albero = C(Of TreeView)(f, "tvwMesi")
                                         For Each Nodo As TreeNode In Albero.Nodes
-                                            If Nodo.Index <> 2 AndAlso Nodo.Index <> 8 Then GetType(TreeView).GetMethod("OnNodeMouseClick", Tutti).Invoke(Albero, {New TreeNodeMouseClickEventArgs(Nodo, MouseButtons.Left, 1, 0, 0)})
+                                            If Viste.Count > 3 OrElse (Nodo.Index <> 2 AndAlso Nodo.Index <> 8) Then GetType(TreeView).GetMethod("OnNodeMouseClick", Tutti).Invoke(Albero, {New TreeNodeMouseClickEventArgs(Nodo, MouseButtons.Left, 1, 0, 0)})
                                         Next
                                         Clic(f, "btnOK")
                                     End Sub)
@@ -450,11 +453,13 @@ Public Class ClientiTests
                   End If
                   Return True
               End Function, Sub() Clic(g, "btnInterventiStandard"))
-        Assert.Equal({"MaterialiStandard", "Archivio", "MaterialiStandard_Advanced"}, Viste)
+        Assert.Equal({"MaterialiStandard", "Archivio", "MaterialiStandard_Advanced", "MaterialiStandard_Advanced"}, Viste)
         Toolbar(g, "SALVA")
         g.Close()
-        Dim m = Archivio(Riavvia()).LoadMaterialiStandard(1).Single
+        Dim Lista = Archivio(Riavvia()).LoadMaterialiStandard(1), m = Lista(0)
         Assert.Equal({"7", "Manutenzione caldaia", "2", "160", "3, 9, "}, {CStr(m.MaterialeCodice), m.MaterialeDescrizione, CStr(m.MaterialeQuantita), CStr(m.MaterialeImportoTotale), m.MesiFatturazione})
+        ' Nessun mese spuntato non torna come "tutti i mesi" (valore vuoto).
+        Assert.Equal("0, ", Lista(1).MesiFatturazione)
     End Sub
 
     <Fact>

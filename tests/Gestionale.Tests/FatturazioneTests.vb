@@ -372,6 +372,7 @@ Public Class FatturazioneTests
                                  CType(GetType(FileDialog).GetField("fileNameComboBox", Tutti).GetValue(Dialogo), ComboBox).Text = Logo
                                  CType(GetType(FileDialog).GetField("openSaveButton", Tutti).GetValue(Dialogo), Button).PerformClick()
                              End Sub, Sub() Clic(o, "btnLogoFattura"))
+        C(Of Control)(o, "txtPiedeFatturaPdf").Text = "Copia inviata in PDF"
         Pulsante(o, "OK")
         Assert.True(File.Exists(cs.PercorsoFilesLoghi & Path.GetFileName(Logo)), "logo")
 
@@ -379,6 +380,11 @@ Public Class FatturazioneTests
         With cs.CurrentOptions
             Assert.Equal({"1 2 77.47", cs.PercorsoFilesLoghi & Path.GetFileName(Logo)}, {.RegimeFiscale & " " & .ImpostaBollo & " " & .ImpostaBolloOltre, .LogoFattura})
         End With
+        ' Il piede del PDF scritto nella sua scheda si ritrova riaprendo le opzioni.
+        Dim o2 As New Fatturazione.Opzioni With {.ConfigurazioniSoftware = cs, .VisualizzaPagamenti = True}
+        o2.Show()
+        Assert.Equal("Copia inviata in PDF", Testo(o2, "txtPiedeFatturaPdf"))
+        o2.Close()
         ' La scheda legge il regime: dicitura del regime e, nella scheda "Altri dati", il bollo.
         Dim g = Apri(cs)
         Assert.Equal("Operazione in regime dei minimi", Testo(g, "txtIvaDicitura"))
@@ -390,6 +396,7 @@ Public Class FatturazioneTests
         Salva(g)
         Messaggi(DialogResult.OK, Sub() Premi(g, "PDF"))
         Assert.Contains("/Subtype/Image", File.ReadAllText(cs.PercorsoFilesPdf & "2024-1.pdf"))
+        Assert.Contains("Copia inviata in PDF", TestoPdf(cs.PercorsoFilesPdf & "2024-1.pdf"))
         Chiudi(g)
     End Sub
 
