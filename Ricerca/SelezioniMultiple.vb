@@ -350,6 +350,10 @@ Public Class SelezioniMultiple
                     Next
                 End If
         End Select
+        ' Codes and keys left over have no node the user could see or untick: they are dropped,
+        ' so OK returns only the ticked nodes.
+        IDSelezioni.Clear()
+        KeySelezioni.Clear()
 
     End Sub
 
