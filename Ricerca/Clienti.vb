@@ -769,9 +769,10 @@ Public Class Clienti
 	Private Sub GetFilters()
 		Dim strFilter As String = String.Empty
 
-		' Index 0 is the "all archives" entry and adds no archive condition. The entry with empty
-		' text matches customers whose archive is null or empty.
-		If cmbArchivioRiferimento.SelectedIndex <> 0 Then
+		' Index 0 is the "all archives" entry and adds no archive condition, nor does -1, the empty
+		' list when archives are not managed. The entry with empty text matches customers whose
+		' archive is null or empty.
+		If cmbArchivioRiferimento.SelectedIndex > 0 Then
 			If cmbArchivioRiferimento.Text.Length = 0 Then
 				strFilter += "(ArchivioRiferimento IS NULL OR ArchivioRiferimento = '')"
 			Else
@@ -838,8 +839,8 @@ Public Class Clienti
 		End If
 
 		If LastSortingField <> campo OrElse LastSortingDirection <> tipoorder Then
-			' LastSortingField and LastSortingDirection must be updated before RowFilter is
-			' cleared below. Clearing it raises ListChanged again, and the stored values are what
+			' LastSortingField and LastSortingDirection must be updated before GetFilters sets
+			' RowFilter below. Setting it raises ListChanged again, and the stored values are what
 			' make that nested call do nothing.
 			LastSortingField = campo
 			LastSortingDirection = tipoorder
@@ -847,10 +848,10 @@ Public Class Clienti
 			' ascending on that field.
 			ConfigurazioniSoftware.CurrentOptions.RicercaClienteSort = campo
 			ConfigurazioniSoftware.CurrentOptions.Save()
-			' A new sort field restarts the search. The typed text and row filter are cleared, and
-			' the hidden combo displays the new field so FindString matches against it. The first
-			' row is selected.
-			dvRicerca.RowFilter = String.Empty
+			' A new sort field restarts the search. The typed text is cleared, the row filter keeps
+			' only the archive and active conditions, and the hidden combo displays the new field
+			' so FindString matches against it. The first row is selected.
+			GetFilters()
 			CampoRicerca = campo
 			txtRicerca.Text = String.Empty
 			strRicerca = String.Empty
@@ -973,11 +974,12 @@ Public Class Clienti
 					' The archive and active filters are rebuilt first, then a containment test on
 					' the search field is appended. For example, typing "ROM" while sorted by
 					' Citta with only active customers gives "IsAttivo AND Citta LIKE '%ROM%'".
+					' Brackets make a typed [, * or % match itself instead of being a pattern.
 					GetFilters()
 
 					Dim strFilter As String = dvRicerca.RowFilter
 					If strFilter.Length > 0 Then strFilter += " AND "
-					strFilter += CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+					strFilter += CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'"
 
 					dvRicerca.RowFilter = strFilter
 
@@ -1006,8 +1008,8 @@ Public Class Clienti
 	Private Sub cmbRicercaTipo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 		If Me.Visible Then
 			' LastSortingField is cleared so the ListChanged call below redoes the reset even
-			' though the sort is unchanged. GetFilters then puts back the archive and active
-			' conditions that the reset removed.
+			' though the sort is unchanged. The reset keeps only the archive and active
+			' conditions.
 			dvRicerca.RowFilter = String.Empty
 			LastSortingField = String.Empty
 			dvRicerca_ListChanged(Nothing, Nothing)

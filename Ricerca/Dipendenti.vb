@@ -552,10 +552,11 @@ Public Class Dipendenti
                         End If
                     End If
                 ' Immediate mode filters on "contains" over the sort column, with single quotes
-                ' doubled: "D'Amico" becomes 'D''Amico' inside the LIKE pattern.
+                ' doubled: "D'Amico" becomes 'D''Amico' inside the LIKE pattern. Brackets make a
+                ' typed [, * or % match itself instead of being a pattern.
                 Case Configurazioni.RicercaTipoEnum.Immediata
                     'ricerca immediata
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'"
             End Select
         End If
     End Sub

@@ -89,6 +89,24 @@ Public Class RicercaTests
         Assert.Null(f.RowCliente)
         Assert.Equal(RicercaTipoEnum.Inizio, Opzioni(cs).RicercaClienteTipo)
         Assert.Equal("RagioneSociale", Opzioni(cs).RicercaClienteSort)
+
+        ' Senza più archivi si trova anche un cliente che ne ha uno; [ e % si cercano come testo.
+        Archivio.Save(New ClienteClass With {.RagioneSociale = "Gialli [50%]", .ArchivioRiferimento = "Nord"})
+        f = Nuova()
+        f.Show()
+        Controlli(Of MyComboBox)(f).First(Function(c) c.ValueMember = "ID").SelectedValue = CInt(RicercaTipoEnum.Contiene)
+        Digita(f, "GIALLI [50%")
+        Assert.Equal(1, Griglia(f).RowCount)
+        f.Close()
+        ' Con gli archivi, l'archivio scelto resta dopo un cambio di ordinamento.
+        cs.CurrentOptions.ClientiGestioneMultiArchivio = True
+        f = Nuova()
+        f.Show()
+        Controlli(Of MyComboBox)(f).First(Function(c) c.Items.Contains("Nord")).Text = "Nord"
+        Controlli(Of MyComboBox)(f).First(Function(c) c.ValueMember = "Key").SelectedValue = "Citta"
+        Assert.Equal(1, Griglia(f).RowCount)
+        Assert.Equal("1", ModuliGuida.Campo(Of Control)(f, "txtRecord").Text)
+        f.Close()
     End Sub
 
     <Fact>
@@ -184,6 +202,14 @@ Public Class RicercaTests
         Assert.True(Aperta.bSeleziona)
         Assert.Equal("Verdi", Aperta.RowDipendente("Cognome"))
         Assert.Equal("Cognome", Opzioni(cs).RicercaDipendenteSort)
+        ' Nella ricerca immediata [ e % si cercano come testo.
+        Riga(Archivio.dtArchivio, "Codice", 4, "Cognome", "Neri [50%]", "Nome", "Ugo")
+        Dim d As New Ricerca.Dipendenti With {.ConfigurazioniSoftware = cs, .dtDipendenti = Archivio.dtArchivio}
+        d.Show()
+        Controlli(Of MyComboBox)(d).First(Function(c) c.ValueMember = "ID").SelectedValue = CInt(RicercaTipoEnum.Immediata)
+        Digita(d, "I [50%")
+        Assert.Equal(1, Griglia(d).RowCount)
+        d.Close()
     End Sub
 
     <Fact>
@@ -328,7 +354,7 @@ Public Class RicercaTests
                          Dim Nodo As TreeNode = Albero.Nodes.Cast(Of TreeNode).First(Function(n) n.Text.StartsWith(Testo))
                          Evento(Albero, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(Nodo, MouseButtons.Left, 1, 0, 0))
                      End Sub
-        Dim s As New Ricerca.SelezioniMultiple With {.ConfigurazioniSoftware = cs, .TipoSelezione = Ricerca.SelezioniMultiple.tTipoSelezione.SoloClienti, .IDSelezioniOLD = "3"}
+        Dim s As New Ricerca.SelezioniMultiple With {.ConfigurazioniSoftware = cs, .TipoSelezione = Ricerca.SelezioniMultiple.tTipoSelezione.SoloClienti, .IDSelezioniOLD = "3, 9"}
         s.Show()
         Assert.Equal(3, Controlli(Of MyTreeViewCheck)(s).First.Nodes.Count)
         Spunta(s, "Bianchi")
@@ -338,7 +364,8 @@ Public Class RicercaTests
         Assert.Equal("RagioneSociale", Opzioni(cs).Certificazioni_ClientiSorting)
 
         s = New Ricerca.SelezioniMultiple With {.ConfigurazioniSoftware = cs, .TipoSelezione = Ricerca.SelezioniMultiple.tTipoSelezione.SoloAmministratori}
-        s.KeySelezioni.Add("Studio Alfa")
+        ' Codici e voci senza nodo nell'albero non tornano come scelti.
+        s.KeySelezioni.AddRange({"Studio Alfa", "Gamma Srl"})
         s.Show()
         Spunta(s, "Beta")
         Premi(s, "OK")
