@@ -982,6 +982,7 @@ Public Class Clienti
 					strFilter += CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'"
 
 					dvRicerca.RowFilter = strFilter
+					txtRecord.Text = dvRicerca.Count.ToString
 
 			End Select
 		End If

@@ -97,6 +97,7 @@ Public Class RicercaTests
         Controlli(Of MyComboBox)(f).First(Function(c) c.ValueMember = "ID").SelectedValue = CInt(RicercaTipoEnum.Contiene)
         Digita(f, "GIALLI [50%")
         Assert.Equal(1, Griglia(f).RowCount)
+        Assert.Equal("1", ModuliGuida.Campo(Of Control)(f, "txtRecord").Text)
         f.Close()
         ' Con gli archivi, l'archivio scelto resta dopo un cambio di ordinamento.
         cs.CurrentOptions.ClientiGestioneMultiArchivio = True
