@@ -30,49 +30,21 @@ Partial Public Class Fatture_New
                 sPath = confOpzioni.ProformaPiedeImmagine
             Else
                 sPath = String.Empty
-                PiedeTesto = confOpzioni.PiedeProforma
-                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedeProformaFontName, CSng(confOpzioni.PiedeProformaFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
-                ' Values other than 0, 1 or 2 leave the label's current alignment unchanged.
-                Select Case ConfigurazioniSoftware.CurrentOptions.PiedeProformaAllineamento
-                    Case 0
-                        lblPiede.Alignment = TextAlignment.Left
-                    Case 1
-                        lblPiede.Alignment = TextAlignment.Center
-                    Case 2
-                        lblPiede.Alignment = TextAlignment.Right
-                End Select
+                PiedeTesto = TestoPiede(confOpzioni.PiedeProforma, confOpzioni.PiedeProformaFontName, confOpzioni.PiedeProformaFontSize, confOpzioni.PiedeProformaAllineamento)
             End If
         ElseIf Me.chkIsDdt.Checked AndAlso ConfigurazioniSoftware.CurrentOptions.PiedeDdt <> "<<FATTURA>>" Then
             If confOpzioni.DdtPiedeImmagine.Length > 0 Then
                 sPath = confOpzioni.DdtPiedeImmagine
             Else
                 sPath = String.Empty
-                PiedeTesto = confOpzioni.PiedeDdt
-                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedeDdtFontName, CSng(confOpzioni.PiedeDdtFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
-                Select Case ConfigurazioniSoftware.CurrentOptions.PiedeDdtAllineamento
-                    Case 0
-                        lblPiede.Alignment = TextAlignment.Left
-                    Case 1
-                        lblPiede.Alignment = TextAlignment.Center
-                    Case 2
-                        lblPiede.Alignment = TextAlignment.Right
-                End Select
+                PiedeTesto = TestoPiede(confOpzioni.PiedeDdt, confOpzioni.PiedeDdtFontName, confOpzioni.PiedeDdtFontSize, confOpzioni.PiedeDdtAllineamento)
             End If
         ElseIf Me.chkIsPreventivo.Checked AndAlso ConfigurazioniSoftware.CurrentOptions.PiedePreventivo <> "<<FATTURA>>" Then
             If confOpzioni.PreventivoPiedeImmagine.Length > 0 Then
                 sPath = confOpzioni.PreventivoPiedeImmagine
             Else
                 sPath = String.Empty
-                PiedeTesto = confOpzioni.PiedePreventivo
-                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedePreventivoFontName, CSng(confOpzioni.PiedePreventivoFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
-                Select Case ConfigurazioniSoftware.CurrentOptions.PiedePreventivoAllineamento
-                    Case 0
-                        lblPiede.Alignment = TextAlignment.Left
-                    Case 1
-                        lblPiede.Alignment = TextAlignment.Center
-                    Case 2
-                        lblPiede.Alignment = TextAlignment.Right
-                End Select
+                PiedeTesto = TestoPiede(confOpzioni.PiedePreventivo, confOpzioni.PiedePreventivoFontName, confOpzioni.PiedePreventivoFontSize, confOpzioni.PiedePreventivoAllineamento)
             End If
         ElseIf TipoDiStampa = ReportConfig_New.valTipoDiStampa.Pdf AndAlso confOpzioni.FatturaPiedeImmaginePdf <> "<<FATTURA>>" AndAlso (confOpzioni.FatturaPiedeImmaginePdf.Length > 0 OrElse confOpzioni.PiedeFatturaPdf.Length > 0) Then
             ' The PDF footer replaces the invoice one only for PDF output and only when an image or
@@ -81,32 +53,14 @@ Partial Public Class Fatture_New
                 sPath = confOpzioni.FatturaPiedeImmaginePdf
             Else
                 sPath = String.Empty
-                PiedeTesto = confOpzioni.PiedeFatturaPdf
-                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedeFatturaPdfFontName, CSng(confOpzioni.PiedeFatturaPdfFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
-                Select Case ConfigurazioniSoftware.CurrentOptions.PiedeFatturaPdfAllineamento
-                    Case 0
-                        lblPiede.Alignment = TextAlignment.Left
-                    Case 1
-                        lblPiede.Alignment = TextAlignment.Center
-                    Case 2
-                        lblPiede.Alignment = TextAlignment.Right
-                End Select
+                PiedeTesto = TestoPiede(confOpzioni.PiedeFatturaPdf, confOpzioni.PiedeFatturaPdfFontName, confOpzioni.PiedeFatturaPdfFontSize, confOpzioni.PiedeFatturaPdfAllineamento)
             End If
         Else
             If confOpzioni.FatturaPiedeImmagine.Length > 0 Then
                 sPath = confOpzioni.FatturaPiedeImmagine
             Else
                 sPath = String.Empty
-                PiedeTesto = confOpzioni.PiedeFattura
-                lblPiede.Font = New System.Drawing.Font(confOpzioni.PiedeFatturaFontName, CSng(confOpzioni.PiedeFatturaFontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
-                Select Case ConfigurazioniSoftware.CurrentOptions.PiedeFatturaAllineamento
-                    Case 0
-                        lblPiede.Alignment = TextAlignment.Left
-                    Case 1
-                        lblPiede.Alignment = TextAlignment.Center
-                    Case 2
-                        lblPiede.Alignment = TextAlignment.Right
-                End Select
+                PiedeTesto = TestoPiede(confOpzioni.PiedeFattura, confOpzioni.PiedeFatturaFontName, confOpzioni.PiedeFatturaFontSize, confOpzioni.PiedeFatturaAllineamento)
             End If
         End If
         If sPath.Length > 0 Then
@@ -150,6 +104,23 @@ Partial Public Class Fatture_New
         End If
         confOpzioni = Nothing
     End Sub
+
+    ''' <summary>
+    ''' Sets the footer label's font and alignment and returns the footer text. Alignment values
+    ''' other than 0, 1 or 2 leave the label's current alignment unchanged.
+    ''' </summary>
+    Private Function TestoPiede(ByVal Testo As String, ByVal FontName As String, ByVal FontSize As String, ByVal Allineamento As Integer) As String
+        lblPiede.Font = New System.Drawing.Font(FontName, CSng(FontSize), System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
+        Select Case Allineamento
+            Case 0
+                lblPiede.Alignment = TextAlignment.Left
+            Case 1
+                lblPiede.Alignment = TextAlignment.Center
+            Case 2
+                lblPiede.Alignment = TextAlignment.Right
+        End Select
+        Return Testo
+    End Function
 
 #End Region
 
