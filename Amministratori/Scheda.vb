@@ -985,12 +985,11 @@ Public Class Scheda
                 If txtCodice.Text.Length > 0 Then
                     Call ConfigurazioniSoftware.AzzeraForm(Me)
                     Call ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
-                    AggiornaVisualizzazione()
                 Else
                     Call ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
-                    AggiornaVisualizzazione()
                 End If
+                AggiornaVisualizzazione()
                 bModifica = False
                 Me.Cursor = Windows.Forms.Cursors.Default
             Case "ELIMINA"

@@ -1162,14 +1162,12 @@ Public Class Scheda
                 If txtCodice.Text.Length Then
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     ConfigurazioniSoftware.RiempiForm(Me, RowFornitore)
-                    AggiornaGrid()
-                    AggiornaSpunteCheck()
                 Else
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
-                    AggiornaGrid()
-                    AggiornaSpunteCheck()
                 End If
+                AggiornaGrid()
+                AggiornaSpunteCheck()
                 bModifica = False
                 Me.Cursor = System.Windows.Forms.Cursors.Default
             Case "ELIMINA"
