@@ -22,4 +22,12 @@ Public Class FormattaStringhe
         Return New String(If(mail, String.Empty).Trim.ToLower.Select(Function(c) If(Char.IsLetterOrDigit(c), c, "_"c)).ToArray)
     End Function
 
+    ''' <summary>
+    ''' s as literal text inside a quoted RowFilter LIKE pattern: single quotes are doubled, and
+    ''' [, * and % are bracketed so each matches itself (D'Amico [50%] gives D''Amico [[]50[%]]).
+    ''' </summary>
+    Public Function Like_Letterale(ByVal s As String) As String
+        Return s.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]")
+    End Function
+
 End Class

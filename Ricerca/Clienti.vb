@@ -979,7 +979,7 @@ Public Class Clienti
 
 					Dim strFilter As String = dvRicerca.RowFilter
 					If strFilter.Length > 0 Then strFilter += " AND "
-					strFilter += CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'"
+					strFilter += CampoRicerca.ToString & " LIKE '%" & FunzioniStringhe.Like_Letterale(strRicerca) & "%'"
 
 					dvRicerca.RowFilter = strFilter
 					txtRecord.Text = dvRicerca.Count.ToString

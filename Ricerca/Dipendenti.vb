@@ -556,7 +556,7 @@ Public Class Dipendenti
                 ' typed [, * or % match itself instead of being a pattern.
                 Case Configurazioni.RicercaTipoEnum.Immediata
                     'ricerca immediata
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & FunzioniStringhe.Like_Letterale(strRicerca) & "%'"
             End Select
         End If
     End Sub
