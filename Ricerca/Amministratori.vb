@@ -732,8 +732,9 @@ Public Class Amministratori
                     End If
                 Case RicercaTipoEnum.RT_TUTTO
                     ' Single quotes are doubled to escape them in the filter expression. For
-                    ' example, L'Aquila becomes 'L''Aquila'.
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' example, L'Aquila becomes 'L''Aquila'. [, * and % are bracketed so each
+                    ' matches itself.
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & FunzioniStringhe.Like_Letterale(strRicerca) & "%'"
             End Select
         End If
     End Sub

@@ -673,8 +673,9 @@ Public Class Fornitori
 
                     ' Quotes are doubled so they stay inside the filter literal. For example,
                     ' typing D'A with RagioneSociale as the sort field gives RagioneSociale LIKE
-                    ' '%D''A%', which matches anywhere in the field.
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' '%D''A%', which matches anywhere in the field. [, * and % are bracketed so
+                    ' each matches itself.
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & FunzioniStringhe.Like_Letterale(strRicerca) & "%'"
 
             End Select
 

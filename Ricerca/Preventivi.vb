@@ -565,9 +565,10 @@ Public Class Preventivi
                     End If
                 Case RicercaTipoEnum.VoceContenuta
                     ' Quotes are doubled for the filter syntax. Example: "D'A" gives
-                    ' "CONVERT(RagioneSociale, 'System.String') LIKE '%D''A%'". The filter stays
-                    ' until the sort or the search type changes.
-                    dvRicerca.RowFilter = "CONVERT(" & CampoRicerca.ToString & ", 'System.String') LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' "CONVERT(RagioneSociale, 'System.String') LIKE '%D''A%'"; [, * and % are
+                    ' bracketed so each matches itself. The filter stays until the sort or the
+                    ' search type changes.
+                    dvRicerca.RowFilter = "CONVERT(" & CampoRicerca.ToString & ", 'System.String') LIKE '%" & FunzioniStringhe.Like_Letterale(strRicerca) & "%'"
             End Select
         End If
     End Sub

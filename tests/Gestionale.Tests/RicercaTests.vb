@@ -140,6 +140,9 @@ Public Class RicercaTests
         f.Show()
         Evento(f, "OnKeyDown", New KeyEventArgs(cs.Constants.Key.Nuovo))
         Assert.False(f.bSeleziona)
+        ' [ si cerca come testo.
+        Digita(f, "[")
+        Assert.Equal(0, Griglia(f).RowCount)
         f.Close()
     End Sub
 
@@ -167,6 +170,12 @@ Public Class RicercaTests
         Premi(f, "OK")
         Assert.Equal("Ferramenta Sud", f.RowRicerca("RagioneSociale"))
         Assert.Equal("RagioneSociale", Opzioni(cs).RicercaFornitoreSort)
+        ' [ si cerca come testo.
+        f = New Ricerca.Fornitori With {.ConfigurazioniSoftware = cs, .dtFornitori = Gestione.dtArchivio}
+        f.Show()
+        Digita(f, "[")
+        Assert.Equal(0, Griglia(f).RowCount)
+        f.Close()
     End Sub
 
     <Fact>
@@ -237,6 +246,9 @@ Public Class RicercaTests
         Controlli(Of MyComboBox)(d).First(Function(c) c.ValueMember = "Key").SelectedValue = "Data"
         Digita(d, "2024")
         Assert.Equal(2, Griglia(d).RowCount)
+        ' [ si cerca come testo.
+        Digita(d, "[")
+        Assert.Equal(0, Griglia(d).RowCount)
         d.Close()
     End Sub
 
