@@ -694,8 +694,8 @@ Public Class InviaEmail
    End Sub
 
    ''' <summary>
-   ''' Saves the SMTP settings, the mail texts and the grouping, then stores the send state for the
-   ''' year, month and grouping now shown in the combos.
+   ''' Saves the SMTP settings, the mail texts and the grouping, then stores the send state under the
+   ''' year, month and grouping of the last Visualizza, whose rows the grid holds.
    ''' </summary>
    Private Sub InviaEmail_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
       'SALVATAGGI DATI
@@ -728,7 +728,7 @@ Public Class InviaEmail
       End With
 
       'Salva Selezioni
-      SavingSended(Me.panelSelezione_cmbAnno.Text & "_" & Me.panelSelezione_cmbMese.SelectedValue.ToString & "_" & CInt(DirectCast(Me.panelSelezione_cmbRaggruppamento.SelectedValue, FattureRaggruppamentoSelezione)))
+      SavingSended(Me.SendingData_Selection_OLD)
 
       ' Disposes the form here, after all values have been read from its controls.
       Me.Dispose()
@@ -1243,8 +1243,10 @@ Public Class InviaEmail
                Case 999 '	Tutte
                Case Else
                   ' The limit is read from the displayed text (100, 200, 500), because the IDs 0
-                  ' to 2 are only positions. ID 999 means no limit.
-                  If Integer.Parse(Me.cmbVisualizzateMax.Text) = Displayed Then
+                  ' to 2 are only positions. ID 999 means no limit. The first row past the limit
+                  ' is hidden and ends the loop, so the last shown row has its file printed.
+                  If Integer.Parse(Me.cmbVisualizzateMax.Text) < Displayed Then
+                     MyRow("Show") = False
                      Exit For
                   End If
             End Select
@@ -1264,13 +1266,15 @@ Public Class InviaEmail
                'Stamping
                Dim MyFileName As String = FunzioniFiles.File.GetValidName(MyIntestazione)
                ' The cleaned heading is cut to 30 characters. Example: a 42-character heading
-               ' keeps its first 30 characters plus ".pdf". Two headings that share their first 30
-               ' characters map to the same path.
+               ' keeps its first 30 characters plus ".pdf". A path already taken by an earlier row
+               ' (two headings that share their first 30 characters) gets the row's count, so
+               ' each row keeps its own file.
                If MyFileName.Length > 30 Then
                   .FileName = ConfigurazioniSoftware.PercorsoFilesPdf & MyFileName.Substring(0, 30) & ".pdf"
                Else
                   .FileName = ConfigurazioniSoftware.PercorsoFilesPdf & MyFileName & ".pdf"
                End If
+               If Me.dtFatture.Select("FileName = '" & .FileName.Replace("'", "''") & "'").Length > 0 Then .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & Displayed & ".pdf"
                'Aggiornamento dati nella griglia
                MyRow("FileName") = .FileName
 
@@ -1302,7 +1306,7 @@ Public Class InviaEmail
       Me.gridFatture.SetDataBinding(Me.dvFatture, String.Empty, True)
 
       ' Records the selection now in the grid as year text, month number and grouping number
-      ' joined by underscores. SavingSended reads only the first two parts, as year and month.
+      ' joined by underscores. SavingSended reads them as the year, month and grouping of the rows.
       Me.SendingData_Selection_OLD = Me.panelSelezione_cmbAnno.Text & "_" & Me.panelSelezione_cmbMese.SelectedValue.ToString & "_" & CInt(DirectCast(Me.panelSelezione_cmbRaggruppamento.SelectedValue, FattureRaggruppamentoSelezione))
       Me.gridFatture.Visible = True
 
@@ -1387,8 +1391,10 @@ Public Class InviaEmail
    End Sub
 
    Private Sub btnSelectAll_Click(sender As System.Object, e As System.EventArgs)
-      ' Flags every row of dtFatture, including rows hidden by the current filter.
-      For Each myRow As DataRow In Me.dtFatture.Rows
+      ' Flags the rows the grid shows. Rows hidden by the current filter have no invoice file
+      ' printed, or were sent already. Before the first Visualizza there are none.
+      If Me.dvFatture Is Nothing Then Exit Sub
+      For Each myRow As DataRowView In Me.dvFatture
          myRow("IsSending") = True
       Next
    End Sub
@@ -1460,9 +1466,9 @@ Public Class InviaEmail
       With mySmtps
          .Dominio = Me.panelSmtp_txtDominio.Text
          .Password = Me.panelSmtp_txtPassword.Text.TrimEnd
-         ' The port text must parse as an integer. A value of 0 leaves the client's own port
-         ' untouched.
-         If Integer.Parse(Me.panelSmtp_txtPorta.Text) > 0 Then
+         ' An empty port or a value of 0 leaves the client's own port untouched, as FormClosing
+         ' stores an empty port as 0.
+         If Me.panelSmtp_txtPorta.Text.Length > 0 AndAlso Integer.Parse(Me.panelSmtp_txtPorta.Text) > 0 Then
             .Port = Integer.Parse(Me.panelSmtp_txtPorta.Text)
          End If
       End With
@@ -1569,8 +1575,8 @@ Public Class InviaEmail
    End Sub
 
    ''' <summary>
-   ''' Stores the send state of the loaded rows for the year and month in the selection string. It
-   ''' runs only while the grid is visible, that is after a Visualizza.
+   ''' Stores the send state of the loaded rows for the year, month and grouping in the selection
+   ''' string. It runs only while the grid is visible, that is after a Visualizza.
    ''' </summary>
    Private Sub SavingSended(ByVal SendingDataSeletionToSave As String)
       If Me.gridFatture.Visible Then
@@ -1583,9 +1589,9 @@ Public Class InviaEmail
                   Dim MyInvioEmail As New InvioEmailClass
                   MyInvioEmail.IsSended = DirectCast(myRow("IsSended"), Boolean)
                   MyInvioEmail.HasReceived = DirectCast(myRow("HasReceived"), Boolean)
-                  Select Case DirectCast(Me.panelSelezione_cmbRaggruppamento.SelectedValue, FattureRaggruppamentoSelezione)
-                     ' The record key follows the grouping: the number in Numero, the trimmed
-                     ' e-mail address in the others.
+                  Select Case CType(CInt(SendingDataSeletionToSave.Split("_"c)(2)), FattureRaggruppamentoSelezione)
+                     ' The record key follows the grouping the rows were loaded with: the number
+                     ' in Numero, the trimmed e-mail address in the others.
                      Case FattureRaggruppamentoSelezione.Numero
                         MyInvioEmail.FatturaNumero = CInt(Val(myRow("Fatture")))
                      Case Else

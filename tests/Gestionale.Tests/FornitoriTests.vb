@@ -279,13 +279,21 @@ Public Class FornitoriTests
     Public Sub RateNonRipetuteAlSecondoSalva()
         Dim cs = Avvia()
         Dim Id = ModelloPagamento(cs)
-        Dim s = NuovoFornitore(cs, "txtRagioneSociale", "Idraulica Bianchi")
-        C(Of ComboBox)(s, "cmbPagamentoConfigura").SelectedValue = Id
-        ConFinestra(Of Fornitori.Fatture)(Sub(f)
-                                              Compila(f, "txtNumero", "A-17", "txtImportoFattura", "1000")
-                                              C(Of Button)(f, "btnPagamentiGenera").PerformClick()
-                                              C(Of Button)(f, "btnOK").PerformClick()
-                                          End Sub, Sub() C(Of Button)(s, "btnFatturaNew").PerformClick())
+        Dim s = ApriScheda(cs)
+        Compila(s, "txtRagioneSociale", "Idraulica Bianchi")
+        Dim NuovaFattura = Sub()
+                               C(Of ComboBox)(s, "cmbPagamentoConfigura").SelectedValue = Id
+                               ConFinestra(Of Fornitori.Fatture)(Sub(f)
+                                                                     Compila(f, "txtNumero", "A-17", "txtImportoFattura", "1000")
+                                                                     C(Of Button)(f, "btnPagamentiGenera").PerformClick()
+                                                                     C(Of Button)(f, "btnOK").PerformClick()
+                                                                 End Sub, Sub() C(Of Button)(s, "btnFatturaNew").PerformClick())
+                           End Sub
+        NuovaFattura()
+        ' Abbandonato il fornitore nuovo, la sua fattura e le sue rate non passano a quello scritto dopo.
+        Premi(s, "ABBANDONA")
+        Compila(s, "txtRagioneSociale", "Idraulica Bianchi")
+        NuovaFattura()
         Premi(s, "SALVA")
         Premi(s, "SALVA")
         s.Close()

@@ -94,7 +94,7 @@ Public Class InvioFattureTests
         Dim Archivio As New Configurazioni.Fatture With {.ConfigurazioniSoftware = cs}
         For Each Totale In Totali
             Dim Numero = Archivio.Load(New Date(2024, 3, 1), New Date(2024, 3, 31)).Count + 1
-            Archivio.Save(New List(Of DocumentoClass) From {New DocumentoClass With {.Data = New Date(2024, 3, Numero), .ID = Numero, .Numero = Numero, .ClienteCodice = Cliente.Codice,
+            Archivio.Save(New List(Of DocumentoClass) From {New DocumentoClass With {.Data = New Date(2024, 3, Math.Min(Numero, 31)), .ID = Numero, .Numero = Numero, .ClienteCodice = Cliente.Codice,
                 .ClienteRagioneSociale = Nome, .ClientePartitaIVA = Cliente.PartitaIVA, .ClienteIndirizzo = Cliente.Indirizzo, .ClienteCAP = Cliente.CAP, .ClienteCitta = Cliente.Citta, .ClienteProvincia = Cliente.Provincia,
                 .Imponibile = Totale / 1.22, .ImportoIVA = Totale - Totale / 1.22, .TotaleFattura = Totale, .CorpoFattura = "Manutenzione impianto", .InterventiOrdinari = Totale / 1.22,
                 .Importi = New List(Of DocumentoImportoClass) From {New DocumentoImportoClass With {.CodiceIva = 1, .AliquotaIVA = 22, .Imponibile = Totale / 1.22, .ImportoIVA = Totale - Totale / 1.22}}}})
@@ -173,6 +173,8 @@ Public Class InvioFattureTests
             Next
             Assert.Equal("listino 2024", Text.Encoding.UTF8.GetString(Parti("listino.txt")))
             Assert.Equal({"True", "False"}, Campo(Of DataTable)(f, "dtFatture").Rows.Cast(Of DataRow).Select(Function(r) r("IsSended").ToString))
+            ' Il mese cambiato senza Visualizza: alla chiusura l'invio resta registrato a marzo.
+            Campo(Of ComboBox)(f, "panelSelezione_cmbMese").SelectedValue = 4
             f.Close()
             Dim Corpo = Regex.Match(Mail, "Vi inviamo[\s\S]*?euro").Value
             Assert.Contains("1 " & cs.DescrizioniInLingua(717) & " " & New Date(2024, 3, 1).ToShortDateString, Corpo)
@@ -190,6 +192,9 @@ Public Class InvioFattureTests
         ' Riaperta, mostra solo le righe da inviare.
         Dim g = Invio(cs, 2)
         Assert.Equal({"Bianchi Srl|3|"}, Righe(g))
+        ' Seleziona tutte segna solo le righe mostrate: Rossi, già inviato, non riparte senza fattura.
+        Campo(Of Button)(g, "btnSelectAll").PerformClick()
+        Assert.Equal({"False", "True"}, Campo(Of DataTable)(g, "dtFatture").Rows.Cast(Of DataRow).Select(Function(r) r("IsSending").ToString))
         g.Close()
     End Sub
 
@@ -221,11 +226,16 @@ Public Class InvioFattureTests
         Using Server As New ServerSmtp
             Dim f = Invio(cs, 3)
             Campo(Of Control)(f, "panelSmtp_txtDominio").Text = "127.0.0.1"
-            Campo(Of Control)(f, "panelSmtp_txtPorta").Text = Server.Porta.ToString
             Campo(Of Control)(f, "panelSmtp_txtSender").Text = "ufficio@dittaprova.it"
             Dim Griglia = Campo(Of MyDataGrid)(f, "gridFatture")
+            ' Porta vuota: la porta predefinita, dove qui nessuno risponde, e il messaggio d'errore.
+            Campo(Of Control)(f, "panelSmtp_txtPorta").Text = ""
+            Assert.StartsWith(cs.DescrizioniInLingua(244), Messaggi(DialogResult.OK, Sub() ClicCella(Griglia, Campo(Of Object)(f, "gridFatture_colSend"), 3)).Single)
+            Campo(Of Control)(f, "panelSmtp_txtPorta").Text = Server.Porta.ToString
             Assert.Equal({cs.DescrizioniInLingua(245)}, Messaggi(DialogResult.OK, Sub() ClicCella(Griglia, Campo(Of Object)(f, "gridFatture_colSend"), 3)))
             Assert.Contains("2024-4.pdf", Allegati(Server.Messaggi.Single).Keys)
+            ' Il raggruppamento cambiato senza Visualizza: l'invio resta registrato col numero.
+            Campo(Of ComboBox)(f, "panelSelezione_cmbRaggruppamento").SelectedValue = 2
             f.Close()
         End Using
         Dim Inviate = New Configurazioni.Fatture With {.ConfigurazioniSoftware = cs}.InviiEmail_OpenTable(2024, 3)
@@ -236,6 +246,26 @@ Public Class InvioFattureTests
         Visualizza(g)
         Assert.Equal({"Bianchi Srl|4|bianchi@example.com"}, Righe(g))
         g.Close()
+    End Sub
+
+    <Fact>
+    Public Sub UnPdfPerOgniRigaMostrata()
+        Dim cs = Avvia()
+        DatiDitta(cs)
+        ' Due intestazioni con gli stessi primi 30 caratteri: ogni riga ha il suo PDF, con le sue fatture.
+        Cliente(cs, "Condominio Residenziale Le Palme Nord", "nord@example.com", 0, 100)
+        Cliente(cs, "Condominio Residenziale Le Palme Sud", "sud@example.com", 0, 200)
+        Dim f = Invio(cs, 1)
+        Dim Pdf = Campo(Of DataTable)(f, "dtFatture").Rows.Cast(Of DataRow).Select(Function(r) r("FileName").ToString).ToArray
+        Assert.Equal(2, Pdf.Distinct.Count)
+        Assert.Contains("Le Palme Nord", TestoPdf(File.ReadAllBytes(Pdf(0))))
+        f.Close()
+        ' 101 righe per numero con il limite di 100: l'ultima mostrata ha anch'essa il suo PDF.
+        Cliente(cs, "Bianchi Srl", "bianchi@example.com", 0, Enumerable.Repeat(10.0, 99).ToArray)
+        f = Invio(cs, 3)
+        Assert.Equal(100, Righe(f).Length)
+        Assert.All(Campo(Of DataView)(f, "dvFatture").Cast(Of DataRowView), Sub(r) Assert.True(File.Exists(r("FileName").ToString)))
+        f.Close()
     End Sub
 
     <Fact>
