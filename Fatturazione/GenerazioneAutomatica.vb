@@ -1608,6 +1608,8 @@ Public Class GenerazioneAutomatica
                 Dim RepoName_Init As String
                 RepoName_Init = "FATTURE"
 
+                ' The PDF files written in this run, so that each group keeps its own file.
+                Dim FilePdfScritti As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 For Each key As String In ListadaStampare.Keys
 
                     Dim PrintingReport As New Reports.ReportConfig_New
@@ -1631,13 +1633,18 @@ Public Class GenerazioneAutomatica
                                 .TipoDiStampa = Reports.ReportConfig_New.valTipoDiStampa.VIDEO
                             Case "PDF"
                                 ' The group key is made a valid file name and cut to 30
-                                ' characters. Two keys sharing their first 30 characters therefore
-                                ' produce the same file name.
+                                ' characters. A key sharing its first 30 characters with an earlier
+                                ' one gets its number among the files of this run, so no group
+                                ' overwrites another's file.
                                 Dim NomeFile As String = FunzioniFiles.File.GetValidName(key)
                                 If NomeFile.Length > 30 Then
                                     .FileName = PathStampeSoprascrittura & NomeFile.Substring(0, 30) & ".pdf"
                                 Else
                                     .FileName = PathStampeSoprascrittura & NomeFile & ".pdf"
+                                End If
+                                If Not FilePdfScritti.Add(.FileName) Then
+                                    .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
+                                    FilePdfScritti.Add(.FileName)
                                 End If
                                 .TipoDiStampa = Reports.ReportConfig_New.valTipoDiStampa.PDF
                                 ' PDF reports run minimized, since nothing needs to be seen.

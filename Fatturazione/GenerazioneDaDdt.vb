@@ -1141,6 +1141,8 @@ Public Class GenerazioneDaDdt
                 Dim GestionePagamentiStampa As New Configurazioni.Pagamenti
                 GestionePagamentiStampa.ConfigurazioniSoftware = ConfigurazioniSoftware
 
+                ' The PDF files written in this run, so that each group keeps its own file.
+                Dim FilePdfScritti As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 For Each Raggruppamento As String In GroupedFatture.Keys
 
                     Dim Stampe As New Reports.ReportConfig_New
@@ -1168,13 +1170,18 @@ Public Class GenerazioneDaDdt
                                 .TipoDiStampa = ReportConfig_New.valTipoDiStampa.Video
                             Case "PDF"
                                 ' The group name is cleaned for use as a file name and cut to 30
-                                ' characters. Groups whose cleaned names share the first 30
-                                ' characters get the same file name.
+                                ' characters. A group whose cleaned name shares the first 30
+                                ' characters with an earlier one gets its number among the files of
+                                ' this run, so no group overwrites another's file.
                                 Dim StrFileName_String As String = FunzioniFiles.File.GetValidName(Raggruppamento)
                                 If StrFileName_String.Length > 30 Then
                                     .FileName = PercorsoPdf & StrFileName_String.Substring(0, 30) & ".pdf"
                                 Else
                                     .FileName = PercorsoPdf & StrFileName_String & ".pdf"
+                                End If
+                                If Not FilePdfScritti.Add(.FileName) Then
+                                    .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
+                                    FilePdfScritti.Add(.FileName)
                                 End If
 
                                 .TipoDiStampa = ReportConfig_New.valTipoDiStampa.SoloPDF

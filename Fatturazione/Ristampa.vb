@@ -503,6 +503,8 @@ Public Class Ristampa
 
                 Next
 
+                ' The PDF files written in this run, so that each group keeps its own file.
+                Dim FilePdfScritti As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 ' Carico per ogni documento del dictionary il report specifico
                 For Each KeyDocumento As String In DocumentiToPrintDictionary.Keys
                     ' A group emptied by the e-mail filter produces no report and no PDF file.
@@ -535,14 +537,19 @@ Public Class Ristampa
                                     .TipoDiStampa = ReportConfig_New.valTipoDiStampa.Preview
                                 Case "PDF"
                                     ' The file name is the group key made valid and cut to 30
-                                    ' characters. Two keys whose first 30 valid characters match
-                                    ' give the same file name. No separator is inserted, so
+                                    ' characters. A key whose first 30 valid characters match an
+                                    ' earlier one's gets its number among the files of this run, so no
+                                    ' group overwrites another's file. No separator is inserted, so
                                     ' PercorsoSalvataggio is expected to end with one.
                                     Dim NomeFileValido As String = FunzioniFiles.File.GetValidName(KeyDocumento)
                                     If NomeFileValido.Length > 30 Then
                                         .FileName = PercorsoSalvataggio & NomeFileValido.Substring(0, 30) & ".pdf"
                                     Else
                                         .FileName = PercorsoSalvataggio & NomeFileValido & ".pdf"
+                                    End If
+                                    If Not FilePdfScritti.Add(.FileName) Then
+                                        .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
+                                        FilePdfScritti.Add(.FileName)
                                     End If
                                     .TipoDiStampa = ReportConfig_New.valTipoDiStampa.PrintToPdf
                                     ' PDF reports run minimized, since they only write files.

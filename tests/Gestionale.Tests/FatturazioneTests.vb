@@ -324,26 +324,36 @@ Public Class FatturazioneTests
     <Fact>
     Public Sub RistampaPdfRaggruppataOppureInUnFile()
         Dim cs = Prepara()
-        Call New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}.Save(New ClienteClass With {.RagioneSociale = "Bianchi Srl", .Citta = "Asti"})
+        For Each Nome In {"Bianchi Srl", "Condominio Residenziale Le Palme Nord", "Condominio Residenziale Le Palme Sud"}
+            Call New Configurazioni.Clienti With {.ConfigurazioniSoftware = cs}.Save(New ClienteClass With {.RagioneSociale = Nome, .Citta = "Asti"})
+        Next
         Dim g = Apri(cs)
-        Compila(g, Marzo, "1", "Manutenzione|1|100|1")
-        Salva(g)
-        Toolbar(g, "NUOVO")
-        Compila(g, Marzo.AddDays(1), "2", "Verifica|1|200|1")
-        Salva(g)
+        For Codice = 1 To 4
+            If Codice > 1 Then Toolbar(g, "NUOVO")
+            Compila(g, Marzo.AddDays(Codice - 1), Codice.ToString, "Manutenzione|1|" & Codice * 100 & "|1")
+            Salva(g)
+        Next
         Chiudi(g)
 
         Dim r As New Fatturazione.Ristampa With {.ConfigurazioniSoftware = cs, .VisualizzaPagamenti = True}
         r.Show()
         C(Of DateTimePicker)(r, "txtDataDa").Value = New Date(2024, 3, 1)
         C(Of DateTimePicker)(r, "txtDataA").Value = New Date(2024, 3, 31)
-        ' Raggruppamento per codice cliente (ParametriStampaPdf): un file per cliente nella cartella scelta.
-        ConFinestra(Of Fatturazione.ParametriStampaPdf)(Sub(p)
-                                                            C(Of ComboBox)(p, "cmbRaggruppamento").SelectedValue = 2
-                                                            Pulsante(p, "OK")
-                                                        End Sub, Sub() Premi(r, "PDF"), DialogResult.OK)
+        ' Il raggruppamento scelto in ParametriStampaPdf: un file per gruppo nella cartella scelta.
+        Dim PdfPer = Sub(Raggruppamento As Integer)
+                         ConFinestra(Of Fatturazione.ParametriStampaPdf)(Sub(p)
+                                                                             C(Of ComboBox)(p, "cmbRaggruppamento").SelectedValue = Raggruppamento
+                                                                             Pulsante(p, "OK")
+                                                                         End Sub, Sub() Premi(r, "PDF"), DialogResult.OK)
+                     End Sub
+        ' Per codice cliente: un file per cliente.
+        PdfPer(2)
         Assert.Contains("Rossi Impianti Srl", TestoPdf(cs.PercorsoFilesPdf & "1.pdf"))
         Assert.Contains("Bianchi Srl", TestoPdf(cs.PercorsoFilesPdf & "2.pdf"))
+        ' Per ragione sociale, due nomi uguali nei primi 30 caratteri: ognuno il suo file.
+        PdfPer(1)
+        Assert.Contains("Le Palme Nord", TestoPdf(cs.PercorsoFilesPdf & "Condominio Residenziale Le Pal.pdf"))
+        Assert.Contains("Le Palme Sud", TestoPdf(cs.PercorsoFilesPdf & "Condominio Residenziale Le Pal_4.pdf"))
         ' Chiusa senza OK: un solo file nella cartella proposta.
         ConFinestra(Of Fatturazione.ParametriStampaPdf)(Sub(p) p.Close(), Sub() Premi(r, "PDF"), DialogResult.OK)
         Dim Unico = TestoPdf(cs.PercorsoFilesPdf & "2024_3.pdf")

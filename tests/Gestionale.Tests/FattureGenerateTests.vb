@@ -286,6 +286,38 @@ Public Class FattureGenerateTests
                      Documenti(cs).GroupBy(Function(d) d.Data.Month).Select(Function(m) String.Join(" ", m.OrderBy(Function(d) d.Numero).Select(Function(d) d.ClienteRagioneSociale))))
     End Sub
 
+    ' Ragioni sociali uguali nei primi 30 caratteri: un PDF per cliente, nelle fatture periodiche come in quelle da DDT.
+    <Fact>
+    Public Sub PdfPerRagioneSocialeUgualeNeiPrimi30Caratteri()
+        Dim cs = Prepara()
+        For Each Nome In {"Condominio Residenziale Le Palme Nord", "Condominio Residenziale Le Palme Sud"}
+            Cliente(cs, New ClienteClass With {.RagioneSociale = Nome, .ImportoFissoMensile = 10})
+        Next
+        Ddt(cs, New Date(2024, 4, 5), 1, 1, "Condominio Residenziale Le Palme Nord", "Cavo|2|10")
+        Ddt(cs, New Date(2024, 4, 6), 2, 2, "Condominio Residenziale Le Palme Sud", "Lampada|8|2")
+        Dim PerRagioneSociale = Sub(p As Fatturazione.ParametriStampaPdf)
+                                    C(Of ComboBox)(p, "cmbRaggruppamento").SelectedValue = 1
+                                    C(Of Button)(p, "btnOK").PerformClick()
+                                End Sub
+        Dim Pdf = Function(Nome As String) TestoPdf(cs.PercorsoFilesPdf & "Condominio Residenziale Le Pal" & Nome & ".pdf")
+        Dim g As New Fatturazione.GenerazioneAutomatica With {.ConfigurazioniSoftware = cs}
+        g.Show()
+        Mese(g, 3)
+        ConFinestra(Of Fatturazione.ParametriStampaPdf)(PerRagioneSociale, Sub() Premi(g, "PDF"))
+        g.Close()
+        Assert.Contains("Le Palme Nord", Pdf(""))
+        Assert.Contains("Le Palme Sud", Pdf("_2"))
+        Dim d As New Fatturazione.GenerazioneDaDdt With {.ConfigurazioniSoftware = cs}
+        d.Show()
+        C(Of DateTimePicker)(d, "txtDataDa").Value = New Date(2024, 4, 1)
+        C(Of DateTimePicker)(d, "txtDataA").Value = New Date(2024, 4, 30)
+        C(Of DateTimePicker)(d, "txtData").Value = New Date(2024, 4, 30)
+        ConFinestra(Of Fatturazione.ParametriStampaPdf)(PerRagioneSociale, Sub() Premi(d, "PDF"))
+        d.Close()
+        Assert.Contains("Cavo", Pdf(""))
+        Assert.Contains("Lampada", Pdf("_2"))
+    End Sub
+
     ' Pro-forma: serie sua, non fermata da una fattura più recente (la fattura sì); cliente segnato in arancio.
     <Fact>
     Public Sub ProFormaNumerazioneSuaEDataControllata()
