@@ -1642,10 +1642,7 @@ Public Class GenerazioneAutomatica
                                 Else
                                     .FileName = PathStampeSoprascrittura & NomeFile & ".pdf"
                                 End If
-                                If Not FilePdfScritti.Add(.FileName) Then
-                                    .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
-                                    FilePdfScritti.Add(.FileName)
-                                End If
+                                .FileName = FunzioniFiles.File.GetUnusedName(.FileName, FilePdfScritti)
                                 .TipoDiStampa = Reports.ReportConfig_New.valTipoDiStampa.PDF
                                 ' PDF reports run minimized, since nothing needs to be seen.
                                 .WindowState = System.Windows.Forms.FormWindowState.Minimized

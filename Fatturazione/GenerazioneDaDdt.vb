@@ -1179,10 +1179,7 @@ Public Class GenerazioneDaDdt
                                 Else
                                     .FileName = PercorsoPdf & StrFileName_String & ".pdf"
                                 End If
-                                If Not FilePdfScritti.Add(.FileName) Then
-                                    .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
-                                    FilePdfScritti.Add(.FileName)
-                                End If
+                                .FileName = FunzioniFiles.File.GetUnusedName(.FileName, FilePdfScritti)
 
                                 .TipoDiStampa = ReportConfig_New.valTipoDiStampa.SoloPDF
                                 .WindowState = FormWindowState.Minimized

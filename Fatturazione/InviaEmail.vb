@@ -1133,6 +1133,8 @@ Public Class InviaEmail
       'Creazione Griglia
       Dim Displayed As Integer = 0
       Dim Vedi As Boolean = False
+      ' The PDF files printed in this refresh, so that each row keeps its own file.
+      Dim FilePdfScritti As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
       ' One grid row is built per group key, in the dictionary's key order.
       For Each MyIntestazione As String In MyFatture_BD_Dictionary.Keys
          Dim MyRow As DataRow = Me.dtFatture.Rows.Add
@@ -1267,14 +1269,14 @@ Public Class InviaEmail
                Dim MyFileName As String = FunzioniFiles.File.GetValidName(MyIntestazione)
                ' The cleaned heading is cut to 30 characters. Example: a 42-character heading
                ' keeps its first 30 characters plus ".pdf". A path already taken by an earlier row
-               ' (two headings that share their first 30 characters) gets the row's count, so
+               ' (two headings that share their first 30 characters) gets the row's number, so
                ' each row keeps its own file.
                If MyFileName.Length > 30 Then
                   .FileName = ConfigurazioniSoftware.PercorsoFilesPdf & MyFileName.Substring(0, 30) & ".pdf"
                Else
                   .FileName = ConfigurazioniSoftware.PercorsoFilesPdf & MyFileName & ".pdf"
                End If
-               If Me.dtFatture.Select("FileName = '" & .FileName.Replace("'", "''") & "'").Length > 0 Then .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & Displayed & ".pdf"
+               .FileName = FunzioniFiles.File.GetUnusedName(.FileName, FilePdfScritti)
                'Aggiornamento dati nella griglia
                MyRow("FileName") = .FileName
 
@@ -1580,6 +1582,7 @@ Public Class InviaEmail
    ''' </summary>
    Private Sub SavingSended(ByVal SendingDataSeletionToSave As String)
       If Me.gridFatture.Visible Then
+         Dim Raggruppamento As FattureRaggruppamentoSelezione = CType(CInt(SendingDataSeletionToSave.Split("_"c)(2)), FattureRaggruppamentoSelezione)
          Dim MyInviiEmail As New List(Of InvioEmailClass)
          For Each myRow As DataRow In Me.dtFatture.Rows
             If Not myRow("Email").Equals(DBNull.Value) Then
@@ -1589,7 +1592,7 @@ Public Class InviaEmail
                   Dim MyInvioEmail As New InvioEmailClass
                   MyInvioEmail.IsSended = DirectCast(myRow("IsSended"), Boolean)
                   MyInvioEmail.HasReceived = DirectCast(myRow("HasReceived"), Boolean)
-                  Select Case CType(CInt(SendingDataSeletionToSave.Split("_"c)(2)), FattureRaggruppamentoSelezione)
+                  Select Case Raggruppamento
                      ' The record key follows the grouping the rows were loaded with: the number
                      ' in Numero, the trimmed e-mail address in the others.
                      Case FattureRaggruppamentoSelezione.Numero

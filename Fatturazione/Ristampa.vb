@@ -547,10 +547,7 @@ Public Class Ristampa
                                     Else
                                         .FileName = PercorsoSalvataggio & NomeFileValido & ".pdf"
                                     End If
-                                    If Not FilePdfScritti.Add(.FileName) Then
-                                        .FileName = .FileName.Substring(0, .FileName.Length - 4) & "_" & (FilePdfScritti.Count + 1) & ".pdf"
-                                        FilePdfScritti.Add(.FileName)
-                                    End If
+                                    .FileName = FunzioniFiles.File.GetUnusedName(.FileName, FilePdfScritti)
                                     .TipoDiStampa = ReportConfig_New.valTipoDiStampa.PrintToPdf
                                     ' PDF reports run minimized, since they only write files.
                                     .WindowState = FormWindowState.Minimized

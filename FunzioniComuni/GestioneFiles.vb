@@ -27,6 +27,19 @@ Public Class GestioneFiles
         End Function
 
         ''' <summary>
+        ''' The path, or, when Scritti already holds it, the path with "_" and its number among the
+        ''' files of the run before the extension. The path returned is added to Scritti, the paths
+        ''' already written in the run.
+        ''' </summary>
+        Public Function GetUnusedName(ByVal path As String, ByVal scritti As HashSet(Of String)) As String
+            If Not scritti.Add(path) Then
+                path = path.Substring(0, path.Length - IO.Path.GetExtension(path).Length) & "_" & (scritti.Count + 1) & IO.Path.GetExtension(path)
+                scritti.Add(path)
+            End If
+            Return path
+        End Function
+
+        ''' <summary>
         ''' Gives the file the dates of the program's own files, so they do not show when it was last
         ''' written. Never throws.
         ''' </summary>
